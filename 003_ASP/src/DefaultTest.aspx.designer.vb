@@ -1,0 +1,24 @@
+Option Strict On
+Option Explicit On
+
+
+Partial Public Class Utilities_DefaultTest
+
+    '''<summary>
+    '''Flyout2 control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents Flyout2 As Global.DrameTec.Flyout2.Flyout
+
+    '''<summary>
+    '''form1 control.
+    '''</summary>
+    '''<remarks>
+    '''Auto-generated field.
+    '''To modify move field declaration from designer file to code-behind file.
+    '''</remarks>
+    Protected WithEvents form1 As Global.System.Web.UI.HtmlControls.HtmlForm
+End Class

@@ -1,0 +1,3 @@
+Partial Class Utilities_DefaultTest
+    Inherits System.Web.UI.Page
+End Class

@@ -1,0 +1,5 @@
+Imports eTimeTrackLiteLibrary
+Public Class LicenseKeyViolation
+    Inherits System.Web.UI.Page
+
+End Class

@@ -1,0 +1,5 @@
+Imports eTimeTrackLiteLibrary
+Partial Class DepartmentEntries_ViewMobileLocationInMaps
+    Inherits System.Web.UI.Page
+
+End Class
