@@ -4,7 +4,7 @@ using System.ComponentModel;
 
 namespace DrameTec.ImageZoom
 {
-    public class ImageZoomDesigner: ControlDesigner
+    public partial class ImageZoomDesigner: ControlDesigner
     {
         /// <summary>
         /// Any exception while rendering becomes the design-time text, so the designer shows the

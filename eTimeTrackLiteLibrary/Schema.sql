@@ -1,0 +1,2 @@
+-- The database of the attendance back end, on MariaDB (standing in for SQL Server).
+-- Applied by setup-db.sh; each statement may run again on an existing database.
