@@ -11,6 +11,9 @@ Imports MySqlConnector
 ''' </summary>
 Public Class DatabaseConnection
     Public Shared CurrentURL As String = ""
+    Public Shared objOLEConnection As System.Data.Common.DbConnection
+    Public Shared objOLEConnectionTrans As System.Data.Common.DbTransaction
+    Public Shared objOleDBCommand As System.Data.Common.DbCommand
 
     Private Shared _settings As Dictionary(Of String, String)
 
@@ -94,6 +97,30 @@ Public Class DatabaseConnection
         Dim connection As New MySqlConnection(SqlConnectionString(Setting("Server"), Setting("DataSource"), Setting("User"), Setting("Password")))
         connection.Open()
         Return connection
+    End Function
+
+    Private Shared Function CreateCommand(connection As MySqlConnection, sql As String, parameters As Object()) As MySqlCommand
+        Dim command As New MySqlCommand(sql, connection)
+        For i As Integer = 0 To parameters.Length - 2 Step 2
+            command.Parameters.AddWithValue(CStr(parameters(i)), If(parameters(i + 1), DBNull.Value))
+        Next
+        Return command
+    End Function
+
+    ''' <summary>Runs a statement whose parameters come as name, value pairs; answers the rows it changed.</summary>
+    Friend Shared Function Execute(sql As String, ParamArray parameters As Object()) As Integer
+        Using connection As MySqlConnection = GetConnection(), command As MySqlCommand = CreateCommand(connection, sql, parameters)
+            Return command.ExecuteNonQuery()
+        End Using
+    End Function
+
+    ''' <summary>The rows of a query whose parameters come as name, value pairs.</summary>
+    Friend Shared Function GetTable(sql As String, ParamArray parameters As Object()) As System.Data.DataTable
+        Using connection As MySqlConnection = GetConnection(), adapter As New MySqlDataAdapter(CreateCommand(connection, sql, parameters))
+            Dim table As New System.Data.DataTable()
+            adapter.Fill(table)
+            Return table
+        End Using
     End Function
 
     ''' <summary>"" when the connection opens, else the error's text.</summary>

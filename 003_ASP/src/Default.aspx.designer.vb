@@ -162,9 +162,9 @@ Partial Public Class _Default
     '''<remarks>
     '''Auto-generated property.
     '''</remarks>
-    Protected Shadows ReadOnly Property ApplicationInstance() As Global.ASP.global_asax
+    Protected Shadows ReadOnly Property ApplicationInstance() As Global.System.Web.HttpApplication
         Get
-            Return CType(Me.Context.ApplicationInstance, Global.ASP.global_asax)
+            Return CType(Me.Context.ApplicationInstance, Global.System.Web.HttpApplication)
         End Get
     End Property
 End Class

@@ -90,7 +90,7 @@ Partial Class Admin_EvalutionPeriod
                 Dim parts As String() = StoredLicenseDetails.Split("_"c)
                 Dim StartDate As Date = CDate(parts(0))
                 Dim sData As String = StartDate.ToString("yyyy-MM-dd") & "_" & nLeftLoginAttempts.ToString
-                sData = Encryption64.Encrypt(sData, "ENCRYPTION_KEY_PLACEHOLDER")
+                sData = Encryption64.Encrypt(sData, "TRIAL_FILE_PASSPHRASE")
                 ' The hidden flag is cleared before overwriting the file and set again after it.
                 File.SetAttributes(strFile, IO.FileAttributes.Normal)
                 Dim objWriter As StreamWriter
@@ -118,7 +118,7 @@ Partial Class Admin_EvalutionPeriod
             Dim dStartDate As Date = dDate.AddDays(7)
             Dim sData As String = dStartDate.ToString("yyyy-MM-dd") & "_" & nDefaultLoginAttempts.ToString
             StoredLicenseDetails = sData
-            sData = Encryption64.Encrypt(sData, "ENCRYPTION_KEY_PLACEHOLDER")
+            sData = Encryption64.Encrypt(sData, "TRIAL_FILE_PASSPHRASE")
             File.Create(strFile).Dispose()
             Dim objWriter As StreamWriter
             objWriter = My.Computer.FileSystem.OpenTextFileWriter(strFile, False)
@@ -149,7 +149,7 @@ Partial Class Admin_EvalutionPeriod
                         strError = "File manipulation detected."
                     Else
                         Try
-                            Dim strtext As String = Encryption64.Decrypt(sRead, "ENCRYPTION_KEY_PLACEHOLDER")
+                            Dim strtext As String = Encryption64.Decrypt(sRead, "TRIAL_FILE_PASSPHRASE")
                             StoredLicenseDetails = strtext
                             Dim parts As String() = strtext.Split("_"c)
                             Dim nLeftDays As Integer = 4, StartDate As Date

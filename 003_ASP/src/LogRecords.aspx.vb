@@ -68,9 +68,9 @@ Public Class Reports_LogRecords
         End Get
     End Property
 
-    Protected ReadOnly Property ApplicationInstance() As ASP.global_asax
+    Protected ReadOnly Property ApplicationInstance() As System.Web.HttpApplication
         Get
-            Return CType(Me.Context.ApplicationInstance, ASP.global_asax)
+            Return CType(Me.Context.ApplicationInstance, System.Web.HttpApplication)
         End Get
     End Property
 

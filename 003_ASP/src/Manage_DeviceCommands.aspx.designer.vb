@@ -189,9 +189,9 @@ Partial Public Class Manage_DeviceCommands
     '''<remarks>
     '''Auto-generated property.
     '''</remarks>
-    Protected Shadows ReadOnly Property ApplicationInstance() As Global.ASP.global_asax
+    Protected Shadows ReadOnly Property ApplicationInstance() As Global.System.Web.HttpApplication
         Get
-            Return CType(MyBase.ApplicationInstance, Global.ASP.global_asax)
+            Return CType(MyBase.ApplicationInstance, Global.System.Web.HttpApplication)
         End Get
     End Property
 End Class

@@ -28,5 +28,10 @@ Namespace Utilities
                 Return Encoding.UTF8.GetString(des.CreateDecryptor().TransformFinalBlock(input, 0, input.Length))
             End Using
         End Function
+
+        ''' <summary>Encrypt, made safe to stand as a query string value.</summary>
+        Public Shared Function Encrypt_QueryString(stringToEncrypt As String) As String
+            Return System.Web.HttpUtility.UrlEncode(Encrypt(stringToEncrypt, "ENCRYPTION_KEY_PLACEHOLDER"))
+        End Function
     End Class
 End Namespace

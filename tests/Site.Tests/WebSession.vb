@@ -1,0 +1,58 @@
+Imports System.Net
+Imports System.Net.Http
+Imports System.Text.RegularExpressions
+Imports MySqlConnector
+
+''' <summary>
+''' A browser's session with the running site (SITE_URL, default http://127.0.0.1:8080/): keeps
+''' its cookies, sends the last page as the referrer, and posts a page's forms back with their hidden fields.
+''' </summary>
+Public Class WebSession
+    Public Shared ReadOnly BaseUrl As String = If(Environment.GetEnvironmentVariable("SITE_URL"), "http://127.0.0.1:8080/")
+    Private ReadOnly client As New HttpClient(New HttpClientHandler() With {.CookieContainer = New CookieContainer()}) With {.BaseAddress = New Uri(BaseUrl)}
+    Public Property Url As String
+    Public Property Html As String
+
+    Public Function [Get](path As String) As String
+        Return Store(client.GetAsync(path).Result)
+    End Function
+
+    ''' <summary>Posts the current page's form with its hidden fields and the given fields.</summary>
+    Public Function Post(fields As Dictionary(Of String, String)) As String
+        Dim form As New Dictionary(Of String, String)
+        For Each m As Match In Regex.Matches(Html, "<input[^>]*type=""hidden""[^>]*name=""([^""]+)""[^>]*value=""([^""]*)""")
+            form(m.Groups(1).Value) = WebUtility.HtmlDecode(m.Groups(2).Value)
+        Next
+        For Each field In fields
+            form(field.Key) = field.Value
+        Next
+        Return Store(client.PostAsync(Url, New FormUrlEncodedContent(form)).Result)
+    End Function
+
+    Private Function Store(response As HttpResponseMessage) As String
+        Url = response.RequestMessage.RequestUri.ToString()
+        client.DefaultRequestHeaders.Referrer = response.RequestMessage.RequestUri
+        Html = response.Content.ReadAsStringAsync().Result
+        Return Html
+    End Function
+
+    ''' <summary>The text of the element with this id.</summary>
+    Public Function Text(id As String) As String
+        Dim m As Match = Regex.Match(Html, "id=""" & id & """[^>]*>([^<]*)<")
+        Return If(m.Success, WebUtility.HtmlDecode(m.Groups(1).Value), Nothing)
+    End Function
+
+    ''' <summary>Runs SQL on the site's database (the one setup-db.sh made).</summary>
+    Public Shared Function Sql(statement As String, ParamArray parameters As Object()) As Object
+        Using connection As New MySqlConnection("Server=127.0.0.1;Database=" & If(Environment.GetEnvironmentVariable("DB_NAME"), "etimetracklite") &
+                ";User ID=" & If(Environment.GetEnvironmentVariable("DB_USER"), "etimetrack") & ";Password=" & If(Environment.GetEnvironmentVariable("DB_PASSWORD"), "etimetrack"))
+            connection.Open()
+            Using command As New MySqlCommand(statement, connection)
+                For i As Integer = 0 To parameters.Length - 2 Step 2
+                    command.Parameters.AddWithValue(CStr(parameters(i)), parameters(i + 1))
+                Next
+                Return command.ExecuteScalar()
+            End Using
+        End Using
+    End Function
+End Class
