@@ -13,7 +13,10 @@ CREATE TABLE IF NOT EXISTS MasterSettings (
   LEmployees INT NOT NULL DEFAULT 200,
   LDevices INT NOT NULL DEFAULT 5,
   ProductVersion VARCHAR(50) NOT NULL DEFAULT '',
-  LastAccessedDate DATETIME NULL
+  LastAccessedDate DATETIME NULL,
+  IsServiceOrWebApplication VARCHAR(50) NOT NULL DEFAULT '',
+  IsAlphaNumericEmployeeCode TINYINT NOT NULL DEFAULT 0,
+  IsEmpCodeAndEmpCodeInDeviceIsSame TINYINT NOT NULL DEFAULT 1
 );
 INSERT IGNORE INTO MasterSettings (MasterSettingsId) VALUES (1);
 
@@ -67,8 +70,135 @@ CREATE TABLE IF NOT EXISTS Employees (
   EmployeeId INT AUTO_INCREMENT PRIMARY KEY,
   EmployeeCode VARCHAR(50) NOT NULL DEFAULT '',
   EmployeeName VARCHAR(200) NOT NULL DEFAULT '',
+  EmployeeCodeInDevice VARCHAR(50) NOT NULL DEFAULT '',
   CompanyId INT NOT NULL DEFAULT 1,
+  DepartmentId INT NOT NULL DEFAULT 0,
+  CategoryId INT NOT NULL DEFAULT 0,
+  Gender VARCHAR(20) NOT NULL DEFAULT '',
+  Status VARCHAR(30) NOT NULL DEFAULT 'Working',
+  DOJ DATE NULL,
+  DOC DATE NULL,
+  DOR DATE NULL,
   LoginName VARCHAR(100) NOT NULL DEFAULT '',
   LoginPassword VARCHAR(200) NOT NULL DEFAULT '',
-  Email VARCHAR(200) NOT NULL DEFAULT ''
+  Email VARCHAR(200) NOT NULL DEFAULT '',
+  EmployeeRFIDNumber VARCHAR(50) NOT NULL DEFAULT '',
+  EmployeeDevicePassword VARCHAR(50) NOT NULL DEFAULT '',
+  EmployeeDeviceGroup VARCHAR(20) NOT NULL DEFAULT '0',
+  Privilege VARCHAR(10) NOT NULL DEFAULT '0',
+  DeviceExpiryRule INT NOT NULL DEFAULT 0,
+  DeviceExpiryStartDate VARCHAR(20) NOT NULL DEFAULT '',
+  DeviceExpiryEndDate VARCHAR(20) NOT NULL DEFAULT '',
+  BIOPhotoPic LONGBLOB NULL,
+  KEY (EmployeeCodeInDevice)
 );
+
+-- Devices, known by serial number. MasterId is 1 for a master device whose users are copied
+-- to the devices whose MasterDeviceId is its DeviceId.
+CREATE TABLE IF NOT EXISTS Devices (
+  DeviceId INT AUTO_INCREMENT PRIMARY KEY,
+  DeviceFName VARCHAR(200) NOT NULL DEFAULT '',
+  DeviceSName VARCHAR(100) NOT NULL DEFAULT '',
+  SerialNumber VARCHAR(100) NOT NULL UNIQUE,
+  DeviceDirection VARCHAR(20) NOT NULL DEFAULT 'altinout',
+  DeviceType VARCHAR(50) NOT NULL DEFAULT '',
+  FaceDeviceType VARCHAR(50) NOT NULL DEFAULT '',
+  DeviceLocation VARCHAR(200) NOT NULL DEFAULT '',
+  ConnectionType VARCHAR(50) NOT NULL DEFAULT 'ADMS',
+  IpAddress VARCHAR(50) NOT NULL DEFAULT '',
+  BaudRate VARCHAR(20) NOT NULL DEFAULT '',
+  CompanyId INT NOT NULL DEFAULT 1,
+  MasterId INT NOT NULL DEFAULT 0,
+  MasterDeviceId INT NOT NULL DEFAULT 0,
+  TransactionStamp VARCHAR(50) NOT NULL DEFAULT '0',
+  OpStamp VARCHAR(50) NOT NULL DEFAULT '0',
+  PhotoStamp VARCHAR(50) NOT NULL DEFAULT '0',
+  TimeZone VARCHAR(10) NOT NULL DEFAULT '330',
+  LastPing DATETIME NULL,
+  ActivationCode VARCHAR(200) NOT NULL DEFAULT '',
+  ValidActivationStatus VARCHAR(20) NOT NULL DEFAULT ''
+);
+
+-- What devices push, kept for Global's loop: Kind is '' for the push protocol, 'MUAI' for face terminals.
+CREATE TABLE IF NOT EXISTS DeviceTransactionDump (
+  DeviceTransactionId INT AUTO_INCREMENT PRIMARY KEY,
+  DeviceTransactionName VARCHAR(200) NOT NULL,
+  DeviceTransactionData LONGTEXT NOT NULL,
+  Kind VARCHAR(10) NOT NULL DEFAULT ''
+);
+CREATE TABLE IF NOT EXISTS DeviceUserDump (
+  DeviceUserId INT AUTO_INCREMENT PRIMARY KEY,
+  DeviceUserName VARCHAR(200) NOT NULL,
+  DeviceUserData LONGTEXT NOT NULL,
+  Kind VARCHAR(10) NOT NULL DEFAULT ''
+);
+CREATE TABLE IF NOT EXISTS AttendancePhotoDump (
+  AttendancePhotoId INT AUTO_INCREMENT PRIMARY KEY,
+  AttendancePhotoName VARCHAR(200) NOT NULL,
+  AttendancePhotoData LONGBLOB NOT NULL
+);
+
+CREATE TABLE IF NOT EXISTS DeviceUsers (
+  DeviceId INT NOT NULL,
+  EmployeeId INT NOT NULL,
+  UserGroup VARCHAR(20) NOT NULL DEFAULT '0',
+  PRIMARY KEY (DeviceId, EmployeeId)
+);
+
+-- Templates: BioType 'Fingerprint', 'Palm' or 'Face', BioId the finger/face index.
+CREATE TABLE IF NOT EXISTS EmployeeBio (
+  EmployeeId INT NOT NULL,
+  BioType VARCHAR(20) NOT NULL,
+  BioId INT NOT NULL,
+  Bio LONGTEXT NOT NULL,
+  BioVersion VARCHAR(20) NOT NULL DEFAULT '',
+  Valid INT NOT NULL DEFAULT 1,
+  PRIMARY KEY (EmployeeId, BioType, BioId)
+);
+
+CREATE TABLE IF NOT EXISTS DeviceOperationLogs (
+  DeviceOperationLogId INT AUTO_INCREMENT PRIMARY KEY,
+  SerialNumber VARCHAR(100) NOT NULL,
+  OperationCode INT NOT NULL,
+  OperationTime DATETIME NOT NULL
+);
+
+-- Commands for devices; Status is 'Pending' until getrequest.aspx sends it.
+CREATE TABLE IF NOT EXISTS DeviceCommands (
+  DeviceCommandId INT AUTO_INCREMENT PRIMARY KEY,
+  SerialNumber VARCHAR(100) NOT NULL,
+  Title VARCHAR(200) NOT NULL DEFAULT '',
+  Type VARCHAR(50) NOT NULL DEFAULT '',
+  DeviceCommand LONGTEXT NOT NULL,
+  DeviceCommandFace LONGTEXT NULL,
+  Kind VARCHAR(10) NOT NULL DEFAULT '',
+  CreationDate DATETIME NOT NULL,
+  ExecutionDate DATETIME NULL,
+  Status VARCHAR(30) NOT NULL DEFAULT 'Pending',
+  KEY (SerialNumber, Status)
+);
+
+CREATE TABLE IF NOT EXISTS DeviceErrorMessages (
+  DeviceErrorMessageId INT AUTO_INCREMENT PRIMARY KEY,
+  SerialNumber VARCHAR(100) NOT NULL DEFAULT '',
+  Message TEXT,
+  Data LONGTEXT,
+  ErrorTime VARCHAR(30) NOT NULL DEFAULT ''
+);
+
+-- Photos of people the device did not know.
+CREATE TABLE IF NOT EXISTS BlacklistedLogs (
+  BlacklistedLogId INT AUTO_INCREMENT PRIMARY KEY,
+  DeviceId INT NOT NULL,
+  LogDate DATETIME NOT NULL,
+  DownloadDate DATETIME NOT NULL,
+  FileName VARCHAR(200) NOT NULL DEFAULT '',
+  Photo LONGBLOB NULL
+);
+
+CREATE TABLE IF NOT EXISTS VerificationModes (
+  VerificationModeId INT PRIMARY KEY,
+  VerificationModeName VARCHAR(50) NOT NULL
+);
+INSERT IGNORE INTO VerificationModes VALUES (0, 'Password'), (1, 'Finger'), (2, 'Card'), (3, 'Password'),
+  (4, 'Card'), (9, 'Finger'), (15, 'Face'), (18, 'Face'), (25, 'Palm');

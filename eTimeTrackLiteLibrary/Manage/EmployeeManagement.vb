@@ -1,7 +1,20 @@
 Imports eTimeTrackLiteLibrary.Data.Master
 
 Namespace Manage
-    Public Class EmployeeManagement
+    Partial Public Class EmployeeManagement
+        ''' <summary>The employee whose code in the device this is: id, employee code and privilege (0s and "" when none is).</summary>
+        Public Shared Sub getEmployeeIdbyDeviceCode(DeviceCode As String, CompanyId As Integer, ByRef EmployeeId As Integer, ByRef objError As ErrorObj, ByRef ShiftPolicy As Integer, ByRef EmployeeCode As String, ByRef ShiftName As String, ByRef EmployeeOptionsId As Integer)
+            Try
+                Dim rows As DataTable = DatabaseConnection.GetTable("SELECT EmployeeId, EmployeeCode, Privilege FROM Employees WHERE EmployeeCodeInDevice=@Code", "@Code", DeviceCode)
+                If rows.Rows.Count = 0 Then Return
+                EmployeeId = CInt(rows.Rows(0)("EmployeeId"))
+                EmployeeCode = CStr(rows.Rows(0)("EmployeeCode"))
+                EmployeeOptionsId = CInt(Val(rows.Rows(0)("Privilege")))
+            Catch ex As Exception
+                objError.Message = ex.Message
+            End Try
+        End Sub
+
         ''' <summary>Signs an employee in by login name and password; EmployeeId stays 0 when they don't match.</summary>
         Public Shared Sub GetEmployeeLoginDetails(ByRef objEmployee As Employee, ByRef objError As ErrorObj)
             Try

@@ -16,6 +16,9 @@ Namespace Manage
                 objMasterSettings.LicenseStatus = CStr(row("LicenseStatus"))
                 objMasterSettings.LEmployees = CInt(row("LEmployees"))
                 objMasterSettings.LDevices = CInt(row("LDevices"))
+                objMasterSettings.IsServiceOrWebApplication = CStr(row("IsServiceOrWebApplication"))
+                objMasterSettings.IsAlphaNumericEmployeeCode = CInt(row("IsAlphaNumericEmployeeCode")) <> 0
+                objMasterSettings.IsEmpCodeAndEmpCodeInDeviceIsSame = CInt(row("IsEmpCodeAndEmpCodeInDeviceIsSame")) <> 0
             Catch ex As Exception
                 objError.Message = ex.Message
             End Try

@@ -12,5 +12,9 @@ Namespace Data.Admin
         Public Property LicenseStatus As String = ""
         Public Property LEmployees As Integer
         Public Property LDevices As Integer
+        ''' <summary>"Web Application": devices' pushes are stored at once; otherwise kept as dumps for Global's loop.</summary>
+        Public Property IsServiceOrWebApplication As String = ""
+        Public Property IsAlphaNumericEmployeeCode As Boolean
+        Public Property IsEmpCodeAndEmpCodeInDeviceIsSame As Boolean
     End Class
 End Namespace

@@ -1,0 +1,10 @@
+Namespace Data.Master
+    ''' <summary>The absentee SMS alert: when it runs and the gateway it sends through.</summary>
+    <Serializable()>
+    Public Class SMSDetails
+        Public Property SMSForAbsentees As Boolean
+        Public Property LastRunDate As String = ""
+        Public Property AbsentBeginTime As String = ""
+        Public Property AbsentEndTime As String = ""
+    End Class
+End Namespace
