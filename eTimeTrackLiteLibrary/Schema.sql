@@ -202,3 +202,49 @@ CREATE TABLE IF NOT EXISTS VerificationModes (
 );
 INSERT IGNORE INTO VerificationModes VALUES (0, 'Password'), (1, 'Finger'), (2, 'Card'), (3, 'Password'),
   (4, 'Card'), (9, 'Finger'), (15, 'Face'), (18, 'Face'), (25, 'Palm');
+
+-- The parallel database that punches are copied to (one row): its connection, and for each value
+-- the column of its table that takes it ('' when not mapped) and the format.
+CREATE TABLE IF NOT EXISTS ParallelDatabaseDetails (
+  ParallelDatabaseDetailsId INT PRIMARY KEY,
+  IsParallelDatabaseDowload INT NOT NULL DEFAULT 0,
+  DatabaseType VARCHAR(200) NOT NULL DEFAULT '',
+  ServerName VARCHAR(200) NOT NULL DEFAULT '',
+  Port VARCHAR(200) NOT NULL DEFAULT '',
+  Service VARCHAR(200) NOT NULL DEFAULT '',
+  DatabaseName VARCHAR(200) NOT NULL DEFAULT '',
+  DatabaseUserName VARCHAR(200) NOT NULL DEFAULT '',
+  DatabasePassword VARCHAR(200) NOT NULL DEFAULT '',
+  TableName VARCHAR(200) NOT NULL DEFAULT '',
+  EmployeeCode VARCHAR(200) NOT NULL DEFAULT '',
+  EmployeeCodeInDevice VARCHAR(200) NOT NULL DEFAULT '',
+  LogDateTime VARCHAR(200) NOT NULL DEFAULT '',
+  LogDateTimeFormat VARCHAR(200) NOT NULL DEFAULT '',
+  LogDate VARCHAR(200) NOT NULL DEFAULT '',
+  LogDateFormat VARCHAR(200) NOT NULL DEFAULT '',
+  LogTime VARCHAR(200) NOT NULL DEFAULT '',
+  LogTimeFormat VARCHAR(200) NOT NULL DEFAULT '',
+  LogDateTime2 VARCHAR(200) NOT NULL DEFAULT '',
+  LogDateTime2Format VARCHAR(200) NOT NULL DEFAULT '',
+  LogDate2 VARCHAR(200) NOT NULL DEFAULT '',
+  LogDate2Format VARCHAR(200) NOT NULL DEFAULT '',
+  LogTime2 VARCHAR(200) NOT NULL DEFAULT '',
+  LogTime2Format VARCHAR(200) NOT NULL DEFAULT '',
+  DownloadDate VARCHAR(200) NOT NULL DEFAULT '',
+  DownloadDateFormat VARCHAR(200) NOT NULL DEFAULT '',
+  Direction VARCHAR(200) NOT NULL DEFAULT '',
+  InValue VARCHAR(200) NOT NULL DEFAULT '',
+  OutValue VARCHAR(200) NOT NULL DEFAULT '',
+  WorkCode VARCHAR(200) NOT NULL DEFAULT '',
+  SerialNumb VARCHAR(200) NOT NULL DEFAULT '',
+  DeviceShortName VARCHAR(200) NOT NULL DEFAULT '',
+  DeviceId VARCHAR(200) NOT NULL DEFAULT '',
+  VerifyMode VARCHAR(200) NOT NULL DEFAULT '',
+  IsReservedField1 INT NOT NULL DEFAULT 0,
+  ReservedField1 VARCHAR(200) NOT NULL DEFAULT '',
+  ReservedField1Value VARCHAR(200) NOT NULL DEFAULT '',
+  IsReservedField2 INT NOT NULL DEFAULT 0,
+  ReservedField2 VARCHAR(200) NOT NULL DEFAULT '',
+  ReservedField2Value VARCHAR(200) NOT NULL DEFAULT ''
+);
+INSERT IGNORE INTO ParallelDatabaseDetails (ParallelDatabaseDetailsId) VALUES (1);

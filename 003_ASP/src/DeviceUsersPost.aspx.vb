@@ -18,7 +18,7 @@ Partial Public Class DeviceUsersPost
             Dim SettingsFile As String = ""
             Dim ErrorXmlFilePath As String = ""
             Dim ServicePath As String = System.AppDomain.CurrentDomain.BaseDirectory
-            ServicePath = ServicePath.Substring(1, ServicePath.LastIndexOf("\"))
+            ServicePath = ServicePath.Substring(1, ServicePath.LastIndexOf(IO.Path.DirectorySeparatorChar))
             ErrorXmlFilePath = System.AppDomain.CurrentDomain.BaseDirectory & ""
             Dim ObjDirectoryInfo As DirectoryInfo = New DirectoryInfo(ErrorXmlFilePath)
             Dim Files() As System.IO.FileInfo = ObjDirectoryInfo.GetFiles("*Settings.txt")

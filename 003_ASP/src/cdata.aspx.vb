@@ -116,7 +116,7 @@ Partial Public Class cdata
                         Dim StrSettingsFile As String = ""
                         Dim StrSettingsFolder As String = ""
                         Dim strUrl As String = AppDomain.CurrentDomain.BaseDirectory
-                        strUrl = strUrl.Substring(1, strUrl.LastIndexOf("\"))
+                        strUrl = strUrl.Substring(1, strUrl.LastIndexOf(IO.Path.DirectorySeparatorChar))
                         StrSettingsFolder = AppDomain.CurrentDomain.BaseDirectory & ""
 
 

@@ -34,7 +34,7 @@ Public Class fdata
                 Dim buffer As Byte() = New Byte(nLen - 1) {}
                 Dim rd As Integer = 0
                 Do While rd < nLen
-                    rd += Request.InputStream.Read(buffer, rd, nLen)
+                    rd += Request.InputStream.Read(buffer, rd, nLen - rd)
                 Loop
 
                 Try
@@ -42,7 +42,7 @@ Public Class fdata
                     Dim SettingsFileFullPath As String = ""
                     Dim SettingsFileName As String = ""
                     Dim Rootpath As String = AppDomain.CurrentDomain.BaseDirectory
-                    Rootpath = Rootpath.Substring(1, Rootpath.LastIndexOf("\"))
+                    Rootpath = Rootpath.Substring(1, Rootpath.LastIndexOf(IO.Path.DirectorySeparatorChar))
                     SettingsFileName = AppDomain.CurrentDomain.BaseDirectory + ""
                     Dim di As New System.IO.DirectoryInfo(SettingsFileName)
                     Dim files As System.IO.FileInfo() = di.GetFiles("*Settings.txt")
