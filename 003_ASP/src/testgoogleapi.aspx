@@ -1,0 +1,6 @@
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="testgoogleapi" %>
+<!DOCTYPE html>
+<html>
+<head><title>eTimeTrackLite - Google API test</title></head>
+<body></body>
+</html>
