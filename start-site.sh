@@ -25,7 +25,7 @@ MONO_IOMAP=all nohup fastcgi-mono-server4 /applications=/:"$here/003_ASP/src" \
 echo $! > "$run/fastcgi.pid"
 nginx -c "$run/nginx.conf"
 for i in $(seq 120); do
-  curl -s -o /dev/null "http://127.0.0.1:$SITE_PORT/LogOut.aspx" && { echo "http://127.0.0.1:$SITE_PORT/"; exit 0; }
+  curl -sf -o /dev/null "http://127.0.0.1:$SITE_PORT/LogOut.aspx" && { echo "http://127.0.0.1:$SITE_PORT/"; exit 0; }
   sleep 1
 done
 echo "The site did not answer; see $run/fastcgi.log" >&2; exit 1

@@ -106,7 +106,7 @@ Partial Public Class cdata
 
                     ' reading the received BYTE from stream
                     While ba_index < length
-                        ba_index += Request.InputStream.Read(receivedBuffer, ba_index, 2048)
+                        ba_index += Request.InputStream.Read(receivedBuffer, ba_index, Math.Min(2048, length - ba_index))
                     End While
                     Dim totalBytes As Integer = Request.ContentLength '
                     Dim receivedString As String = Encoding.ASCII.GetString(receivedBuffer)
@@ -164,7 +164,7 @@ Partial Public Class cdata
         Dim ba_index As Integer = 0
         Dim red_byte As Integer = 1
         While ba_index < length And red_byte <> 0
-            red_byte = Request.InputStream.Read(receivedBuffer, ba_index, 2048)
+            red_byte = Request.InputStream.Read(receivedBuffer, ba_index, Math.Min(2048, length - ba_index))
             ba_index = ba_index + red_byte
         End While
 
@@ -235,7 +235,7 @@ Partial Public Class cdata
         Dim ba_index As Integer = 0
         Dim red_byte As Integer = 1
         While ba_index < length And red_byte <> 0
-            red_byte = Request.InputStream.Read(receivedBuffer, ba_index, 2048)
+            red_byte = Request.InputStream.Read(receivedBuffer, ba_index, Math.Min(2048, length - ba_index))
             ba_index = ba_index + red_byte
         End While
 

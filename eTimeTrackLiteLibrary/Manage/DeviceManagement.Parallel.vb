@@ -7,12 +7,7 @@ Namespace Manage
     Partial Public Class DeviceManagement
         Public Shared Sub GetParallelDatabaseDetails(ByRef objDetails As ParallelDatabaseDetails, ByRef objError As ErrorObj)
             Try
-                Dim rows As DataTable = DatabaseConnection.GetTable("SELECT * FROM ParallelDatabaseDetails")
-                If rows.Rows.Count = 0 Then Return
-                For Each column As DataColumn In rows.Columns
-                    Dim field = GetType(ParallelDatabaseDetails).GetProperty(column.ColumnName)
-                    If field IsNot Nothing AndAlso Not IsDBNull(rows.Rows(0)(column)) Then field.SetValue(objDetails, Convert.ChangeType(rows.Rows(0)(column), field.PropertyType))
-                Next
+                DatabaseConnection.ReadSettingsRow("ParallelDatabaseDetails", objDetails)
             Catch ex As Exception
                 objError.Message = ex.Message
             End Try

@@ -6,13 +6,10 @@ using System.Web.Security;
 using System.IO;
 using System.Data;
 using WinSCP;
-using eTimeTrackLiteLibrary.ASCIIFiletoDB;
 using eTimeTrackLiteLibrary.Manage;
 using eTimeTrackLiteLibrary.Data;
-using eTimeTrackLiteLibrary.Surprise;
 using System.Web.Configuration;
 using System.Diagnostics;
-using System.Device.Location;
 using System.Threading;
 using System.Web.Caching;
 using System.Web.SessionState;
@@ -20,8 +17,6 @@ using eTimeTrackLiteLibrary.Data.Master;
 using eTimeTrackLiteLibrary.Data.Common;
 using eTimeTrackLiteLibrary.Data.Admin;
 using eTimeTrackLiteLibrary.Utilities;
-using eTimeTrackLiteLibrary.Data.Payroll;
-using eTimeTrackLiteLibrary.Data.Report;
 using System.Timers;
 using System.Collections;
 using System.Collections.Generic;
@@ -36,7 +31,7 @@ using System.Text.RegularExpressions;
 namespace ASP
 {
     [System.Runtime.CompilerServices.CompilerGlobalScope()]
-    public class global_asax : System.Web.HttpApplication
+    public class Global_asax : System.Web.HttpApplication
     {
 
         #region "Section for defining"
@@ -2198,7 +2193,7 @@ namespace ASP
             string ErrorDirPath = AppDomain.CurrentDomain.BaseDirectory + @"\ErrorFiles\TestUserData.txt";
             try
             {
-                System.IO.StreamWriter test = My.MyProject.Computer.FileSystem.OpenTextFileWriter(ErrorDirPath, true);
+                System.IO.StreamWriter test = Microsoft.VisualBasic.FileIO.FileSystem.OpenTextFileWriter(ErrorDirPath, true);
                 test.WriteLine(str);
                 test.Close();
             }
@@ -2213,7 +2208,7 @@ namespace ASP
             string ErrorDirPath = AppDomain.CurrentDomain.BaseDirectory + @"\ErrorFiles\UserDump.txt";
             try
             {
-                System.IO.StreamWriter test = My.MyProject.Computer.FileSystem.OpenTextFileWriter(ErrorDirPath, true);
+                System.IO.StreamWriter test = Microsoft.VisualBasic.FileIO.FileSystem.OpenTextFileWriter(ErrorDirPath, true);
                 test.WriteLine(str);
                 test.Close();
             }
