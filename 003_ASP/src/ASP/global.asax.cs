@@ -86,6 +86,8 @@ namespace ASP
 
         public void CacheItemRemovedCallback(string key, object value, CacheItemRemovedReason reason)
         {
+            // Mono calls this inside the cache's lock: the loop runs on a thread of its own.
+            new Thread(() => {
             while (HttpRuntime.Cache["eTimeWebService1"] != null)
             {
                 try
@@ -98,10 +100,12 @@ namespace ASP
                 }
                 Thread.Sleep(100);
             }
+            }) { IsBackground = true }.Start();
         }
 
         public void CacheItemRemovedCallbackSFTP(string key, object value, CacheItemRemovedReason reason)
         {
+            new Thread(() => {
             try
             {
                 string strWebFolderPath = AppDomain.CurrentDomain.BaseDirectory + "";
@@ -112,6 +116,7 @@ namespace ASP
             }
             Thread.Sleep(100);
             HttpRuntime.Cache.Insert("eTimeWebServiceSFTP", 30, null, DateTime.Now.AddHours(6), System.Web.Caching.Cache.NoSlidingExpiration, CacheItemPriority.NotRemovable, OnCacheRemoveSFTP);
+            }) { IsBackground = true }.Start();
         }
 
         // Handle an application error.

@@ -1,0 +1,49 @@
+using System;
+using System.Net.Http;
+using System.Threading;
+using MySqlConnector;
+
+namespace Global.Tests
+{
+    /// <summary>The running site (SITE_URL) and its database (DB_NAME, DB_USER, DB_PASSWORD).</summary>
+    static class Site
+    {
+        public static readonly HttpClient Client = new HttpClient { BaseAddress = new Uri(Environment.GetEnvironmentVariable("SITE_URL") ?? "http://127.0.0.1:8080/") };
+
+        public static string Post(string path, HttpContent body) => Client.PostAsync(path, body).Result.Content.ReadAsStringAsync().Result;
+
+        public static object Sql(string statement, params object[] parameters)
+        {
+            string Env(string name, string fallback) => Environment.GetEnvironmentVariable(name) ?? fallback;
+            using (var connection = new MySqlConnection($"Server=127.0.0.1;Database={Env("DB_NAME", "etimetracklite")};User ID={Env("DB_USER", "etimetrack")};Password={Env("DB_PASSWORD", "etimetrack")}"))
+            {
+                connection.Open();
+                using (var command = new MySqlCommand(statement, connection))
+                {
+                    for (int i = 0; i < parameters.Length; i += 2) command.Parameters.AddWithValue((string)parameters[i], parameters[i + 1]);
+                    return command.ExecuteScalar();
+                }
+            }
+        }
+
+        /// <summary>Registers a device with a new serial number; an activated one carries its code.</summary>
+        public static string NewDevice(bool activated)
+        {
+            string serial = "G" + Guid.NewGuid().ToString("N").Substring(0, 10), code = "";
+            if (activated) eTimeTrackLiteLibrary.Manage.ServiceManagement.GetActualDeviceActivationCode(serial, ref code);
+            Sql("INSERT INTO Devices (SerialNumber, ActivationCode) VALUES (@SN, @Code)", "@SN", serial, "@Code", code);
+            return serial;
+        }
+
+        /// <summary>Waits up to 60 s for Global's background loop to make the query answer non-null.</summary>
+        public static object Eventually(string statement, params object[] parameters)
+        {
+            for (var until = DateTime.Now.AddSeconds(60); DateTime.Now < until; Thread.Sleep(500))
+            {
+                object value = Sql(statement, parameters);
+                if (value != null && value != DBNull.Value) return value;
+            }
+            return null;
+        }
+    }
+}
