@@ -202,3 +202,132 @@ CREATE TABLE IF NOT EXISTS VerificationModes (
 );
 INSERT IGNORE INTO VerificationModes VALUES (0, 'Password'), (1, 'Finger'), (2, 'Card'), (3, 'Password'),
   (4, 'Card'), (9, 'Finger'), (15, 'Face'), (18, 'Face'), (25, 'Palm');
+
+-- Attendance (issue F1). Flags that the pages test as "=-1" hold -1 for true.
+CREATE TABLE IF NOT EXISTS Companies (
+  CompanyId INT AUTO_INCREMENT PRIMARY KEY,
+  CompanyFName VARCHAR(200) NOT NULL DEFAULT '',
+  CompanySName VARCHAR(100) NOT NULL DEFAULT '',
+  CompanyAddress VARCHAR(500) NOT NULL DEFAULT '',
+  Logo LONGBLOB NULL,
+  IsInvisible INT NOT NULL DEFAULT 0
+);
+INSERT IGNORE INTO Companies (CompanyId, CompanyFName, CompanySName) VALUES (1, 'Default Company', 'Default');
+CREATE TABLE IF NOT EXISTS Departments (
+  DepartmentId INT AUTO_INCREMENT PRIMARY KEY,
+  DepartmentFName VARCHAR(200) NOT NULL DEFAULT '',
+  DepartmentSName VARCHAR(100) NOT NULL DEFAULT ''
+);
+CREATE TABLE IF NOT EXISTS Categories (
+  CategoryId INT AUTO_INCREMENT PRIMARY KEY,
+  CategoryFName VARCHAR(200) NOT NULL DEFAULT '',
+  CategorySName VARCHAR(100) NOT NULL DEFAULT ''
+);
+-- Times are 'HH:mm'; durations and graces are minutes; PartialDay is a day of the week (Sunday 0)
+-- on which PartialDayBeginTime..PartialDayEndTime replace the shift's times.
+CREATE TABLE IF NOT EXISTS Shifts (
+  ShiftId INT AUTO_INCREMENT PRIMARY KEY,
+  ShiftFName VARCHAR(200) NOT NULL DEFAULT '',
+  ShiftSName VARCHAR(50) NOT NULL DEFAULT '',
+  ShiftType VARCHAR(20) NOT NULL DEFAULT 'Shift',
+  BeginTime VARCHAR(5) NOT NULL DEFAULT '09:00',
+  EndTime VARCHAR(5) NOT NULL DEFAULT '18:00',
+  Break1BeginTime VARCHAR(5) NOT NULL DEFAULT '',
+  Break1EndTime VARCHAR(5) NOT NULL DEFAULT '',
+  Break1Duration INT NOT NULL DEFAULT 0,
+  Break2Duration INT NOT NULL DEFAULT 0,
+  LateGrace INT NOT NULL DEFAULT 0,
+  EarlyGrace INT NOT NULL DEFAULT 0,
+  IsPartialDayApplicable INT NOT NULL DEFAULT 0,
+  PartialDay INT NOT NULL DEFAULT 0,
+  PartialDayBeginTime VARCHAR(5) NOT NULL DEFAULT '',
+  PartialDayEndTime VARCHAR(5) NOT NULL DEFAULT ''
+);
+INSERT IGNORE INTO Shifts (ShiftId, ShiftFName, ShiftSName) VALUES (1, 'General Shift', 'GS');
+-- CompanyId 0: a holiday of every company.
+CREATE TABLE IF NOT EXISTS Holidays (
+  HolidayId INT AUTO_INCREMENT PRIMARY KEY,
+  HolidayDate DATE NOT NULL,
+  HolidayName VARCHAR(200) NOT NULL DEFAULT '',
+  CompanyId INT NOT NULL DEFAULT 0
+);
+-- MarkedAs 'Absent': a leave that counts against pay days.
+CREATE TABLE IF NOT EXISTS LeaveTypes (
+  LeaveTypeId INT AUTO_INCREMENT PRIMARY KEY,
+  LeaveTypeFName VARCHAR(200) NOT NULL DEFAULT '',
+  LeaveTypeSName VARCHAR(20) NOT NULL DEFAULT '',
+  MarkedAs VARCHAR(20) NOT NULL DEFAULT 'Present',
+  Gender VARCHAR(20) NOT NULL DEFAULT 'All',
+  YearlyLimit DOUBLE NOT NULL DEFAULT 0
+);
+-- LeaveStatus: 'FullDay', 'HalfDay', 'QuarterDay' or '3/4Day'.
+CREATE TABLE IF NOT EXISTS LeaveEntries (
+  LeaveEntryId INT AUTO_INCREMENT PRIMARY KEY,
+  EmployeeId INT NOT NULL,
+  LeaveTypeId INT NOT NULL,
+  FromDate DATE NOT NULL,
+  ToDate DATE NOT NULL,
+  LeaveStatus VARCHAR(20) NOT NULL DEFAULT 'FullDay',
+  IsApproved INT NOT NULL DEFAULT -1,
+  Remarks VARCHAR(500) NOT NULL DEFAULT '',
+  KEY (EmployeeId, FromDate)
+);
+-- Outdoor duty and other days off the premises that count as present.
+CREATE TABLE IF NOT EXISTS SpecialOffEntries (
+  SpecialOffEntryId INT AUTO_INCREMENT PRIMARY KEY,
+  EmployeeId INT NOT NULL,
+  SpecialOffType VARCHAR(20) NOT NULL DEFAULT 'OD',
+  FromDate DATE NOT NULL,
+  ToDate DATE NOT NULL,
+  IsApproved INT NOT NULL DEFAULT -1,
+  Remarks VARCHAR(500) NOT NULL DEFAULT '',
+  KEY (EmployeeId, FromDate)
+);
+-- One row an employee a day, made from the punches by CalculateAttendenceManagement. Times of
+-- 1900-01-01 00:00 mean no punch; minutes for Duration, LateBy, EarlyBy, OverTime, ShiftDuration.
+CREATE TABLE IF NOT EXISTS AttendanceLogs (
+  EmployeeId INT NOT NULL,
+  AttendanceDate DATE NOT NULL,
+  ShiftId INT NOT NULL DEFAULT 0,
+  InTime DATETIME NOT NULL DEFAULT '1900-01-01',
+  InDeviceId VARCHAR(100) NOT NULL DEFAULT '',
+  OutTime DATETIME NOT NULL DEFAULT '1900-01-01',
+  OutDeviceId VARCHAR(100) NOT NULL DEFAULT '',
+  PunchRecords TEXT NOT NULL,
+  Duration INT NOT NULL DEFAULT 0,
+  ShiftDuration INT NOT NULL DEFAULT 0,
+  LateBy INT NOT NULL DEFAULT 0,
+  EarlyBy INT NOT NULL DEFAULT 0,
+  OverTime INT NOT NULL DEFAULT 0,
+  MissedOutPunch INT NOT NULL DEFAULT 0,
+  Present DOUBLE NOT NULL DEFAULT 0,
+  Absent DOUBLE NOT NULL DEFAULT 0,
+  WeeklyOff INT NOT NULL DEFAULT 0,
+  Holiday INT NOT NULL DEFAULT 0,
+  IsOnLeave INT NOT NULL DEFAULT 0,
+  LeaveTypeId INT NOT NULL DEFAULT 0,
+  LeaveType VARCHAR(20) NOT NULL DEFAULT '',
+  LeaveDuration DOUBLE NOT NULL DEFAULT 0,
+  IsonSpecialOff INT NOT NULL DEFAULT 0,
+  SpecialOffType VARCHAR(20) NOT NULL DEFAULT '',
+  Status VARCHAR(100) NOT NULL DEFAULT '',
+  StatusCode VARCHAR(20) NOT NULL DEFAULT '',
+  P1Status VARCHAR(20) NOT NULL DEFAULT '',
+  P2Status VARCHAR(20) NOT NULL DEFAULT '',
+  P3Status VARCHAR(20) NOT NULL DEFAULT '',
+  Remarks VARCHAR(500) NOT NULL DEFAULT '',
+  PRIMARY KEY (EmployeeId, AttendanceDate)
+);
+-- WeeklyOff1/2: the names of the employee's days off ('Sunday', ... or '').
+ALTER TABLE Employees ADD COLUMN IF NOT EXISTS Designation VARCHAR(100) NOT NULL DEFAULT '';
+ALTER TABLE Employees ADD COLUMN IF NOT EXISTS Location VARCHAR(100) NOT NULL DEFAULT '';
+ALTER TABLE Employees ADD COLUMN IF NOT EXISTS Grade VARCHAR(50) NOT NULL DEFAULT '';
+ALTER TABLE Employees ADD COLUMN IF NOT EXISTS Team VARCHAR(50) NOT NULL DEFAULT '';
+ALTER TABLE Employees ADD COLUMN IF NOT EXISTS EmployementType VARCHAR(50) NOT NULL DEFAULT '';
+ALTER TABLE Employees ADD COLUMN IF NOT EXISTS ContactNo VARCHAR(50) NOT NULL DEFAULT '';
+ALTER TABLE Employees ADD COLUMN IF NOT EXISTS ShiftId INT NOT NULL DEFAULT 1;
+ALTER TABLE Employees ADD COLUMN IF NOT EXISTS WeeklyOff1 VARCHAR(10) NOT NULL DEFAULT 'Sunday';
+ALTER TABLE Employees ADD COLUMN IF NOT EXISTS WeeklyOff2 VARCHAR(10) NOT NULL DEFAULT '';
+-- The first day of the attendance month, and punches closer than this many minutes count once.
+ALTER TABLE MasterSettings ADD COLUMN IF NOT EXISTS AttendanceYearStartDate VARCHAR(2) NOT NULL DEFAULT '1';
+ALTER TABLE MasterSettings ADD COLUMN IF NOT EXISTS MinDiffBetweenTwoPunch INT NOT NULL DEFAULT 5;

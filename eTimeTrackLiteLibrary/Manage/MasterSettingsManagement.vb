@@ -19,6 +19,8 @@ Namespace Manage
                 objMasterSettings.IsServiceOrWebApplication = CStr(row("IsServiceOrWebApplication"))
                 objMasterSettings.IsAlphaNumericEmployeeCode = CInt(row("IsAlphaNumericEmployeeCode")) <> 0
                 objMasterSettings.IsEmpCodeAndEmpCodeInDeviceIsSame = CInt(row("IsEmpCodeAndEmpCodeInDeviceIsSame")) <> 0
+                objMasterSettings.AttendanceYearStartDate = CStr(row("AttendanceYearStartDate"))
+                objMasterSettings.MinDiffBetweenTwoPunch = CInt(row("MinDiffBetweenTwoPunch"))
             Catch ex As Exception
                 objError.Message = ex.Message
             End Try
