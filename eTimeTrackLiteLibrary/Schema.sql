@@ -307,7 +307,9 @@ CREATE TABLE IF NOT EXISTS SMSDetails (
   SMSForAbsentees TINYINT NOT NULL DEFAULT 0,
   LastRunDate VARCHAR(30) NOT NULL DEFAULT '1900-01-01',
   AbsentBeginTime VARCHAR(10) NOT NULL DEFAULT '10:00',
-  AbsentEndTime VARCHAR(10) NOT NULL DEFAULT '11:00'
+  AbsentEndTime VARCHAR(10) NOT NULL DEFAULT '11:00',
+  SMSURL VARCHAR(500) NOT NULL DEFAULT '',
+  AbsentMessage VARCHAR(500) NOT NULL DEFAULT '{EmployeeName} is absent on {Date}.'
 );
 INSERT IGNORE INTO SMSDetails (SMSDetailsId) VALUES (1);
 -- Attendance (issue F1). Flags that the pages test as "=-1" hold -1 for true.

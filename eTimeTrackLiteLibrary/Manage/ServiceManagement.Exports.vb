@@ -73,5 +73,53 @@ Namespace Manage
                 Return ""
             End Try
         End Function
+
+        ''' <summary>
+        ''' Sends each employee absent from FromDate to ToDate (yyyy-MM-dd) an SMS through the
+        ''' gateway: an HTTP GET of SMSURL with {MobileNo} and {Message} filled in. The alert then
+        ''' counts as run up to ToDate.
+        ''' </summary>
+        Public Shared Sub SendAbsenteeSMS(ByRef objError As ErrorObj, ByRef objSMSDetails As SMSDetails, sSource As String, URL As String, FromDate As String, ToDate As String)
+            Try
+                Dim absentees As DataTable = DatabaseConnection.GetTable("SELECT e.EmployeeName, e.ContactNo, a.AttendanceDate FROM AttendanceLogs a JOIN Employees e ON e.EmployeeId=a.EmployeeId " &
+                    "WHERE a.Absent>0 AND a.AttendanceDate>=@From AND a.AttendanceDate<=@To AND e.ContactNo<>'' ORDER BY a.AttendanceDate", "@From", CDate(FromDate), "@To", CDate(ToDate))
+                Using web As New Net.WebClient()
+                    For Each row As DataRow In absentees.Rows
+                        Dim message As String = objSMSDetails.AbsentMessage.Replace("{EmployeeName}", CStr(row("EmployeeName"))).Replace("{Date}", CDate(row("AttendanceDate")).ToString("yyyy-MM-dd"))
+                        web.DownloadString(objSMSDetails.SMSURL.Replace("{MobileNo}", Uri.EscapeDataString(CStr(row("ContactNo")))).Replace("{Message}", Uri.EscapeDataString(message)))
+                    Next
+                End Using
+                objSMSDetails.LastRunDate = ToDate
+                DatabaseConnection.Execute("UPDATE SMSDetails SET LastRunDate=@Date", "@Date", ToDate)
+            Catch ex As Exception
+                objError.Message = ex.Message
+            End Try
+        End Sub
+
+        ''' <summary>The id of the named row of a list (Companies, Departments, Categories), made when new; 0 for no name.</summary>
+        Private Shared Function ListId(table As String, prefix As String, name As String) As Integer
+            If name = "" Then Return 0
+            DatabaseConnection.Execute("INSERT INTO " & table & " (" & prefix & "FName, " & prefix & "SName) SELECT @Name, @Name FROM DUAL WHERE NOT EXISTS (SELECT 1 FROM " & table & " WHERE " & prefix & "SName=@Name)", "@Name", name)
+            Return CInt(DatabaseConnection.GetTable("SELECT " & prefix & "Id FROM " & table & " WHERE " & prefix & "SName=@Name", "@Name", name).Rows(0)(0))
+        End Function
+
+        ''' <summary>Adds the employee, or updates the one with the same employee code, with company, department and category by short name.</summary>
+        Public Shared Sub ImportEmployee(ByRef objEmployee As Employee, ByRef objError As ErrorObj, sSource As String, URL As String)
+            Try
+                Dim day = Function(d As Date) If(d.Year > 1900, CType(d, Object), Nothing)
+                Dim companyId As Integer = ListId("Companies", "Company", objEmployee.CompanySName)
+                Dim values As Object() = {"@Code", objEmployee.EmployeeCode, "@Name", objEmployee.EmployeeName, "@DeviceCode", If(objEmployee.DeviceCode = "", objEmployee.EmployeeCode, objEmployee.DeviceCode),
+                    "@Company", If(companyId = 0, 1, companyId), "@Department", ListId("Departments", "Department", objEmployee.DepartmentSName), "@Category", ListId("Categories", "Category", objEmployee.CategorySName),
+                    "@Gender", objEmployee.Gender, "@Status", If(objEmployee.Status = "", "Working", objEmployee.Status), "@Designation", objEmployee.Designation, "@Location", objEmployee.Location,
+                    "@Type", objEmployee.EmployementType, "@DOJ", day(objEmployee.DOJ), "@DOC", day(objEmployee.DOC), "@DOR", day(objEmployee.DOR)}
+                If DatabaseConnection.Execute("UPDATE Employees SET EmployeeName=@Name, CompanyId=@Company, DepartmentId=@Department, CategoryId=@Category, Gender=@Gender, Status=@Status, " &
+                        "Designation=@Designation, Location=@Location, EmployementType=@Type, DOJ=@DOJ, DOC=@DOC, DOR=@DOR WHERE EmployeeCode=@Code", values) = 0 Then
+                    DatabaseConnection.Execute("INSERT INTO Employees (EmployeeCode, EmployeeName, EmployeeCodeInDevice, CompanyId, DepartmentId, CategoryId, Gender, Status, Designation, Location, EmployementType, DOJ, DOC, DOR) " &
+                        "VALUES (@Code, @Name, @DeviceCode, @Company, @Department, @Category, @Gender, @Status, @Designation, @Location, @Type, @DOJ, @DOC, @DOR)", values)
+                End If
+            Catch ex As Exception
+                objError.Message = ex.Message
+            End Try
+        End Sub
     End Class
 End Namespace
