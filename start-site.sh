@@ -15,7 +15,7 @@ stop() {
 stop
 [ "${1:-}" = stop ] && exit 0
 "$here/start-mariadb.sh"
-dotnet build "$here/003_ASP/src/App.vbproj" -v q -nologo >/dev/null
+for project in App.vbproj Web.csproj; do dotnet build "$here/003_ASP/src/$project" -v q -nologo >/dev/null || exit 1; done
 mkdir -p "$run"
 sed -e "s|__RUN__|$run|g" -e "s|__PORT__|$SITE_PORT|g" -e "s|__FCGI_PORT__|$FCGI_PORT|g" \
     -e "s|__ROOT__|$here/003_ASP/src|g" "$here/site/nginx.conf" > "$run/nginx.conf"
