@@ -300,7 +300,7 @@ Partial Class Reports_MonthlyAttendanceReport
 
     Private Sub getAttendanceDates(ByVal fromdate As Date, ByVal Todate As Date, ByRef dsTarget As DataSet)
         Dim dateTable As DataTable
-        dateTable = New Data.DataTable
+        dateTable = New DataTable
         dateTable.TableName = "AttendanceDetails_Dates"
 
         dsTarget.Tables.Add(dateTable)

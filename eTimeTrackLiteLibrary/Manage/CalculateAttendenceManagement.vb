@@ -10,9 +10,10 @@ Namespace Manage
     '''   minutes to the one before counts once. The first is InTime, the last (of two or more)
     '''   OutTime; a single punch is a missed out punch.
     ''' - Worked minutes are OutTime - InTime less the shift's breaks (Break1Duration + Break2Duration)
-    '''   when the stay covers the first break's window or the shift sets none. ShiftDuration is the
-    '''   shift's span less the same breaks; Duration is the worked minutes up to ShiftDuration and
-    '''   OverTime the rest.
+    '''   when the stay covers the first break's window or the shift sets none. Duration is the worked
+    '''   minutes up to the shift's span less the same breaks, OverTime the rest. ShiftDuration is the
+    '''   minutes the day expects: that length on a working day (absent too), the part left by a
+    '''   part-day leave, none on days off, leave and duty.
     ''' - LateBy is the minutes of InTime past the shift's begin less LateGrace, EarlyBy the minutes of
     '''   OutTime before its end less EarlyGrace (a 09:20 arrival on a 09:00 shift with 5 minutes
     '''   grace is 15 minutes late); both only on a working day with neither leave nor duty.
@@ -138,7 +139,6 @@ Namespace Manage
                     If breakEnd < breakStart Then breakEnd = breakEnd.AddDays(1)
                 End If
             End If
-            row("ShiftDuration") = shiftDuration
             Dim windowStart As Date = If(shift Is Nothing, day, shiftStart.AddHours(-4))
             Dim dayPunches As New List(Of Punch)
             For Each p As Punch In punches
@@ -169,7 +169,7 @@ Namespace Manage
             Dim leave As DataRow = FirstRow(leaves, Function(l) CDate(l("FromDate")) <= day AndAlso CDate(l("ToDate")) >= day)
             Dim duty As DataRow = FirstRow(duties, Function(d) CDate(d("FromDate")) <= day AndAlso CDate(d("ToDate")) >= day)
             Dim present As Double = If(punched, 1, 0), absent As Double = 0, code As String, status As String, remarks As String = ""
-            Dim working As Boolean = False
+            Dim working As Boolean = False, expected As Double = 0
             If holiday IsNot Nothing Then
                 row("Holiday") = 1
                 code = If(punched, "HP", "H")
@@ -187,6 +187,7 @@ Namespace Manage
                 row("LeaveDuration") = part
                 present = If(punched, 1 - part, 0)
                 absent = If(punched, 0, 1 - part)
+                expected = 1 - part
                 code = CStr(leave("LeaveTypeSName")) & If(part < 1, If(punched, "/P", "/A"), "")
                 status = CStr(leave("LeaveTypeFName"))
                 remarks = CStr(leave("Remarks"))
@@ -199,13 +200,16 @@ Namespace Manage
                 remarks = CStr(duty("Remarks"))
             ElseIf punched Then
                 working = True
+                expected = 1
                 code = "P"
                 status = "Present"
             Else
                 absent = 1
+                expected = 1
                 code = "A"
                 status = "Absent"
             End If
+            row("ShiftDuration") = CInt(shiftDuration * expected)
             row("Present") = present
             row("Absent") = absent
             row("StatusCode") = code

@@ -15,6 +15,9 @@ Public Class AttendanceMonth
 
     Public Sub New()
         DatabaseConnection.SaveSqlDBSettings("MS SQL Server", "127.0.0.1", If(Environment.GetEnvironmentVariable("DB_NAME"), "etimetracklite"), "", If(Environment.GetEnvironmentVariable("DB_USER"), "etimetrack"), If(Environment.GetEnvironmentVariable("DB_PASSWORD"), "etimetrack"))
+        For Each table In {"AttendanceLogs", "LeaveEntries"}
+            WebSession.Sql("DELETE t FROM " & table & " t JOIN Employees e ON e.EmployeeId=t.EmployeeId WHERE e.EmployeeCode='RULES1'")
+        Next
         WebSession.Sql("DELETE FROM Employees WHERE EmployeeCode='RULES1'")
         WebSession.Sql("DELETE FROM Shifts WHERE ShiftSName='RT'")
         WebSession.Sql("DELETE FROM Holidays WHERE HolidayName='Rules Day'")

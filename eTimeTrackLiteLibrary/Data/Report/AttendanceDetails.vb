@@ -1,15 +1,18 @@
 Namespace Global
     ''' <summary>
     ''' The dataset the report pages fill and bind to the report viewer (as
-    ''' "AttendanceDetails_&lt;Table&gt;"). Its tables come with their columns, text throughout;
-    ''' EmployeeAttendance also holds the day columns "1".."31" and "1d1".."31d9", and Dates
-    ''' starts empty for the pages to add the days of their range.
+    ''' "AttendanceDetails_&lt;Table&gt;"). Its tables come with their columns, text throughout:
+    ''' AttendanceLog first (the daily CSV export reads Tables(0)); EmployeeAttendance also holds
+    ''' the day columns "1".."31" and "1d1".."31d9"; Dates starts empty for the days of the range.
     ''' </summary>
     Public Class AttendanceDetails
         Inherits DataSet
 
         Public Sub New()
             DataSetName = "AttendanceDetails"
+            AddTable(Me, "AttendanceLog", "EmployeeCode,EmployeeName,Grade,Team,Location,Department,Designation,Category,EmployementType,Company,CompanyLogo," &
+                "AttendanceDate,ShiftName,ShiftBeginTime,ShiftEndTime,InTime,InDevice,OutTime,OutDevice,IsMissedOutPunch,Duration,Duration1,LateBy,EarlyBy,Status,StatusCode," &
+                "PunchRecords,Overtime,Total,InDuration,OutDuration,Present,Absent,Holiday,WeeklyOff,LeaveDuration,IsonOD,Remarks")
             AddTable(Me, "ReportDetails", "ReportName,FromDate,ToDate,PrintDate,UserName,UserRole,Month")
             Dim days As New List(Of String)
             For day As Integer = 1 To 31
@@ -21,9 +24,6 @@ Namespace Global
             AddTable(Me, "EmployeeAttendance", "EmployeeId,EmployeeCode,EmployeeName,Department,Company,CompanyLogo,Grade,Team,Category,Location,EmployementType,Designation," &
                 "PresentDays,AbsentDays,WeeklyOff,Holidays,LeaveDays,PayDays,LateBy,EarlyBy,TotalDays,WeeklyOffPresent,HolidayPresent,CL,PL,SL,OtherLeave,TotalWeekendHours,LeaveTaken," &
                 "LogRecords,ShiftCountSummary,DaysOnWhichWeekEndWorked,Sex,Age,ShiftBeginTime,ShiftEndTime,BreakBeginTime,BreakEndTime,BreakDuration," & String.Join(",", days))
-            AddTable(Me, "AttendanceLog", "EmployeeCode,EmployeeName,Grade,Team,Location,Department,Designation,Category,EmployementType,Company,CompanyLogo," &
-                "AttendanceDate,ShiftName,ShiftBeginTime,ShiftEndTime,InTime,InDevice,OutTime,OutDevice,IsMissedOutPunch,Duration,Duration1,LateBy,EarlyBy,Status,StatusCode," &
-                "PunchRecords,Overtime,Total,InDuration,OutDuration,Present,Absent,Holiday,WeeklyOff,LeaveDuration,IsonOD,Remarks")
             Dim logs As New List(Of String)
             For slot As Integer = 1 To 16
                 logs.Add("Log" & slot)

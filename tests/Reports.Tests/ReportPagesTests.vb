@@ -1,0 +1,181 @@
+Imports System.Xml.Linq
+Imports eTimeTrackLiteLibrary
+Imports eTimeTrackLiteLibrary.Data.Common
+Imports eTimeTrackLiteLibrary.Manage
+Imports Xunit
+
+''' <summary>
+''' Eight employees on a 09:00-18:00 shift (5 minutes grace) with Monday 1 April 2024's punches
+''' posted as a device posts them: on time, none, 09:20, leaving at 16:00, casual leave, one punch,
+''' outdoor duty, staying to 20:00; RPR1 on time, for recalculation. The installation is inside its evaluation period.
+''' </summary>
+Public Class ReportData
+    Implements IDisposable
+    Private ReadOnly expiry As Object
+
+    Public Sub New()
+        DatabaseConnection.SaveSqlDBSettings("MS SQL Server", "127.0.0.1", If(Environment.GetEnvironmentVariable("DB_NAME"), "etimetracklite"), "", If(Environment.GetEnvironmentVariable("DB_USER"), "etimetrack"), If(Environment.GetEnvironmentVariable("DB_PASSWORD"), "etimetrack"))
+        expiry = WebSession.Sql("SELECT ExpiryDate FROM MasterSettings")
+        WebSession.Sql("UPDATE MasterSettings SET ExpiryDate=CURDATE() + INTERVAL 10 DAY")
+        For Each table In {"AttendanceLogs", "LeaveEntries", "SpecialOffEntries"}
+            WebSession.Sql("DELETE t FROM " & table & " t JOIN Employees e ON e.EmployeeId=t.EmployeeId WHERE e.EmployeeCode LIKE 'RP%'")
+        Next
+        WebSession.Sql("DELETE FROM Employees WHERE EmployeeCode LIKE 'RP%'")
+        WebSession.Sql("DELETE FROM Shifts WHERE ShiftSName='RP'")
+        WebSession.Sql("INSERT INTO Shifts (ShiftFName, ShiftSName, BeginTime, EndTime, LateGrace, EarlyGrace) VALUES ('Report Shift', 'RP', '09:00', '18:00', 5, 5)")
+        WebSession.Sql("INSERT INTO Employees (EmployeeCode, EmployeeName, EmployeeCodeInDevice, Designation, ShiftId) SELECT CONCAT('RP0', seq), CONCAT('Report ', seq), 9200 + seq, 'Tester', ShiftId FROM seq_1_to_9, Shifts WHERE ShiftSName='RP'")
+        WebSession.Sql("UPDATE Employees SET EmployeeCode='RPR1' WHERE EmployeeCode='RP09'")
+        WebSession.Sql("INSERT INTO LeaveTypes (LeaveTypeFName, LeaveTypeSName) SELECT 'Casual Leave', 'CL' FROM DUAL WHERE NOT EXISTS (SELECT 1 FROM LeaveTypes WHERE LeaveTypeSName='CL')")
+        WebSession.Sql("INSERT INTO LeaveEntries (EmployeeId, LeaveTypeId, FromDate, ToDate) SELECT EmployeeId, LeaveTypeId, '2024-04-01', '2024-04-01' FROM Employees, LeaveTypes WHERE EmployeeCode='RP05' AND LeaveTypeSName='CL'")
+        WebSession.Sql("INSERT INTO SpecialOffEntries (EmployeeId, FromDate, ToDate, Remarks) SELECT EmployeeId, '2024-04-01', '2024-04-01', 'Site visit' FROM Employees WHERE EmployeeCode='RP07'")
+        WebSession.Sql("INSERT INTO Devices (SerialNumber, DeviceSName) SELECT 'RPGATE', 'Gate' FROM DUAL WHERE NOT EXISTS (SELECT 1 FROM Devices WHERE SerialNumber='RPGATE')")
+        If CLng(WebSession.Sql("SELECT COUNT(*) FROM information_schema.tables WHERE table_schema=DATABASE() AND table_name='DeviceLogs_4_2024'")) > 0 Then
+            WebSession.Sql("DELETE FROM DeviceLogs_4_2024 WHERE UserId BETWEEN '9201' AND '9209'")
+        End If
+        Punch("9201 09:00", "9201 18:00", "9203 09:20", "9203 18:00", "9204 09:00", "9204 16:00", "9206 09:00", "9208 09:00", "9208 20:00", "9209 09:00", "9209 18:00")
+    End Sub
+
+    ''' <summary>Posts "code hh:mm" punches of 1 April 2024 from the Gate device, as its ATTLOG push.</summary>
+    Public Shared Sub Punch(ParamArray punches As String())
+        Dim deviceId = CInt(WebSession.Sql("SELECT DeviceId FROM Devices WHERE SerialNumber='RPGATE'"))
+        Dim objError As New ErrorObj
+        DeviceManagement.AddDeviceLogsForWebMonthwise(deviceId, String.Join(vbLf, punches.Select(Function(p) p.Split(" "c)(0) & vbTab & "2024-04-01 " & p.Split(" "c)(1) & ":00" & vbTab & "0" & vbTab & "1" & vbTab & "0")), False, objError, Nothing, "RPGATE")
+        Assert.Equal("", objError.Message)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        WebSession.Sql("UPDATE MasterSettings SET ExpiryDate=@Expiry", "@Expiry", expiry)
+    End Sub
+End Class
+
+Public Class ReportPagesTests
+    Implements IClassFixture(Of ReportData)
+    Private Const Monthly As String = "Reports/MonthlyAttendanceReport.aspx", Daily As String = "Reports/DailyAttendanceReport.aspx"
+
+    Public Sub New(data As ReportData)
+    End Sub
+
+    Private Shared Function Fields(ParamArray pairs As String()) As Dictionary(Of String, String)
+        Dim result As New Dictionary(Of String, String)
+        For i As Integer = 0 To pairs.Length - 2 Step 2
+            result(pairs(i)) = pairs(i + 1)
+        Next
+        Return result
+    End Function
+
+    Private Shared Function SignIn(login As String, password As String) As WebSession
+        Dim browser As New WebSession()
+        browser.Get("Default.aspx")
+        browser.Post(Fields("txt_LoginName", login, "Txt_Password", password, "Btn_Ok", "Login"))
+        Return browser
+    End Function
+
+    ''' <summary>Opens the page, picks the report type (a postback of its own) and generates the RP0 employees' report from..to (d-M-yyyy).</summary>
+    Private Shared Function Generate(browser As WebSession, page As String, type As String, format As String, fromDate As String, toDate As String, ParamArray more As String()) As String
+        browser.Get(page)
+        browser.Post(Fields("__EVENTTARGET", "drp_ReportType", "drp_ReportType", type))
+        Dim form = Fields("drp_ReportType", type, "rbtn_FileFormat", format, "btn_GenerateReport", "Generate", "chk_FilterEmployee", "on", "txt_EmployeeCode", "RP0",
+            "drp_EmployeeCategory", "0", "drp_EmployeeDesignation", "All", "drp_EmployeeLocation", "All", "drp_EmployeeType", "All", "txt_LateEarlyGraceValue", "10", "drp_NoofDigit", "0")
+        Dim dates = {fromDate.Split("-"c), toDate.Split("-"c)}
+        For Each side In {(0, "Drp_FromDate"), (1, "Drp_ToDate")}
+            form(side.Item2 & "DD") = dates(side.Item1)(0) : form(side.Item2 & "MM") = dates(side.Item1)(1) : form(side.Item2 & "YYYY") = dates(side.Item1)(2)
+        Next
+        For Each pair In Fields(more)
+            form(pair.Key) = pair.Value
+        Next
+        Return browser.Post(form)
+    End Function
+
+    ''' <summary>The rows of a sheet of an Excel report (title, parameters, then the columns' row) by column.</summary>
+    Private Shared Function Sheet(xml As String, name As String) As List(Of Dictionary(Of String, String))
+        Dim ns As XNamespace = "urn:schemas-microsoft-com:office:spreadsheet"
+        Dim rows = XDocument.Parse(xml).Root.Elements(ns + "Worksheet").First(Function(w) w.Attribute(ns + "Name").Value = name).
+            Descendants(ns + "Row").Select(Function(r) r.Elements(ns + "Cell").Select(Function(c) c.Value).ToArray()).ToList()
+        Return rows.Skip(3).Select(Function(r) Enumerable.Range(0, r.Length).ToDictionary(Function(i) rows(2)(i), Function(i) r(i))).ToList()
+    End Function
+
+    <Fact>
+    Public Sub MonthlyReportTypesComeBackInEachFormatFromThePunches()
+        Dim browser = SignIn("admin", "admin")
+        Dim types = {"Basic Report", "Summary Report", "Basic Work Duration", "Detailed Work Duration", "Periodwise Report", "OT Summary", "Custom Monthly Status Report",
+            "Monthly Late Arrival Early Departure Report", "Monthly Hour Wise Summary", "Monthly Sheet Designation", "Monthly First In Report", "Late+Early Muster Detail", "Detailed Work Duration(Four Punch)"}
+        For Each type In types
+            Assert.StartsWith("%PDF-1.4", Generate(browser, Monthly, type, "PDF", "1-4-2024", "30-4-2024"))
+            Assert.Contains(If(type = "Monthly Sheet Designation", "<Data ss:Type=""String"">Tester</Data>", "RP0"), Generate(browser, Monthly, type, "Excel", "1-4-2024", "30-4-2024"))
+        Next
+        Assert.StartsWith("%PDF-1.4", Generate(browser, Monthly & "?ReportName=Form13 Report", "Form13 Report", "PDF", "1-4-2024", "30-4-2024", "drp_SelectMonth", "4", "drp_SelectYrear", "2024"))
+        Dim form13 = Sheet(Generate(browser, Monthly & "?ReportName=Form13 Report", "Form13 Report", "Excel", "1-4-2024", "30-4-2024", "drp_SelectMonth", "4", "drp_SelectYrear", "2024"), "EmployeeAttendance")
+        Assert.Equal(("01", "9:00"), (form13.First(Function(r) r("EmployeeCode") = "RP01")("2"), form13.First(Function(r) r("EmployeeCode") = "RP01")("2d2")))
+
+        Dim detailed = Sheet(Generate(browser, Monthly, "Detailed Work Duration", "Excel", "1-4-2024", "30-4-2024"), "EmployeeAttendance")
+        Dim late = detailed.First(Function(r) r("EmployeeCode") = "RP03")
+        Assert.Equal(("P", "09:20", "18:00", "00:15"), (late("1"), late("1d1"), late("1d2"), late("1d4")))
+        Assert.Equal(("01:55", "02:00"), (detailed.First(Function(r) r("EmployeeCode") = "RP04")("1d5"), detailed.First(Function(r) r("EmployeeCode") = "RP08")("1d6")))
+
+        Assert.Contains(vbCrLf & "RP03,1,", Generate(browser, Monthly, "CSV Export", "Excel", "1-4-2024", "30-4-2024"))
+        Dim lines = Generate(browser, Monthly & "?ReportName=Monthly CSV Export", "Custom CSV Export", "Excel", "1-4-2024", "30-4-2024").Split({vbCrLf}, StringSplitOptions.None)
+        Assert.Equal("1", lines.First(Function(l) l.StartsWith("RP05,0,")).Split(","c)(Array.IndexOf(lines(0).Split(","c), "CL")))
+    End Sub
+
+    <Fact>
+    Public Sub MonthlyReportRefusesBadRangesAndRecalculatesWhenAsked()
+        Dim browser = SignIn("admin", "admin")
+        Generate(browser, Monthly, "Basic Report", "Excel", "1-4-2024", "2-5-2024")
+        Assert.Contains("This Report Can be generated only for a max of 31 days.", browser.Html)
+        Generate(browser, Monthly, "Basic Report", "Excel", "2-4-2024", "1-4-2024")
+        Assert.Contains("To Date  must be Greater than From Date.", browser.Html)
+
+        Dim outPunch = Function(recalculate As String) Sheet(Generate(browser, Monthly, "Detailed Work Duration", "Excel", "1-4-2024", "30-4-2024", "chk_RecalculateAttendance", recalculate, "txt_EmployeeCode", "RPR1"), "EmployeeAttendance").
+            First(Function(r) r("EmployeeCode") = "RPR1")("1d2")
+        Assert.Equal("18:00", outPunch(""))
+        ReportData.Punch("9209 18:30")
+        Assert.Equal("18:00", outPunch(""))
+        Assert.Equal("18:30", outPunch("on"))
+    End Sub
+
+    <Fact>
+    Public Sub DailyReportListsTheEmployeesOfEachStatus()
+        Dim browser = SignIn("admin", "admin")
+        Dim expected As New Dictionary(Of String, String) From {{"Present", "RP01 RP03 RP04 RP06 RP07 RP08"}, {"Absent", "RP02"}, {"Late Coming", "RP03"}, {"Early Going", "RP04"},
+            {"On Leave", "RP05"}, {"On OutDoor Duty", "RP07"}, {"Short Worked", "RP02 RP03 RP04 RP06"}, {"Extra Worked", "RP08"}, {"Missed Out Punch", "RP06"}}
+        For Each status In expected
+            Dim listed = Sheet(Generate(browser, Daily, "Basic Report", "Excel", "1-4-2024", "1-4-2024", "chk_SelectStatus", "on", "Lst_SelectStatus", status.Key), "AttendanceLog")
+            Assert.Equal(status.Value, String.Join(" ", listed.Select(Function(r) r("EmployeeCode")).OrderBy(Function(c) c)))
+        Next
+        For Each type In {"Basic Report", "Detailed Report", "In Out Duration Report", "Detailed Summary Report", "Summary Report", "IN/OUT Punch Report"}
+            Assert.StartsWith("%PDF-1.4", Generate(browser, Daily, type, "PDF", "1-4-2024", "1-4-2024"))
+            Assert.Contains("RP08", Generate(browser, Daily, type, "Excel", "1-4-2024", "1-4-2024"))
+        Next
+        Dim punches = Sheet(Generate(browser, Daily, "IN/OUT Punch Report", "Excel", "1-4-2024", "1-4-2024"), "LogRecords").First(Function(r) r("EmployeeCode") = "RP08")
+        Assert.Equal(("09:00", "20:00"), (punches("Log1"), punches("Log2")))
+        Assert.Contains("2024-04-01,RP03,Report 3,", Generate(browser, Daily, "CSV Export", "Excel", "1-4-2024", "1-4-2024"))
+    End Sub
+
+    <Fact>
+    Public Sub ReportsNeedThePermissionAndTheLicenceLimits()
+        WebSession.Sql("DELETE FROM Users WHERE Login='rpnoreports'")
+        WebSession.Sql("INSERT INTO Users (Login, Password, CompanyIdList) VALUES ('rpnoreports', @Password, '1')", "@Password", Utilities.EncryptPassword.getEncryptedPassword("pw"))
+        Dim browser = SignIn("rpnoreports", "pw")
+        For Each page In {Monthly, Daily}
+            browser.Get(page)
+            Assert.EndsWith("/UserPermissions.aspx", browser.Url)
+        Next
+        browser = SignIn("admin", "admin")
+        Try
+            WebSession.Sql("INSERT INTO Devices (SerialNumber) SELECT CONCAT('RPLIMIT', seq) FROM seq_1_to_6")
+            For Each page In {Monthly, Daily}
+                browser.Get(page)
+                Assert.EndsWith("/LicenseKeyViolation.aspx", browser.Url)
+            Next
+            WebSession.Sql("DELETE FROM Devices WHERE SerialNumber LIKE 'RPLIMIT%'")
+            WebSession.Sql("INSERT INTO Employees (EmployeeCode) SELECT CONCAT('RPLIMIT', seq) FROM seq_1_to_201")
+            browser.Get(Monthly)
+            Assert.EndsWith("/LicenseKeyViolation.aspx", browser.Url)
+        Finally
+            WebSession.Sql("DELETE FROM Devices WHERE SerialNumber LIKE 'RPLIMIT%'")
+            WebSession.Sql("DELETE FROM Employees WHERE EmployeeCode LIKE 'RPLIMIT%'")
+        End Try
+        browser.Get(Monthly)
+        Assert.EndsWith("/Reports/MonthlyAttendanceReport.aspx", browser.Url)
+    End Sub
+End Class
