@@ -35,9 +35,11 @@ Namespace Manage
         ''' <summary>
         ''' (Re)calculates the employee's days from FromDate to ToDate (not past today). Without
         ''' IsRecalculate, days already calculated are kept, but for today. Cache holds the shifts,
-        ''' holidays and settings across calls (Nothing at first). Answers the error's text, or "".
+        ''' holidays and settings across calls (Nothing at first). The employee is chosen by id:
+        ''' FilterExpression (the filter that chose them) and Flag (False from every caller) change
+        ''' nothing. Answers the error's text, or "".
         ''' </summary>
-        Public Shared Function CalculateEmployeeAttendance(EmployeeId As Integer, FromDate As Date, ToDate As Date, ByRef Cache As DataSet, FilterExpression As String, IsRecalculate As Boolean, IsForService As Boolean) As String
+        Public Shared Function CalculateEmployeeAttendance(EmployeeId As Integer, FromDate As Date, ToDate As Date, ByRef Cache As DataSet, FilterExpression As String, IsRecalculate As Boolean, Flag As Boolean) As String
             Try
                 If Cache Is Nothing Then
                     Cache = New DataSet()

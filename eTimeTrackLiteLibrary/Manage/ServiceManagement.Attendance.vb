@@ -4,7 +4,7 @@ Namespace Manage
         Public Shared Sub CalculateAttendanceProcess(FromDate As Date, ToDate As Date, Filter As String, sSource As String, URL As String)
             Dim cache As DataSet = Nothing
             For Each row As DataRow In EmployeeManagement.EmployeeRows("EmployeeId", Nothing, True, Filter).Rows
-                CalculateAttendenceManagement.CalculateEmployeeAttendance(CInt(row(0)), FromDate, ToDate, cache, Filter, True, True)
+                CalculateAttendenceManagement.CalculateEmployeeAttendance(CInt(row(0)), FromDate, ToDate, cache, Filter, True, False)
             Next
         End Sub
     End Class

@@ -19,6 +19,7 @@ namespace Microsoft.Reporting.WebForms
     public class ReportViewer : WebControl
     {
         public LocalReport LocalReport { get; } = new LocalReport();
+        protected override HtmlTextWriterTag TagKey => HtmlTextWriterTag.Div;
 
         protected override void RenderContents(HtmlTextWriter writer)
         {
