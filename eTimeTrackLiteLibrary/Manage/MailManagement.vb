@@ -6,15 +6,7 @@ Namespace Manage
     Public Class MailManagement
         Public Shared Sub GetMailDetails(ByRef objMailDetails As MailDetails, ByRef objError As ErrorObj)
             Try
-                Dim rows As DataTable = DatabaseConnection.GetTable("SELECT * FROM MailDetails")
-                If rows.Rows.Count = 0 Then Return
-                Dim row As DataRow = rows.Rows(0)
-                objMailDetails.email = CStr(row("email"))
-                objMailDetails.SMTPHost = CStr(row("SMTPHost"))
-                objMailDetails.Port = CInt(row("Port"))
-                objMailDetails.EnableSSL = CInt(row("EnableSSL")) <> 0
-                objMailDetails.SMTPUserName = CStr(row("SMTPUserName"))
-                objMailDetails.SMTPPassword = CStr(row("SMTPPassword"))
+                DatabaseConnection.ReadSettingsRow("MailDetails", objMailDetails)
             Catch ex As Exception
                 objError.Message = ex.Message
             End Try

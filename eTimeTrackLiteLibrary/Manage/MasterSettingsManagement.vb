@@ -4,23 +4,7 @@ Namespace Manage
     Public Class MasterSettingsManagement
         Public Shared Sub GetMasterSettingsDetails(ByRef objMasterSettings As MasterSettings, ByRef objError As ErrorObj, IsLicenseDetails As Boolean)
             Try
-                Dim rows As DataTable = DatabaseConnection.GetTable("SELECT * FROM MasterSettings")
-                If rows.Rows.Count = 0 Then Return
-                Dim row As DataRow = rows.Rows(0)
-                objMasterSettings.LiecenecKey = CStr(row("LiecenecKey"))
-                objMasterSettings.ActivationCode = CStr(row("ActivationCode"))
-                objMasterSettings.IsValidLicense = CInt(row("IsValidLicense")) <> 0
-                objMasterSettings.IsCloud = CInt(row("IsCloud")) <> 0
-                objMasterSettings.CloudExpiryDate = CStr(row("CloudExpiryDate"))
-                If Not IsDBNull(row("ExpiryDate")) Then objMasterSettings.ExpiryDate = CDate(row("ExpiryDate"))
-                objMasterSettings.LicenseStatus = CStr(row("LicenseStatus"))
-                objMasterSettings.LEmployees = CInt(row("LEmployees"))
-                objMasterSettings.LDevices = CInt(row("LDevices"))
-                objMasterSettings.IsServiceOrWebApplication = CStr(row("IsServiceOrWebApplication"))
-                objMasterSettings.IsAlphaNumericEmployeeCode = CInt(row("IsAlphaNumericEmployeeCode")) <> 0
-                objMasterSettings.IsEmpCodeAndEmpCodeInDeviceIsSame = CInt(row("IsEmpCodeAndEmpCodeInDeviceIsSame")) <> 0
-                objMasterSettings.AttendanceYearStartDate = CStr(row("AttendanceYearStartDate"))
-                objMasterSettings.MinDiffBetweenTwoPunch = CInt(row("MinDiffBetweenTwoPunch"))
+                DatabaseConnection.ReadSettingsRow("MasterSettings", objMasterSettings)
             Catch ex As Exception
                 objError.Message = ex.Message
             End Try

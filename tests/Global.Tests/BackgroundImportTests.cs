@@ -6,8 +6,11 @@ using Xunit;
 namespace Global.Tests
 {
     /// <summary>What devices push in the service mode is kept as dumps that Global's loop imports.</summary>
-    public class BackgroundImportTests
+    public class BackgroundImportTests : IDisposable
     {
+        /// <summary>The devices a test registered go, so that they count against no licence limit.</summary>
+        public void Dispose() => Site.Sql("DELETE FROM Devices WHERE SerialNumber LIKE 'G%'");
+
         static string Tab(params string[] fields) => string.Join("\t", fields) + "\n";
 
         [Fact]
