@@ -310,3 +310,6 @@ CREATE TABLE IF NOT EXISTS SMSDetails (
   AbsentEndTime VARCHAR(10) NOT NULL DEFAULT '11:00'
 );
 INSERT IGNORE INTO SMSDetails (SMSDetailsId) VALUES (1);
+
+-- Where an employee works (the device pages list and export it).
+ALTER TABLE Employees ADD COLUMN IF NOT EXISTS Location VARCHAR(200) NOT NULL DEFAULT '';

@@ -1,7 +1,7 @@
 Imports System.Web
 
 Namespace Utilities
-    Public Class CommonFunctions
+    Partial Public Class CommonFunctions
         ''' <summary>The address of the client of the current web request, behind a proxy too.</summary>
         Public Shared Function GetIpAddress() As String
             Dim request As HttpRequest = HttpContext.Current.Request
