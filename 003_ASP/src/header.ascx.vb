@@ -1,4 +1,4 @@
 ''' <summary>The site's page header: its title and the way out.</summary>
-Partial Class header
+Partial Public Class header
     Inherits System.Web.UI.UserControl
 End Class

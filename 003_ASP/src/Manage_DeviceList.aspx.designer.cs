@@ -1,0 +1,12 @@
+// The controls of Manage/DeviceList.aspx that the pieces of Manage_DeviceList use (the page has no
+// designer file), and the two namespaces they import that no assembly here declares.
+public partial class Manage_DeviceList
+{
+    protected global::Obout.Grid.Grid grid_Devices;
+    protected global::System.Web.UI.WebControls.HiddenField Hdn_DeviceId, Hdn_DeviceName, hidSelectedCommand;
+    protected global::System.Web.UI.WebControls.TextBox txt_ChangeIpAddress, txtDeviceCode, txtFingerId;
+    protected global::System.Web.UI.WebControls.CheckBox chkSelected, chkAll, chkOverwrite;
+}
+
+namespace eTimeTrackLiteLibrary.ReplaceBiometric { }
+namespace Obout.ComboBox { }
