@@ -16,6 +16,7 @@ stop
 [ "${1:-}" = stop ] && exit 0
 "$here/start-mariadb.sh"
 dotnet build "$here/003_ASP/src/App.vbproj" -v q -nologo >/dev/null
+dotnet build "$here/003_ASP/src/Web.csproj" -v q -nologo >/dev/null
 mkdir -p "$run"
 sed -e "s|__RUN__|$run|g" -e "s|__PORT__|$SITE_PORT|g" -e "s|__FCGI_PORT__|$FCGI_PORT|g" \
     -e "s|__ROOT__|$here/003_ASP/src|g" "$here/site/nginx.conf" > "$run/nginx.conf"

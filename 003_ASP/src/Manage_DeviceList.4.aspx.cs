@@ -37,6 +37,7 @@ public partial class Manage_DeviceList
         grid_Devices.DataBind();
         DataTable devices = view.ToTable("Devices");
         devices.PrimaryKey = new[] { devices.Columns["SerialNumber"] };
+        devices.RemotingFormat = SerializationFormat.Binary;
         dtTempDevices = devices;
     }
 

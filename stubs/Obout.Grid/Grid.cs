@@ -91,8 +91,31 @@ namespace Obout.Grid
         public string Message { get => (string)ViewState["Message"] ?? ""; set => ViewState["Message"] = value; }
         private int RecordCount { get => (int?)ViewState["Count"] ?? 0; set => ViewState["Count"] = value; }
         /// <summary>The records (column fields) of the shown rows, and the rows' cell texts and styles.</summary>
-        private ArrayList Records { get => (ArrayList)ViewState["Records"] ?? new ArrayList(); set => ViewState["Records"] = value; }
-        private ArrayList Cells { get => (ArrayList)ViewState["Cells"] ?? new ArrayList(); set => ViewState["Cells"] = value; }
+        private ArrayList Records
+        {
+            get
+            {
+                var fields = (string[])ViewState["Fields"] ?? new string[0];
+                return new ArrayList(((ArrayList)ViewState["Values"] ?? new ArrayList()).Cast<object[]>().Select(values =>
+                {
+                    var record = new Hashtable();
+                    for (int f = 0; f < fields.Length; f++) record[fields[f]] = values[f];
+                    return record;
+                }).ToList());
+            }
+            set
+            {
+                var fields = value.Count > 0 ? ((Hashtable)value[0]).Keys.Cast<string>().ToArray() : new string[0];
+                ViewState["Fields"] = fields;
+                ViewState["Values"] = new ArrayList(value.Cast<Hashtable>().Select(r => fields.Select(f => r[f] is byte[] ? r[f] : Convert.ToString(r[f])).ToArray()).ToList());
+            }
+        }
+
+        private ArrayList Cells
+        {
+            get => new ArrayList(((ArrayList)ViewState["Cells"] ?? new ArrayList()).Cast<string>().Select(row => row.Split('\u001f').Select(c => c.Split('\u001e')).ToArray()).ToList());
+            set => ViewState["Cells"] = new ArrayList(value.Cast<string[][]>().Select(row => string.Join("\u001f", row.Select(c => c[0] + "\u001e" + c[1]))).ToList());
+        }
 
         /// <summary>The records whose rows were checked when the page was posted.</summary>
         public ArrayList SelectedRecords { get => selected; set => selected = value; }
@@ -115,7 +138,7 @@ namespace Obout.Grid
                 foreach (string field in fields) record[field] = Value(item, field);
                 var row = new GridRow();
                 foreach (Column column in Shown(fields))
-                    row.Cells.Add(new TableCell { Text = CellText(column, record, records.Count) });
+                    row.Cells.Add(new TableCell { Text = CellText(column, record) });
                 RowDataBound?.Invoke(this, new GridRowEventArgs(row));
                 records.Add(record);
                 cells.Add(row.Cells.Cast<TableCell>().Select(c => new[] { c.Text, c.Style.Value ?? "" }).ToArray());
@@ -143,13 +166,11 @@ namespace Obout.Grid
         private IEnumerable<Column> Shown(List<string> fields) =>
             columns.Count > 0 ? (IEnumerable<Column>)columns : fields.Select(f => new Column { DataField = f, HeaderText = f });
 
-        private string CellText(Column column, Hashtable record, int index)
+        private string CellText(Column column, Hashtable record)
         {
             object raw = string.IsNullOrEmpty(column.DataField) ? "" : record[column.DataField];
             string value = column.DataFormatString != "" ? string.Format(column.DataFormatString, raw) : Convert.ToString(raw);
-            if (column.AllowDelete)
-                return "<button type=\"submit\" name=\"" + UniqueID + "$delete\" value=\"" + index + "\"" + (OnBeforeClientDelete == "" ? "" :
-                    " onclick=\"return " + OnBeforeClientDelete + "(" + HttpUtility.HtmlAttributeEncode(Json(record)) + ")\"") + ">Delete</button>";
+            if (column.AllowDelete) return "";
             GridTemplate template = templates.FirstOrDefault(t => t.ID == column.TemplateId);
             if (template?.Template == null) return HttpUtility.HtmlEncode(value);
             var container = new TemplateContainer { Value = value, DataItem = record };
@@ -161,6 +182,10 @@ namespace Obout.Grid
             Controls.Remove(container);
             return html.ToString();
         }
+
+        private string DeleteButton(Hashtable record, int index) =>
+            "<button type=\"submit\" name=\"" + UniqueID + "$delete\" value=\"" + index + "\"" + (OnBeforeClientDelete == "" ? "" :
+                " onclick=\"return " + OnBeforeClientDelete + "(" + HttpUtility.HtmlAttributeEncode(Json(record)) + ")\"") + ">Delete</button>";
 
         private static string Json(Hashtable record) => "{" + string.Join(",", record.Keys.Cast<string>().Where(k => !(record[k] is byte[]))
             .Select(k => "\"" + HttpUtility.JavaScriptStringEncode(k) + "\":\"" + HttpUtility.JavaScriptStringEncode(Convert.ToString(record[k])) + "\"")) + "}";
@@ -230,7 +255,8 @@ namespace Obout.Grid
                 string[][] row = (string[][])cells[i];
                 for (int c = 0; c < row.Length; c++)
                     if (shown == null || shown[c])
-                        html.Append("<td").Append(row[c][1] == "" ? "" : " style=\"" + HttpUtility.HtmlAttributeEncode(row[c][1]) + "\"").Append(">").Append(row[c][0]).Append("</td>");
+                        html.Append("<td").Append(row[c][1] == "" ? "" : " style=\"" + HttpUtility.HtmlAttributeEncode(row[c][1]) + "\"").Append(">")
+                            .Append(shown != null && columns[c].AllowDelete ? DeleteButton((Hashtable)records[i], i) : row[c][0]).Append("</td>");
                 html.Append("</tr>");
             }
             html.Append("</table>");

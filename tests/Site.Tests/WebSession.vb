@@ -26,7 +26,9 @@ Public Class WebSession
         For Each field In fields
             form(field.Key) = field.Value
         Next
-        Return Store(client.PostAsync(Url, New FormUrlEncodedContent(form)).Result)
+        ' Encoded here: FormUrlEncodedContent refuses a field as long as a big page's view state.
+        Dim body As String = String.Join("&", form.Select(Function(f) WebUtility.UrlEncode(f.Key) & "=" & WebUtility.UrlEncode(f.Value)))
+        Return Store(client.PostAsync(Url, New StringContent(body, System.Text.Encoding.UTF8, "application/x-www-form-urlencoded")).Result)
     End Function
 
     Private Function Store(response As HttpResponseMessage) As String

@@ -1,0 +1,9 @@
+<%@ Page Language="C#" %>
+<!DOCTYPE html>
+<html>
+<head><title>eTimeTrackLite - UploadUsersToDevice</title></head>
+<body>
+    <h1>eTimeTrackLite</h1>
+    <p><a href="../LogOut.aspx">Log out</a></p>
+</body>
+</html>

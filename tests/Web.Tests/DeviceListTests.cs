@@ -1,0 +1,110 @@
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using System.Text.RegularExpressions;
+using Xunit;
+
+namespace Web.Tests
+{
+    // Manage/DeviceList.aspx (Manage_DeviceList) used as a signed-in administrator would; what it
+    // queued is read back from the database and fetched by getrequest.aspx as the device does.
+    public class DeviceListTests
+    {
+        private static Dictionary<string, string> Fields(params string[] pairs)
+        {
+            var result = new Dictionary<string, string>();
+            for (int i = 0; i < pairs.Length - 1; i += 2) result[pairs[i]] = pairs[i + 1];
+            return result;
+        }
+
+        /// <summary>An activated device with stamps 12, 13 and 14; its serial number is its name.</summary>
+        private static string NewDevice()
+        {
+            string serial = "D" + Guid.NewGuid().ToString("N").Substring(0, 9), code = "";
+            eTimeTrackLiteLibrary.Manage.ServiceManagement.GetActualDeviceActivationCode(serial, ref code);
+            WebSession.Sql("INSERT INTO Devices (DeviceSName, SerialNumber, ActivationCode, TransactionStamp, OpStamp, PhotoStamp) VALUES (@SN, @SN, @Code, '12', '13', '14')", "@SN", serial, "@Code", code);
+            return serial;
+        }
+
+        /// <summary>The index of the device's row in the grid, turning the grid's pages until it shows.</summary>
+        private static string FindRow(WebSession browser, string serial)
+        {
+            for (int page = 1; ; page++)
+            {
+                Match row = Regex.Match(browser.Html, "name=\"grid_Devices\\$sel\" value=\"(\\d+)\" /></td><td>" + serial + "</td>");
+                if (row.Success) return row.Groups[1].Value;
+                Assert.Contains("name=\"grid_Devices$page\" value=\"" + page + "\"", browser.Html);
+                browser.Post(Fields("grid_Devices$page", page.ToString()));
+            }
+        }
+
+        [Fact]
+        public void EachCommandQueuesForTheCheckedDeviceAndGetrequestSendsIt()
+        {
+            string serial = NewDevice();
+            var browser = WebSession.SignIn("admin", "admin");
+            browser.Get("Manage/DeviceList.aspx");
+            string row = FindRow(browser, serial);
+            var expected = new List<string>();
+            Action<string, string, string, string[]> apply = (command, button, text, queued) =>
+            {
+                var fields = Fields("hidSelectedCommand", command, "chkSelected", "on", "grid_Devices$sel", row, button, "Go");
+                if (text != null) fields[command == "Enroll User FP" ? "txtDeviceCode" : "txt_ChangeIpAddress"] = text;
+                if (command == "Enroll User FP") fields["txtFingerId"] = "2";
+                browser.Post(fields);
+                Assert.Contains("alert('Command added successfully.')", browser.Html);
+                expected.AddRange(queued);
+            };
+            apply("Clear Logs From Device", "btnOk", null, new[] { "CLEAR LOG" });
+            apply("Reset Transaction Stamp", "btnOk", null, new[] { "CHECK" });
+            apply("Reset OpStamp", "btnOk", null, new[] { "CHECK" });
+            apply("Reset AttPhoto Stamp", "btnOk", null, new[] { "CHECK" });
+            apply("Restart Device", "btnOk", null, new[] { "REBOOT" });
+            apply("Unlock Door", "btnOk", null, new[] { "AC_UNLOCK" });
+            apply("Get All Users", "btnOk", null, new[] { "DATA QUERY USERINFO" });
+            apply("Delete All Users", "btnOk", null, new[] { "CLEAR DATA" });
+            apply("Delete All Logs", "btnOk", null, new[] { "CLEAR LOG", "CLEAR PHOTO" });
+            apply("Change IpAddress", "btnChangeOk", "10.1.2.3", new[] { "SET OPTION IPAddress=10.1.2.3" });
+            apply("Change CardKey", "btnChangeOk", "4321", new[] { "SET OPTION CardKey=4321" });
+            apply("Change WebServerIP", "btnChangeOk", "http://10.1.2.4:8080", new[] { "SET OPTION ICLOCKSVRURL=http://10.1.2.4:8080" });
+            apply("Enroll User FP", "btnEnrollOk", "55", new[] { "ENROLL_FP PIN=55\tFID=2\tRETRY=2\tOVERWRITE=0" });
+
+            browser.Post(Fields("hidSelectedCommand", "Restart Device", "btnOk", "Apply"));
+            Assert.Contains("alert('Checkbox not selected')", browser.Html);
+            Assert.Equal("0|0|0|10.1.2.3", WebSession.Sql("SELECT CONCAT_WS('|', TransactionStamp, OpStamp, PhotoStamp, IpAddress) FROM Devices WHERE SerialNumber=@SN", "@SN", serial));
+
+            var device = new WebSession();
+            string sent = device.Get("getrequest.aspx?SN=" + serial);
+            Assert.Matches(ToPattern(expected), sent);
+            Assert.Equal(0L, WebSession.Sql("SELECT COUNT(*) FROM DeviceCommands WHERE SerialNumber=@SN AND Status='Pending'", "@SN", serial));
+        }
+
+        private static string ToPattern(IEnumerable<string> commands) => "^" + string.Concat(commands.Select(c => "C:\\d+:" + Regex.Escape(c) + "\n")) + "OK\n$";
+
+        [Fact]
+        public void DeletingADeviceRemovesItAndWritesAnAuditRow()
+        {
+            string serial = NewDevice();
+            var browser = WebSession.SignIn("admin", "admin");
+            browser.Get("Manage/DeviceList.aspx");
+            string row = FindRow(browser, serial), id = WebSession.Sql("SELECT DeviceId FROM Devices WHERE SerialNumber=@SN", "@SN", serial).ToString();
+            browser.Post(Fields("Hdn_DeviceId", id, "Hdn_DeviceName", serial, "grid_Devices$delete", row));
+            Assert.Equal("Device deleted successfully.", browser.Text("grid_Devices_message"));
+            Assert.DoesNotContain(">" + serial + "<", browser.Html);
+            Assert.Equal(0L, WebSession.Sql("SELECT COUNT(*) FROM Devices WHERE SerialNumber=@SN", "@SN", serial));
+            Assert.Equal("admin|Success.", WebSession.Sql("SELECT CONCAT(UserName, '|', Description) FROM AuditLogs WHERE OperationType=@Op", "@Op", "Delete Device " + serial));
+        }
+
+        [Fact]
+        public void WithoutTheDeviceManagementPermissionThePageSendsTheUserToUserPermissions()
+        {
+            string login = "user" + Guid.NewGuid().ToString("N").Substring(0, 8);
+            object userId = WebSession.Sql("INSERT INTO Users (Login, Password, CompanyIdList) VALUES (@Login, @Password, '1'); SELECT LAST_INSERT_ID()",
+                "@Login", login, "@Password", eTimeTrackLiteLibrary.Utilities.EncryptPassword.getEncryptedPassword("pw"));
+            WebSession.Sql("INSERT INTO UserPermissions (UserId, PermissionName) SELECT @Id, PermissionName FROM UserPermissions WHERE UserId=1 AND PermissionName<>'DeviceManagement'", "@Id", userId);
+            var browser = WebSession.SignIn(login, "pw");
+            browser.Get("Manage/DeviceList.aspx");
+            Assert.EndsWith("/UserPermissions.aspx", browser.Url);
+        }
+    }
+}

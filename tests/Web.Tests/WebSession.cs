@@ -1,0 +1,77 @@
+using System;
+using System.Collections.Generic;
+using System.Linq;
+using System.Net;
+using System.Net.Http;
+using System.Text;
+using System.Text.RegularExpressions;
+using MySqlConnector;
+
+namespace Web.Tests
+{
+    /// <summary>
+    /// A browser's session with the running site (SITE_URL, default http://127.0.0.1:8080/): keeps its
+    /// cookies, sends the last page as the referrer, and posts a page's form back with its hidden fields.
+    /// </summary>
+    public class WebSession
+    {
+        public static readonly string BaseUrl = Environment.GetEnvironmentVariable("SITE_URL") ?? "http://127.0.0.1:8080/";
+        private readonly HttpClient client = new HttpClient(new HttpClientHandler { CookieContainer = new CookieContainer() }) { BaseAddress = new Uri(BaseUrl) };
+        public string Url { get; private set; }
+        public string Html { get; private set; }
+
+        /// <summary>A session signed in through the administrator login page (and its evaluation notice).</summary>
+        public static WebSession SignIn(string login, string password)
+        {
+            var browser = new WebSession();
+            browser.Get("Default.aspx");
+            browser.Post(new Dictionary<string, string> { ["txt_LoginName"] = login, ["Txt_Password"] = password, ["Btn_Ok"] = "Login" });
+            if (browser.Url.Contains("EvalutionPeriod.aspx")) browser.Post(new Dictionary<string, string> { ["btn_EvalutionOk"] = "OK" });
+            return browser;
+        }
+
+        public string Get(string path) => Store(client.GetAsync(path).Result);
+
+        /// <summary>Posts the current page's form with its hidden fields and the given fields.</summary>
+        public string Post(IDictionary<string, string> fields)
+        {
+            var form = new Dictionary<string, string>();
+            foreach (Match m in Regex.Matches(Html, "<input[^>]*type=\"hidden\"[^>]*name=\"([^\"]+)\"[^>]*value=\"([^\"]*)\""))
+                form[m.Groups[1].Value] = WebUtility.HtmlDecode(m.Groups[2].Value);
+            foreach (var field in fields) form[field.Key] = field.Value;
+            // Encoded here: FormUrlEncodedContent refuses a field as long as a big page's view state.
+            string body = string.Join("&", form.Select(f => WebUtility.UrlEncode(f.Key) + "=" + WebUtility.UrlEncode(f.Value)));
+            return Store(client.PostAsync(Url, new StringContent(body, Encoding.UTF8, "application/x-www-form-urlencoded")).Result);
+        }
+
+        private string Store(HttpResponseMessage response)
+        {
+            Url = response.RequestMessage.RequestUri.ToString();
+            client.DefaultRequestHeaders.Referrer = response.RequestMessage.RequestUri;
+            Html = response.Content.ReadAsStringAsync().Result;
+            return Html;
+        }
+
+        /// <summary>The text of the element with this id.</summary>
+        public string Text(string id)
+        {
+            Match m = Regex.Match(Html, "id=\"" + id + "\"[^>]*>([^<]*)<");
+            return m.Success ? WebUtility.HtmlDecode(m.Groups[1].Value) : null;
+        }
+
+        /// <summary>Runs SQL on the site's database (the one setup-db.sh made); answers the first value.</summary>
+        public static object Sql(string statement, params object[] parameters)
+        {
+            using (var connection = new MySqlConnection("Server=127.0.0.1;Database=" + (Environment.GetEnvironmentVariable("DB_NAME") ?? "etimetracklite") +
+                ";User ID=" + (Environment.GetEnvironmentVariable("DB_USER") ?? "etimetrack") + ";Password=" + (Environment.GetEnvironmentVariable("DB_PASSWORD") ?? "etimetrack")))
+            {
+                connection.Open();
+                using (var command = new MySqlCommand(statement, connection))
+                {
+                    for (int i = 0; i < parameters.Length - 1; i += 2) command.Parameters.AddWithValue((string)parameters[i], parameters[i + 1]);
+                    return command.ExecuteScalar();
+                }
+            }
+        }
+    }
+}
