@@ -9,7 +9,7 @@ dotnet build Backend.sln -v q -nologo || exit 1
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net472/xunit.console.exe)
 results=$(mktemp -d)
 for dll in tests/*/bin/Debug/net48/*.Tests.dll; do
-  xvfb-run -a mono "$runner" "$dll" -noshadow -xml "$results/$(basename "$dll").xml"
+  xvfb-run -a mono "$runner" "$dll" -noshadow -parallel none -xml "$results/$(basename "$dll").xml"
 done
 python3 - "$results" <<'PY'
 import glob, sys, xml.etree.ElementTree as ET

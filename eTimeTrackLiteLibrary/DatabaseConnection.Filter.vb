@@ -6,7 +6,7 @@ Partial Public Class DatabaseConnection
     ''' <summary>
     ''' Turns a filter in the pages' Access/DataView dialect into a MariaDB condition:
     ''' #yyyy-MM-dd# (or any date CDate reads) becomes a quoted date, "=-1" and "=True" become
-    ''' "&lt;&gt;0", "=False" "=0", [Name] `Name`, and "*" in a Like pattern "%". In (...) and
+    ''' "&lt;&gt;0", "=False" "=0", an empty "In ()" matches nothing, [Name] `Name`, and "*" in a Like pattern "%". In (...) and
     ''' Like need nothing. Quoted text is kept as text (its backslashes escaped). "" means no
     ''' condition.
     ''' </summary>
@@ -56,6 +56,7 @@ Partial Public Class DatabaseConnection
 
     ''' <summary>The dialect's true and false outside quoted text.</summary>
     Private Shared Function Booleans(text As String) As String
+        text = Regex.Replace(text, "\bIn\s*\(\s*\)", "In (NULL)", RegexOptions.IgnoreCase)
         text = Regex.Replace(text, "(?<![<>!])=\s*(-1|True)\b", "<>0", RegexOptions.IgnoreCase)
         Return Regex.Replace(text, "(?<![<>!])=\s*False\b", "=0", RegexOptions.IgnoreCase)
     End Function

@@ -440,3 +440,6 @@ ALTER TABLE Employees ADD COLUMN IF NOT EXISTS WeeklyOff2 VARCHAR(10) NOT NULL D
 -- The first day of the attendance month, and punches closer than this many minutes count once.
 ALTER TABLE MasterSettings ADD COLUMN IF NOT EXISTS AttendanceYearStartDate VARCHAR(2) NOT NULL DEFAULT '1';
 ALTER TABLE MasterSettings ADD COLUMN IF NOT EXISTS MinDiffBetweenTwoPunch INT NOT NULL DEFAULT 5;
+
+-- Where an employee works (the device pages list and export it).
+ALTER TABLE Employees ADD COLUMN IF NOT EXISTS Location VARCHAR(200) NOT NULL DEFAULT '';

@@ -9,7 +9,7 @@ Public Class DevicePushTests
 
     ''' <summary>Registers a device with a new serial number; an activated one carries its code.</summary>
     Private Shared Function NewDevice(activated As Boolean) As String
-        Dim serial As String = "T" & Guid.NewGuid().ToString("N").Substring(0, 10)
+        Dim serial As String = "DP" & Guid.NewGuid().ToString("N").Substring(0, 9)
         Dim code As String = ""
         If activated Then eTimeTrackLiteLibrary.Manage.ServiceManagement.GetActualDeviceActivationCode(serial, code)
         WebSession.Sql("INSERT INTO Devices (SerialNumber, TransactionStamp, TimeZone, ActivationCode) VALUES (@SN, '12', '60', @Code)", "@SN", serial, "@Code", code)
@@ -18,7 +18,7 @@ Public Class DevicePushTests
 
     ''' <summary>The devices a test registered go, so that they count against no licence limit.</summary>
     Public Sub Dispose() Implements IDisposable.Dispose
-        WebSession.Sql("DELETE FROM Devices WHERE SerialNumber LIKE 'T%'")
+        WebSession.Sql("DELETE FROM Devices WHERE SerialNumber LIKE 'DP%'")
     End Sub
 
     Private Shared Function Post(path As String, body As String) As String
@@ -49,7 +49,7 @@ Public Class DevicePushTests
             Assert.Equal("345", CStr(WebSession.Sql("SELECT TransactionStamp FROM Devices WHERE SerialNumber=@SN", "@SN", serial)))
             Assert.Equal("in,out", CStr(WebSession.Sql("SELECT GROUP_CONCAT(l.Direction ORDER BY l.LogDate) FROM DeviceLogs_11_2026 l JOIN Devices d ON d.DeviceId=l.DeviceId WHERE d.SerialNumber=@SN", "@SN", serial)))
 
-            Dim pin = serial.Substring(1, 6)
+            Dim pin = serial.Substring(2, 6)
             Assert.Equal("OK" & vbCr, Post("cdata.aspx?SN=" & serial & "&OpStamp=9", "USER PIN=" & pin & vbTab & "Name=Ann Lee" & vbTab & "Pri=0" & vbTab & "Passwd=" & vbTab & "Card=4455" & vbTab & "Grp=1" & vbLf &
                                                                                     "FP PIN=" & pin & vbTab & "FID=6" & vbTab & "Size=12" & vbTab & "Valid=1" & vbTab & "TMP=QUJDREVGR0hJSks=" & vbLf))
             Assert.Equal("Ann Lee|4455", CStr(WebSession.Sql("SELECT CONCAT(EmployeeName, '|', EmployeeRFIDNumber) FROM Employees WHERE EmployeeCodeInDevice=@Pin", "@Pin", pin)))
