@@ -20,6 +20,9 @@ mkdir -p "$run"
 sed -e "s|__RUN__|$run|g" -e "s|__PORT__|$SITE_PORT|g" -e "s|__FCGI_PORT__|$FCGI_PORT|g" \
     -e "s|__ROOT__|$here/003_ASP/src|g" "$here/site/nginx.conf" > "$run/nginx.conf"
 cd "$here/003_ASP/src"
+# 013's modules write to C:\log.txt and C:\refreshlog.txt; with MONO_IOMAP these are C:/... under
+# the working directory, so the folder "C:" must be there.
+mkdir -p "C:"
 MONO_IOMAP=all nohup fastcgi-mono-server4 /applications=/:"$here/003_ASP/src" \
   /socket=tcp:127.0.0.1:$FCGI_PORT > "$run/fastcgi.log" 2>&1 &
 echo $! > "$run/fastcgi.pid"
