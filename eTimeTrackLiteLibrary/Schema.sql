@@ -310,3 +310,34 @@ CREATE TABLE IF NOT EXISTS SMSDetails (
   AbsentEndTime VARCHAR(10) NOT NULL DEFAULT '11:00'
 );
 INSERT IGNORE INTO SMSDetails (SMSDetailsId) VALUES (1);
+
+-- 012 TreeDB example (003_ASP/src/Examples/TreeDB.aspx): one tree, TreeDB's default table and
+-- columns; the database gives the node ids. Node 1 is the root (no parent).
+CREATE TABLE IF NOT EXISTS tree (
+  NodeID INT AUTO_INCREMENT PRIMARY KEY,
+  ParentID INT NULL,
+  NodeHTML VARCHAR(255) NOT NULL DEFAULT '',
+  NodeIcon VARCHAR(100) NOT NULL DEFAULT '',
+  NodeLevel INT NOT NULL DEFAULT 0,
+  Expanded VARCHAR(5) NOT NULL DEFAULT '',
+  NodePosition INT NOT NULL DEFAULT 0
+);
+INSERT IGNORE INTO tree (NodeID, ParentID, NodeHTML, NodeLevel, Expanded) VALUES (1, NULL, 'Root', 0, 'true');
+
+-- 009 Scheduler example (003_ASP/src/Examples/Scheduler.aspx): the users' scheduler settings that
+-- UserSettings.Save writes through the scheduler's UserSettingsDataSource. The bound dates are
+-- kept as the text that Save writes (DateTime.ToString of the request's culture).
+CREATE TABLE IF NOT EXISTS SchedulerUserSettings (
+  UserID INT PRIMARY KEY,
+  Language VARCHAR(20) NOT NULL DEFAULT '',
+  Timezone INT NOT NULL DEFAULT 0,
+  DateFormat VARCHAR(30) NOT NULL DEFAULT '',
+  TimeFormat VARCHAR(5) NOT NULL DEFAULT '',
+  ShowWeekend INT NOT NULL DEFAULT 0,
+  WeekStart INT NOT NULL DEFAULT 0,
+  DefaultView INT NOT NULL DEFAULT 1,
+  CustomViewDayNumber INT NOT NULL DEFAULT 4,
+  BoundStartDate VARCHAR(40) NOT NULL DEFAULT '',
+  BoundEndDate VARCHAR(40) NOT NULL DEFAULT ''
+);
+INSERT IGNORE INTO SchedulerUserSettings (UserID) VALUES (1);

@@ -1,3 +1,5 @@
+using System;
+using System.Data;
 using System.Web.UI;
 using System.Web.UI.WebControls;
 
@@ -6,7 +8,8 @@ namespace DrameTec.Scheduler
     /// <summary>
     /// The scheduler control, as far as this folder's files use it: UserSettings.Save writes a
     /// user's settings through UserSettingsDataSource (the page sets its ConnectionString,
-    /// ProviderName, UpdateCommand and the 11 named UpdateParameters). The calendar views, event
+    /// ProviderName, UpdateCommand and the 11 named UpdateParameters, and a SelectCommand to read
+    /// them); GetUserSettings hands out the settings bound to it. The calendar views, event
     /// storage and client scripts of the control are not part of this folder.
     /// </summary>
     public class Scheduler : Control
@@ -16,6 +19,40 @@ namespace DrameTec.Scheduler
         public SqlDataSource UserSettingsDataSource
         {
             get { return userSettingsDataSource; }
+        }
+
+        /// <summary>
+        /// One user's settings, bound to this scheduler so that their Save writes them back through
+        /// UserSettingsDataSource. When the data source has a SelectCommand (with a "UserID"
+        /// parameter), the stored row is read first; the bound dates are read back from the text
+        /// that Save writes.
+        /// </summary>
+        public UserSettings GetUserSettings(int userID)
+        {
+            UserSettings settings = new UserSettings();
+            settings.Commit(this, userID);
+            if (string.IsNullOrEmpty(userSettingsDataSource.SelectCommand))
+                return settings;
+            userSettingsDataSource.SelectParameters["UserID"].DefaultValue = userID.ToString();
+            DataView rows = (DataView)userSettingsDataSource.Select(DataSourceSelectArguments.Empty);
+            if (rows == null || rows.Count == 0)
+                return settings;
+            DataRowView row = rows[0];
+            settings.Language = row["Language"].ToString();
+            settings.Timezone = Convert.ToInt32(row["Timezone"]);
+            settings.DateFormat = row["DateFormat"].ToString();
+            if (row["TimeFormat"].ToString() != "")
+                settings.TimeFormat = row["TimeFormat"].ToString() == "12h" ? TimeFormats.TwelveHours : TimeFormats.TwentyFourHours;
+            settings.ShowWeekend = Convert.ToInt32(row["ShowWeekend"]) != 0;
+            settings.setWeekStart(Convert.ToInt32(row["WeekStart"]));
+            settings.setDefaultView(Convert.ToInt32(row["DefaultView"]));
+            settings.CustomViewDayNumber = Convert.ToInt32(row["CustomViewDayNumber"]);
+            DateTime date;
+            if (DateTime.TryParse(row["BoundStartDate"].ToString(), out date))
+                settings.setBoundStartDate(date);
+            if (DateTime.TryParse(row["BoundEndDate"].ToString(), out date))
+                settings.setBoundEndDate(date);
+            return settings;
         }
 
         /// <summary>
