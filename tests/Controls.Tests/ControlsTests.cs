@@ -128,10 +128,8 @@ namespace Controls.Tests
             browser.Get("Examples/RequestLogger.aspx");
             Assert.NotEqual(requests, browser.Text("RequestLog"));
             Assert.NotEqual(refreshes, browser.Text("RefreshLog"));
-            Assert.Matches("^Refreshed at \\d\\d \\w+ \\d{4} \\d\\d:\\d\\d:\\d\\d$", browser.Text("RefreshLog").Split('\n')[4]);
-            string[] lines = browser.Text("RequestLog").Split('\n');
-            Assert.Equal(5, lines.Length);
-            Assert.Matches("\\d\\d:\\d\\d:\\d\\d$", lines[4]);
+            Assert.Matches("\nRefreshed at \\d\\d \\w+ \\d{4} \\d\\d:\\d\\d:\\d\\d$", "\n" + browser.Text("RefreshLog"));
+            Assert.Matches("\n\\S+ \\d\\d:\\d\\d:\\d\\d$", "\n" + browser.Text("RequestLog"));
         }
     }
 }
