@@ -440,3 +440,68 @@ ALTER TABLE Employees ADD COLUMN IF NOT EXISTS WeeklyOff2 VARCHAR(10) NOT NULL D
 -- The first day of the attendance month, and punches closer than this many minutes count once.
 ALTER TABLE MasterSettings ADD COLUMN IF NOT EXISTS AttendanceYearStartDate VARCHAR(2) NOT NULL DEFAULT '1';
 ALTER TABLE MasterSettings ADD COLUMN IF NOT EXISTS MinDiffBetweenTwoPunch INT NOT NULL DEFAULT 5;
+-- Services (issue H). Employees: their geofence, whether heads are mailed about requests (-1),
+-- whether the login password is in the new one-way form (1).
+ALTER TABLE Employees ADD COLUMN IF NOT EXISTS GeofenceId INT NOT NULL DEFAULT 0;
+ALTER TABLE Employees ADD COLUMN IF NOT EXISTS IsRecieveNotification INT NOT NULL DEFAULT 0;
+ALTER TABLE Employees ADD COLUMN IF NOT EXISTS MigrateToOtherCryptography INT NOT NULL DEFAULT 1;
+ALTER TABLE LeaveEntries ADD COLUMN IF NOT EXISTS ApprovedBy VARCHAR(200) NOT NULL DEFAULT '';
+ALTER TABLE LeaveEntries ADD COLUMN IF NOT EXISTS LastModifiedBy VARCHAR(200) NOT NULL DEFAULT '';
+ALTER TABLE LeaveEntries ADD COLUMN IF NOT EXISTS CreatedDate DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP;
+-- An outdoor duty's hours ('HH:mm') and how long it lasts.
+ALTER TABLE SpecialOffEntries ADD COLUMN IF NOT EXISTS BeginTime VARCHAR(20) NOT NULL DEFAULT '';
+ALTER TABLE SpecialOffEntries ADD COLUMN IF NOT EXISTS EndTime VARCHAR(20) NOT NULL DEFAULT '';
+ALTER TABLE SpecialOffEntries ADD COLUMN IF NOT EXISTS BeginTime2 VARCHAR(20) NOT NULL DEFAULT '';
+ALTER TABLE SpecialOffEntries ADD COLUMN IF NOT EXISTS EndTime2 VARCHAR(20) NOT NULL DEFAULT '';
+ALTER TABLE SpecialOffEntries ADD COLUMN IF NOT EXISTS Duration VARCHAR(20) NOT NULL DEFAULT '';
+ALTER TABLE SpecialOffEntries ADD COLUMN IF NOT EXISTS ApprovedBy VARCHAR(200) NOT NULL DEFAULT '';
+ALTER TABLE SpecialOffEntries ADD COLUMN IF NOT EXISTS LastModifiedBy VARCHAR(200) NOT NULL DEFAULT '';
+ALTER TABLE SpecialOffEntries ADD COLUMN IF NOT EXISTS CreatedDate DATETIME NOT NULL DEFAULT CURRENT_TIMESTAMP;
+ALTER TABLE Holidays ADD COLUMN IF NOT EXISTS Description VARCHAR(500) NOT NULL DEFAULT '';
+ALTER TABLE AttendanceLogs ADD COLUMN IF NOT EXISTS AttendanceLogId INT NOT NULL AUTO_INCREMENT UNIQUE;
+-- Locations: 'latitude,longitude,metres' places separated by ':'.
+CREATE TABLE IF NOT EXISTS Geofences (
+  GeofenceId INT AUTO_INCREMENT PRIMARY KEY,
+  GeofenceName VARCHAR(100) NOT NULL DEFAULT '',
+  Locations TEXT NOT NULL
+);
+-- The heads of a department of a company, who approve its employees' requests.
+CREATE TABLE IF NOT EXISTS DepartmentHeads (
+  CompanyId INT NOT NULL,
+  DepartmentId INT NOT NULL,
+  EmployeeId INT NOT NULL,
+  PRIMARY KEY (CompanyId, DepartmentId, EmployeeId)
+);
+-- An employee's leave allowed in a year, in place of the leave type's YearlyLimit.
+CREATE TABLE IF NOT EXISTS EmployeeLeaveSummary (
+  EmployeeId INT NOT NULL,
+  LeaveYear VARCHAR(4) NOT NULL,
+  LeaveTypeId INT NOT NULL,
+  AllowedLeaves DOUBLE NOT NULL DEFAULT 0,
+  PRIMARY KEY (EmployeeId, LeaveYear, LeaveTypeId)
+);
+-- A roster: its shifts in Sequence order, each for Days days, over and over.
+CREATE TABLE IF NOT EXISTS ShiftRosters (
+  ShiftRosterId INT AUTO_INCREMENT PRIMARY KEY,
+  ShiftRosterMasterName VARCHAR(100) NOT NULL,
+  Sequence INT NOT NULL DEFAULT 0,
+  ShiftId INT NOT NULL,
+  Days INT NOT NULL DEFAULT 7
+);
+-- The shift an employee works from FromDate to ToDate.
+CREATE TABLE IF NOT EXISTS EmployeeShifts (
+  EmployeeShiftId INT AUTO_INCREMENT PRIMARY KEY,
+  EmployeeId INT NOT NULL,
+  ShiftId INT NOT NULL,
+  FromDate DATE NOT NULL,
+  ToDate DATE NOT NULL,
+  KEY (EmployeeId, FromDate)
+);
+-- What the downloader reports about a device's connection.
+CREATE TABLE IF NOT EXISTS DeviceConnectivityLogs (
+  DeviceConnectivityLogId INT AUTO_INCREMENT PRIMARY KEY,
+  DeviceId INT NOT NULL,
+  LogTime DATETIME NOT NULL,
+  Status VARCHAR(100) NOT NULL DEFAULT '',
+  Source VARCHAR(100) NOT NULL DEFAULT ''
+);

@@ -15,7 +15,6 @@ using eTimeTrackLiteLibrary.Data.Common;
 using eTimeTrackLiteLibrary.Data.Master;
 using eTimeTrackLiteLibrary.Manage;
 using eTimeTrackLiteLibrary.Utilities;
-using eTimeTrackLiteLibrary.Utilities.DataFile.LogFile;
 using Microsoft.VisualBasic;
 using Microsoft.VisualBasic.CompilerServices;
 using System.Text.RegularExpressions;
@@ -704,11 +703,11 @@ public class WebAPIService : System.Web.Services.WebService
                                                 // column is decrypted.
                                                 if (DatabaseConnection.DBTypeCode == "123")
                                                 {
-                                                    decryptedBio = Encryption64.Decrypt(totalFaceBio, "<bio-decryption-key>");
+                                                    decryptedBio = Encryption64.Decrypt(totalFaceBio, "YOUR_ENCRYPTION_KEY");
                                                 }
                                                 else
                                                 {
-                                                    decryptedBio = Encryption64.Decrypt(Conversions.ToString(dv["Bio"]), "<bio-decryption-key>");
+                                                    decryptedBio = Encryption64.Decrypt(Conversions.ToString(dv["Bio"]), "YOUR_ENCRYPTION_KEY");
                                                 }
                                             }
                                             else
@@ -1532,11 +1531,11 @@ public class WebAPIService : System.Web.Services.WebService
                     // joined before decryption. Otherwise it comes from the Bio column.
                     if (DatabaseConnection.DBTypeCode == "123")
                     {
-                        decryptedBio = Encryption64.Decrypt(totalFaceBio, "<bio-decryption-key>");
+                        decryptedBio = Encryption64.Decrypt(totalFaceBio, "YOUR_ENCRYPTION_KEY");
                     }
                     else
                     {
-                        decryptedBio = Encryption64.Decrypt(Conversions.ToString(objMAIFACEdatatable.Rows[0]["Bio"]), "<bio-decryption-key>");
+                        decryptedBio = Encryption64.Decrypt(Conversions.ToString(objMAIFACEdatatable.Rows[0]["Bio"]), "YOUR_ENCRYPTION_KEY");
                     }
                     string strFaceTemplate = decryptedBio;
                     // An empty decrypted template leaves the payload ending at "0;".

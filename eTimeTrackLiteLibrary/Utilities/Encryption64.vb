@@ -23,6 +23,7 @@ Namespace Utilities
         End Function
 
         Public Shared Function Decrypt(stringToDecrypt As String, key As String) As String
+            If String.IsNullOrEmpty(stringToDecrypt) Then Return ""
             Using des As DESCryptoServiceProvider = CreateDES(key)
                 Dim input As Byte() = Convert.FromBase64String(If(stringToDecrypt, "").Replace(" ", "+"))
                 Return Encoding.UTF8.GetString(des.CreateDecryptor().TransformFinalBlock(input, 0, input.Length))
