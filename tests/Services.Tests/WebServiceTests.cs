@@ -1,0 +1,59 @@
+using System;
+using System.Linq;
+using System.Xml.Linq;
+using Global.Tests;
+using Xunit;
+
+namespace Services.Tests
+{
+    /// <summary>The online downloader's service, WebService.asmx.</summary>
+    public class WebServiceTests
+    {
+        const string Service = "WebService.asmx";
+
+        [Fact]
+        public void UserLoginTellsTheDownloaderPermissionFromAWrongPassword()
+        {
+            string login = "dl" + Guid.NewGuid().ToString("N").Substring(0, 8);
+            Site.Sql("INSERT INTO Users (Login, Password, CompanyIdList) VALUES (@Login, @Password, '1')", "@Login", login,
+                "@Password", eTimeTrackLiteLibrary.Utilities.EncryptPassword.getEncryptedPassword("pw"));
+            Assert.Equal("1", Soap.Call(Service, "UserLogin", "LoginName", "admin", "Password", "admin").Get("UserLoginResult"));
+            Assert.Equal("2", Soap.Call(Service, "UserLogin", "LoginName", login, "Password", "pw").Get("UserLoginResult"));
+            Assert.Equal("0", Soap.Call(Service, "UserLogin", "LoginName", "admin", "Password", "wrong").Get("UserLoginResult"));
+        }
+
+        [Fact]
+        public void DoorControllerPunchAndConnectivityStatusOfANamedDevice()
+        {
+            string serial = Site.NewDevice(true), name = "Door" + serial.Substring(1, 6), pin = serial.Substring(1, 6);
+            Site.Sql("UPDATE Devices SET DeviceSName=@Name, ConnectionType='TCP/IP', IpAddress='10.0.0.7', BaudRate='9600' WHERE SerialNumber=@SN", "@Name", name, "@SN", serial);
+            Site.Sql("INSERT INTO Departments (DepartmentFName, DepartmentSName) VALUES ('Stores', @Name)", "@Name", "S" + pin);
+            Site.Sql("INSERT INTO Employees (EmployeeCode, EmployeeName, EmployeeCodeInDevice, DepartmentId) SELECT @Code, 'Door Walker', @Pin, MAX(DepartmentId) FROM Departments WHERE DepartmentSName=@Name",
+                "@Code", "C" + pin, "@Pin", pin, "@Name", "S" + pin);
+
+            var door = Soap.Call(Service, "GetDoorControllerDetails", "UserName", "", "Password", "", "CompanyId", 1, "DoorControllerName", name);
+            Assert.Equal("1|TCP/IP|10.0.0.7|9600", string.Join("|", door.Get("GetDoorControllerDetailsResult"), door.Get("ConnectionType"), door.Get("IPAddress"), door.Get("BaudRate")));
+
+            var punch = Soap.Call(Service, "AppenedLogs", "LoginName", "admin", "Password", "admin", "EmpCodeInDevice", pin, "LogDate", "2025-03-10 09:01:00",
+                "PunchDirection", "0", "WorkCode", "0", "DeviceName", name);
+            Assert.Equal("1|C" + pin + "|Door Walker|S" + pin, string.Join("|", punch.Get("AppenedLogsResult"), punch.Get("EmployeeCode"), punch.Get("EmployeeName"), punch.Get("Department")));
+            Assert.Equal("in", Site.Sql("SELECT l.Direction FROM DeviceLogs_3_2025 l JOIN Devices d ON d.DeviceId=l.DeviceId WHERE d.SerialNumber=@SN AND l.UserId=@Pin", "@SN", serial, "@Pin", pin));
+            Assert.Equal("4", Soap.Call(Service, "AppenedLogs", "LoginName", "admin", "Password", "admin", "EmpCodeInDevice", pin, "LogDate", "2025-03-10 09:01:00",
+                "PunchDirection", "0", "WorkCode", "0", "DeviceName", "NoSuch" + name).Get("AppenedLogsResult"));
+
+            Soap.Call(Service, "AddDeviceConnectivityStatus", "DeviceSName", name, "DeviceStatus", "Connected");
+            var logs = Soap.Call(Service, "GetDeviceStatusLogs", "FilterExpression", "DeviceSName='" + name + "'").Descendants("DeviceConnectivityLogs").ToList();
+            Assert.Equal("Connected|Downloader exe", string.Join("|", logs.Single().Element("Status").Value, logs.Single().Element("Source").Value));
+        }
+
+        [Fact]
+        public void GetMailDetailsAnswersTheMailSettingsWithThePasswordDecrypted()
+        {
+            Site.Sql("UPDATE MailDetails SET SMTPUserName='mailer', SMTPPassword=@Password", "@Password",
+                eTimeTrackLiteLibrary.Utilities.Encryption64.Encrypt("s3cret", "MAIL_PASSWORD_KEY_PLACEHOLDER"));
+            var mail = Soap.Call(Service, "GetMailDetails");
+            Assert.Equal("noreply@localhost|mailer|s3cret", string.Join("|", mail.Get("email"), mail.Get("SMTPUserName"), mail.Get("SMTPPassword")));
+            Site.Sql("UPDATE MailDetails SET SMTPUserName='', SMTPPassword=''");
+        }
+    }
+}
