@@ -1039,7 +1039,7 @@ public class WebAPIService : System.Web.Services.WebService
                 CommonFunctions.ConvertToHex(Conversions.ToInteger(Card), ref CardHex);
             }
         }
-        objDeviceCommand.DeviceCommand = "C:UniqueId:DATA USER PIN=" + DeviceField(UserPin) + "\tName=" + DeviceField(UserName) + "\tPri=" + DeviceField(Privilege) + "\tPasswd=" + DeviceField(Password) + "\tCard=" + DeviceField(CardHex) + "\tGrp=" + DeviceField(UserGroup) + "\n";
+        objDeviceCommand.DeviceCommand = "C:UniqueId:DATA USER PIN=" + DeviceField(UserPin) + "\tName=" + DeviceField(UserName) + "\tPri=" + DeviceField(Privilege) + "\tPasswd=" + DeviceField(Password) + "\tCard=" + DeviceField(CardHex) + "\tGrp=" + DeviceField(UserGroup);
         try
         {
             // Any rule other than "0" adds start and end dates as yyyy-MM-dd. A date that cannot
@@ -1058,6 +1058,7 @@ public class WebAPIService : System.Web.Services.WebService
         {
 
         }
+        objDeviceCommand.DeviceCommand = objDeviceCommand.DeviceCommand + "\n";
         objDeviceCommand.Type = "Add User";
         string CommandExecutedTime = "1900-01-01";
         var currentDateTime = DateAndTime.Now;

@@ -29,11 +29,12 @@ namespace Services.Tests
             var added = Call("AddEmployee", "APIKey", "", "EmployeeCode", pin, "EmployeeName", "Api One", "CardNumber", "123", "SerialNumber", master, "CommandId", 0);
             Assert.Equal("success", added.Get("AddEmployeeResult"));
             string id = added.Get("CommandId");
-            Assert.StartsWith($"C:UniqueId:DATA USER PIN={pin}\tName=Api One\tPri=0\tPasswd=\tCard=123\tGrp=1\n", Command(id));
+            string user = $"DATA USER PIN={pin}\tName=Api One\tPri=0\tPasswd=\tCard=123\tGrp=1\tExpires=0\n";
+            Assert.Equal("C:UniqueId:" + user, Command(id));
             Assert.Equal(1L, Site.Sql("SELECT COUNT(*) FROM DeviceCommands WHERE SerialNumber=@SN AND DeviceCommand LIKE @Text", "@SN", slave, "@Text", $"%DATA USER PIN={pin}%"));
 
             string sent = Site.Client.GetStringAsync("getrequest.aspx?SN=" + master).Result;
-            Assert.Contains($"C:{id}:DATA USER PIN={pin}\tName=Api One", sent);
+            Assert.Contains($"C:{id}:" + user, sent);
             Assert.Equal("Sent", Call("GetCommandStatus", "CommandId", id).Get("GetCommandStatusResult"));
         }
 
@@ -74,7 +75,7 @@ namespace Services.Tests
 
             var ids = Queued("AddMultipleEmployees", "CommandIds", "EmployeesDataInJsonFormat", $"[{{\"EmployeeCode\":\"{code}\"}}]").TrimEnd(',').Split(',');
             Assert.Equal(2, ids.Length);
-            Assert.StartsWith($"C:UniqueId:DATA USER PIN={code}\tName=Multi One\tPri=0\tPasswd=\tCard=88", Command(ids[0]));
+            Assert.Equal($"C:UniqueId:DATA USER PIN={code}\tName=Multi One\tPri=0\tPasswd=\tCard=88\tGrp=0\tExpires=0\n", Command(ids[0]));
             Assert.Equal($"C:UniqueId:DATA FP PIN={code}\tFID=3\tValid=1\tSize=5\tTMP=FPTMP\n", Command(ids[1]));
 
             ids = Queued("DeleteMultipleEmployees", "CommandIds", "EmployeesDataInJsonFormat", $"[{{\"EmployeeCode\":\"{code}\"}},{{\"EmployeeCode\":\"{other}\"}}]").TrimEnd(',').Split(',');
