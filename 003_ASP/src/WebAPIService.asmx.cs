@@ -15,7 +15,6 @@ using eTimeTrackLiteLibrary.Data.Common;
 using eTimeTrackLiteLibrary.Data.Master;
 using eTimeTrackLiteLibrary.Manage;
 using eTimeTrackLiteLibrary.Utilities;
-using eTimeTrackLiteLibrary.Utilities.DataFile.LogFile;
 using Microsoft.VisualBasic;
 using Microsoft.VisualBasic.CompilerServices;
 using System.Text.RegularExpressions;
@@ -704,11 +703,11 @@ public class WebAPIService : System.Web.Services.WebService
                                                 // column is decrypted.
                                                 if (DatabaseConnection.DBTypeCode == "123")
                                                 {
-                                                    decryptedBio = Encryption64.Decrypt(totalFaceBio, "<bio-decryption-key>");
+                                                    decryptedBio = Encryption64.Decrypt(totalFaceBio, "YOUR_ENCRYPTION_KEY");
                                                 }
                                                 else
                                                 {
-                                                    decryptedBio = Encryption64.Decrypt(Conversions.ToString(dv["Bio"]), "<bio-decryption-key>");
+                                                    decryptedBio = Encryption64.Decrypt(Conversions.ToString(dv["Bio"]), "YOUR_ENCRYPTION_KEY");
                                                 }
                                             }
                                             else
@@ -1040,7 +1039,7 @@ public class WebAPIService : System.Web.Services.WebService
                 CommonFunctions.ConvertToHex(Conversions.ToInteger(Card), ref CardHex);
             }
         }
-        objDeviceCommand.DeviceCommand = "C:UniqueId:DATA USER PIN=" + DeviceField(UserPin) + "\tName=" + DeviceField(UserName) + "\tPri=" + DeviceField(Privilege) + "\tPasswd=" + DeviceField(Password) + "\tCard=" + DeviceField(CardHex) + "\tGrp=" + DeviceField(UserGroup) + "\n";
+        objDeviceCommand.DeviceCommand = "C:UniqueId:DATA USER PIN=" + DeviceField(UserPin) + "\tName=" + DeviceField(UserName) + "\tPri=" + DeviceField(Privilege) + "\tPasswd=" + DeviceField(Password) + "\tCard=" + DeviceField(CardHex) + "\tGrp=" + DeviceField(UserGroup);
         try
         {
             // Any rule other than "0" adds start and end dates as yyyy-MM-dd. A date that cannot
@@ -1059,6 +1058,7 @@ public class WebAPIService : System.Web.Services.WebService
         {
 
         }
+        objDeviceCommand.DeviceCommand = objDeviceCommand.DeviceCommand + "\n";
         objDeviceCommand.Type = "Add User";
         string CommandExecutedTime = "1900-01-01";
         var currentDateTime = DateAndTime.Now;
@@ -1532,11 +1532,11 @@ public class WebAPIService : System.Web.Services.WebService
                     // joined before decryption. Otherwise it comes from the Bio column.
                     if (DatabaseConnection.DBTypeCode == "123")
                     {
-                        decryptedBio = Encryption64.Decrypt(totalFaceBio, "<bio-decryption-key>");
+                        decryptedBio = Encryption64.Decrypt(totalFaceBio, "YOUR_ENCRYPTION_KEY");
                     }
                     else
                     {
-                        decryptedBio = Encryption64.Decrypt(Conversions.ToString(objMAIFACEdatatable.Rows[0]["Bio"]), "<bio-decryption-key>");
+                        decryptedBio = Encryption64.Decrypt(Conversions.ToString(objMAIFACEdatatable.Rows[0]["Bio"]), "YOUR_ENCRYPTION_KEY");
                     }
                     string strFaceTemplate = decryptedBio;
                     // An empty decrypted template leaves the payload ending at "0;".
