@@ -440,3 +440,78 @@ ALTER TABLE Employees ADD COLUMN IF NOT EXISTS WeeklyOff2 VARCHAR(10) NOT NULL D
 -- The first day of the attendance month, and punches closer than this many minutes count once.
 ALTER TABLE MasterSettings ADD COLUMN IF NOT EXISTS AttendanceYearStartDate VARCHAR(2) NOT NULL DEFAULT '1';
 ALTER TABLE MasterSettings ADD COLUMN IF NOT EXISTS MinDiffBetweenTwoPunch INT NOT NULL DEFAULT 5;
+-- Summary, payroll and employee detail reports (issue G). Flags that the pages test as "=-1" hold -1 for true.
+ALTER TABLE Employees ADD COLUMN IF NOT EXISTS DOB DATE NULL;
+-- The month (1-12) in which the attendance year begins, on AttendanceYearStartDate.
+ALTER TABLE MasterSettings ADD COLUMN IF NOT EXISTS AttendanceYearStartMonth VARCHAR(2) NOT NULL DEFAULT '1';
+-- An employee's own allowance of a leave type in a year; without a row the type's YearlyLimit holds.
+CREATE TABLE IF NOT EXISTS EmployeeLeaveSummary (
+  EmployeeId INT NOT NULL,
+  LeaveYear VARCHAR(4) NOT NULL,
+  LeaveTypeId INT NOT NULL,
+  AllowedLeaves DOUBLE NOT NULL DEFAULT 0,
+  PRIMARY KEY (EmployeeId, LeaveYear, LeaveTypeId)
+);
+-- PaymentType 'Bank Transfer' puts the employee on the bank transfer statement.
+CREATE TABLE IF NOT EXISTS EmployeePayDetails (
+  EmployeeId INT PRIMARY KEY,
+  PANCardNumber VARCHAR(50) NOT NULL DEFAULT '',
+  PFNumber VARCHAR(50) NOT NULL DEFAULT '',
+  ESICNumber VARCHAR(50) NOT NULL DEFAULT '',
+  PaymentType VARCHAR(50) NOT NULL DEFAULT 'Cash',
+  BankName VARCHAR(200) NOT NULL DEFAULT '',
+  BankAccountNumber VARCHAR(50) NOT NULL DEFAULT ''
+);
+-- A month's payroll of an employee (amounts; OTHours in hours, AbsentDays and LWOPDays in days),
+-- with further earnings and deductions beside it.
+CREATE TABLE IF NOT EXISTS PaySlips (
+  PaySlipRecordId INT AUTO_INCREMENT PRIMARY KEY,
+  EmployeeId INT NOT NULL,
+  PayYear INT NOT NULL,
+  PayMonth INT NOT NULL,
+  Basic DOUBLE NOT NULL DEFAULT 0, HRA DOUBLE NOT NULL DEFAULT 0, DA DOUBLE NOT NULL DEFAULT 0,
+  Conveyance DOUBLE NOT NULL DEFAULT 0, OTHours DOUBLE NOT NULL DEFAULT 0, OTPerHour DOUBLE NOT NULL DEFAULT 0,
+  TotalOT DOUBLE NOT NULL DEFAULT 0, TDS DOUBLE NOT NULL DEFAULT 0, PF DOUBLE NOT NULL DEFAULT 0,
+  PT DOUBLE NOT NULL DEFAULT 0, ESIC DOUBLE NOT NULL DEFAULT 0, PFEmployerContribution DOUBLE NOT NULL DEFAULT 0,
+  ESICEmployerContribution DOUBLE NOT NULL DEFAULT 0, AbsentDays DOUBLE NOT NULL DEFAULT 0,
+  LWOPDays DOUBLE NOT NULL DEFAULT 0, LOPPerDay DOUBLE NOT NULL DEFAULT 0, TotalLOP DOUBLE NOT NULL DEFAULT 0,
+  UNIQUE KEY (EmployeeId, PayYear, PayMonth)
+);
+CREATE TABLE IF NOT EXISTS PaySlipEarnings (
+  PaySlipEarningId INT AUTO_INCREMENT PRIMARY KEY,
+  PaySlipRecordId INT NOT NULL,
+  EarningType VARCHAR(100) NOT NULL DEFAULT '',
+  Amount DOUBLE NOT NULL DEFAULT 0,
+  KEY (PaySlipRecordId)
+);
+CREATE TABLE IF NOT EXISTS PaySlipDeductions (
+  PaySlipDeductionId INT AUTO_INCREMENT PRIMARY KEY,
+  PaySlipRecordId INT NOT NULL,
+  DeductionType VARCHAR(100) NOT NULL DEFAULT '',
+  Amount DOUBLE NOT NULL DEFAULT 0,
+  KEY (PaySlipRecordId)
+);
+-- Loans and salary advances (IsSalaryAdvance -1), repaid month by month.
+CREATE TABLE IF NOT EXISTS Loans (
+  LoanId INT AUTO_INCREMENT PRIMARY KEY,
+  EmployeeId INT NOT NULL,
+  LoanDate DATE NOT NULL,
+  IsSalaryAdvance INT NOT NULL DEFAULT 0,
+  TotalAmount DOUBLE NOT NULL DEFAULT 0
+);
+CREATE TABLE IF NOT EXISTS LoanRepayments (
+  LoanRepaymentId INT AUTO_INCREMENT PRIMARY KEY,
+  LoanId INT NOT NULL,
+  RepaymentYear INT NOT NULL,
+  RepaymentMonth INT NOT NULL,
+  TotalAmount DOUBLE NOT NULL DEFAULT 0,
+  IsAutoDeduct INT NOT NULL DEFAULT -1,
+  KEY (LoanId)
+);
+-- The shift roster: an employee's shift on a day, in place of the employee's own shift.
+CREATE TABLE IF NOT EXISTS EmployeeShifts (
+  EmployeeId INT NOT NULL,
+  ShiftDate DATE NOT NULL,
+  ShiftId INT NOT NULL,
+  PRIMARY KEY (EmployeeId, ShiftDate)
+);

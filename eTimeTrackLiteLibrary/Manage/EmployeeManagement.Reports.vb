@@ -5,7 +5,7 @@ Namespace Manage
     Partial Public Class EmployeeManagement
         ''' <summary>Each employee with the names of their company, department and category, and their company's logo.</summary>
         Friend Const EmployeeSelect As String = "SELECT e.EmployeeId, e.EmployeeCode, e.EmployeeName, e.EmployeeCodeInDevice, e.CompanyId, e.DepartmentId, e.CategoryId, " &
-            "e.Gender, e.Status, e.DOJ, e.DOR, e.Designation, e.Location, e.Grade, e.Team, e.EmployementType, e.ContactNo, e.ShiftId, e.WeeklyOff1, e.WeeklyOff2, " &
+            "e.Gender, e.Status, e.Status EmployeesStatus, e.DOB, e.DOJ, e.DOR, e.Designation, e.Location, e.Grade, e.Team, e.EmployementType, e.ContactNo, e.ShiftId, e.WeeklyOff1, e.WeeklyOff2, " &
             "IFNULL(c.CompanyFName,'') CompanyFName, IFNULL(c.CompanySName,'') CompanySName, IFNULL(c.CompanyAddress,'') CompanyAddress, c.Logo, IFNULL(c.IsInvisible,0) IsInvisible, " &
             "IFNULL(d.DepartmentFName,'') DepartmentFName, IFNULL(d.DepartmentSName,'') DepartmentSName, IFNULL(g.CategoryFName,'') CategoryFName, IFNULL(g.CategorySName,'') CategorySName " &
             "FROM Employees e LEFT JOIN Companies c ON c.CompanyId=e.CompanyId LEFT JOIN Departments d ON d.DepartmentId=e.DepartmentId LEFT JOIN Categories g ON g.CategoryId=e.CategoryId"
@@ -42,7 +42,7 @@ Namespace Manage
                         .Location = CStr(row("Location")), .Grade = CStr(row("Grade")), .Team = CStr(row("Team")), .Gender = CStr(row("Gender")), .Status = CStr(row("Status")),
                         .EmployementType = CStr(row("EmployementType")), .CompanyAddress = CStr(row("CompanyAddress")),
                         .CompanyLogo = If(IsDBNull(row("Logo")), "", Convert.ToBase64String(CType(row("Logo"), Byte()))),
-                        .DOJ = If(IsDBNull(row("DOJ")), Date.MinValue, CDate(row("DOJ"))), .DOR = If(IsDBNull(row("DOR")), Date.MaxValue.Date, CDate(row("DOR")))})
+                        .DOB = If(IsDBNull(row("DOB")), New Date(1900, 1, 1), CDate(row("DOB"))), .DOJ = If(IsDBNull(row("DOJ")), Date.MinValue, CDate(row("DOJ"))), .DOR = If(IsDBNull(row("DOR")), Date.MaxValue.Date, CDate(row("DOR")))})
                 Next
             Catch ex As Exception
                 objError.Message = ex.Message

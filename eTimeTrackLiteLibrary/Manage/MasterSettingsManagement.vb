@@ -20,6 +20,7 @@ Namespace Manage
                 objMasterSettings.IsAlphaNumericEmployeeCode = CInt(row("IsAlphaNumericEmployeeCode")) <> 0
                 objMasterSettings.IsEmpCodeAndEmpCodeInDeviceIsSame = CInt(row("IsEmpCodeAndEmpCodeInDeviceIsSame")) <> 0
                 objMasterSettings.AttendanceYearStartDate = CStr(row("AttendanceYearStartDate"))
+                objMasterSettings.AttendanceYearStartMonth = CStr(row("AttendanceYearStartMonth"))
                 objMasterSettings.MinDiffBetweenTwoPunch = CInt(row("MinDiffBetweenTwoPunch"))
             Catch ex As Exception
                 objError.Message = ex.Message
