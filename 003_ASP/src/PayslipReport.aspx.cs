@@ -25,7 +25,7 @@ public partial class Reports_SummaryReport : System.Web.UI.Page
         // The filter is built from the raw EmployeeId value. Only rows in their current state are
         // included, so deleted rows are skipped.
         DataView SourceTable = new DataView(SourceDataset.Tables[0], "EmployeeId=" + ObjEmployee.EmployeeId, "", DataViewRowState.CurrentRows);
-        Utilities.DateFormat Datef = new Utilities.DateFormat();
+        var Datef = new eTimeTrackLiteLibrary.Utilities.DateFormat();
         ErrorObj objError = new ErrorObj();
 
         if (SourceTable.Count > 0)

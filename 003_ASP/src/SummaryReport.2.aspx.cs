@@ -6,19 +6,13 @@ using System.Collections.Generic;
 using System.Data;
 using System.Web;
 using Microsoft.VisualBasic;
-using DrameTec.Calendar2;
-using ClsLibBALDataType;
 using System.Web.Mail;
 using DrameTec.Window;
-using ClsLibBAL;
-using ClsLibRFIDWebCommon;
 using eTimeTrackLiteLibrary.Data.Common;
 using eTimeTrackLiteLibrary.Utilities;
 using eTimeTrackLiteLibrary.Data;
 using eTimeTrackLiteLibrary.Manage;
 using eTimeTrackLiteLibrary.Data.Master;
-using WebControlCaptcha;
-using DrameTec.TreeView;
 using Microsoft.Reporting.WebForms;
 #endregion "System Defined NameSpaces"
 
@@ -277,7 +271,7 @@ public partial class Reports_SummaryReport : System.Web.UI.Page
         string DaysOnWhichWeekEndWorked = "";
 
 
-        DateFormat objDateTime = new DateFormat();
+        var objDateTime = new eTimeTrackLiteLibrary.Utilities.DateFormat();
 
         bool DetailsPresent = false;
         DataView dv = new DataView(dsSource.Tables[0], "EmployeeId=" + objEmployee.EmployeeId.ToString(), "", DataViewRowState.CurrentRows);
@@ -460,7 +454,7 @@ public partial class Reports_SummaryReport : System.Web.UI.Page
         DateTime TempDate = Fromdate;
         double TotalPresent = 0;
         double TotalLeave = 0;
-        DateFormat objDateTime = new DateFormat();
+        var objDateTime = new eTimeTrackLiteLibrary.Utilities.DateFormat();
 
         bool DetailsPresent = false;
 

@@ -14,7 +14,7 @@ public partial class Reports_SummaryReport : System.Web.UI.Page, System.Web.Sess
         // Keeps only this employee's rows from the source table. Every figure below reads row 0,
         // so any further rows for the same employee are ignored.
         DataView dataView = new DataView(SourceDataset.Tables[0], "EmployeeId=" + ObjEmployee.EmployeeId, "", DataViewRowState.CurrentRows);
-        DateFormat objDateF = new DateFormat();
+        var objDateF = new eTimeTrackLiteLibrary.Utilities.DateFormat();
         ErrorObj eLIErrObj = new ErrorObj();
         // If the source has no row for the employee, no report row is added and the method only
         // disposes the view.
