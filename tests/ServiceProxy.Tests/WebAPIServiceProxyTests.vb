@@ -17,5 +17,6 @@ Public Class WebAPIServiceProxyTests
 
         Dim refused As Integer? = 0
         Assert.Equal("Unathorised User", proxy.AddEmployee("", "4711", "Proxy User", "", serial, "admin", "wrong", refused))
+        WebSession.Sql("DELETE FROM Devices WHERE SerialNumber=@SN", "@SN", serial)
     End Sub
 End Class

@@ -7,8 +7,11 @@ using Xunit;
 namespace Services.Tests
 {
     /// <summary>The integration service, WebAPIService.asmx: device commands, punches and imports.</summary>
-    public class WebAPIServiceTests
+    public class WebAPIServiceTests : IDisposable
     {
+        /// <summary>The devices a test registered go, so that they count against no licence limit.</summary>
+        public void Dispose() => Site.Sql("DELETE FROM Devices WHERE SerialNumber LIKE 'G%'");
+
         const string Service = "WebAPIService.asmx";
         static readonly object[] Admin = { "UserName", "admin", "UserPassword", "admin" };
 

@@ -7,8 +7,11 @@ using Xunit;
 namespace Services.Tests
 {
     /// <summary>The online downloader's service, WebService.asmx.</summary>
-    public class WebServiceTests
+    public class WebServiceTests : IDisposable
     {
+        /// <summary>The devices a test registered go, so that they count against no licence limit.</summary>
+        public void Dispose() => Site.Sql("DELETE FROM Devices WHERE SerialNumber LIKE 'G%'");
+
         const string Service = "WebService.asmx";
 
         [Fact]
