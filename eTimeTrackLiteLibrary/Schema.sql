@@ -440,3 +440,23 @@ ALTER TABLE Employees ADD COLUMN IF NOT EXISTS WeeklyOff2 VARCHAR(10) NOT NULL D
 -- The first day of the attendance month, and punches closer than this many minutes count once.
 ALTER TABLE MasterSettings ADD COLUMN IF NOT EXISTS AttendanceYearStartDate VARCHAR(2) NOT NULL DEFAULT '1';
 ALTER TABLE MasterSettings ADD COLUMN IF NOT EXISTS MinDiffBetweenTwoPunch INT NOT NULL DEFAULT 5;
+-- Special reports (issue F2). Work codes that devices send with a punch ("0" when none was
+-- chosen) and their names; IsCanteen marks the canteen's, whose punches are counted a day.
+CREATE TABLE IF NOT EXISTS WorkCodes (
+  WorkCodeId INT AUTO_INCREMENT PRIMARY KEY,
+  WorkCode VARCHAR(20) NOT NULL UNIQUE,
+  WorkCodeName VARCHAR(200) NOT NULL DEFAULT '',
+  IsCanteen INT NOT NULL DEFAULT 0
+);
+-- The custom OT report's multipliers and payroll transaction codes (one row).
+CREATE TABLE IF NOT EXISTS CustomOTSettings (
+  CustomOTSettingsId INT PRIMARY KEY,
+  NormalOTMultiplyBy VARCHAR(20) NOT NULL DEFAULT '1',
+  HolidayOTMultiplyBy VARCHAR(20) NOT NULL DEFAULT '1',
+  WeekOffOTMultiplyBy VARCHAR(20) NOT NULL DEFAULT '1',
+  WorkDurationTransactionCode VARCHAR(50) NOT NULL DEFAULT '',
+  NormalOTTransactionCode VARCHAR(50) NOT NULL DEFAULT '',
+  HolidayOTTransactionCode VARCHAR(50) NOT NULL DEFAULT '',
+  WeeklyOffOTTransactionCode VARCHAR(50) NOT NULL DEFAULT ''
+);
+INSERT IGNORE INTO CustomOTSettings (CustomOTSettingsId) VALUES (1);
