@@ -619,6 +619,9 @@ Partial Class Reports_SpecialReports
         Dim TargetDataset As New AttendanceDetails
         Dim objEmployee As New eTimeTrackLiteLibrary.Data.Master.Employee
 
+        ' Deletes the stored attendance for this filter and range, then calculates it again
+        ' employee by employee. This writes to the database.
+        calculateAttendance(FromDate, ToDate, FilterExpression)
         LoadReportData(FilterExpression, FromDate, ToDate, ObjSourceDataset)
         If ObjSourceDataset.Tables.Count = 0 Then
             DisplayMessageBox("No Record Exists.")
@@ -640,9 +643,6 @@ Partial Class Reports_SpecialReports
             End If
         End If
 
-        ' Deletes the stored attendance for this filter and range, then calculates it again
-        ' employee by employee. This writes to the database.
-        calculateAttendance(FromDate, ToDate, FilterExpression)
 
 
         ' Any exception ends the loop quietly. Rows already added remain in the report.
@@ -2221,7 +2221,7 @@ Partial Class Reports_SpecialReports
                     If ActualOutTime > ActualInTime Then
                         ActualInTime = DateAdd(DateInterval.Day, 1, ActualInTime)
                     End If
-                    Dim OutDurationOut As Integer = Math.Abs(DateDiff(DateInterval.Minute, ActualOutTime, ActualInTime, FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - CInt(dvAttendance(0)("Break1Duration")) - CInt(dvAttendance(0)("Break2Duration"))
+                    Dim OutDurationOut As Integer = Math.Abs(DateDiff(DateInterval.Minute, ActualOutTime, ActualInTime, Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)) - CInt(dvAttendance(0)("Break1Duration")) - CInt(dvAttendance(0)("Break2Duration"))
 
                     If OutDurationOut > CInt(dvAttendance(0)("Duration")) Then
 

@@ -19,11 +19,19 @@ namespace DrameTec.Window
             set { ViewState["VisibleOnLoad"] = value; }
         }
 
+        /// <summary>The box's height in pixels ("" for as high as its contents).</summary>
+        public string Height
+        {
+            get { return (string)ViewState["Height"] ?? ""; }
+            set { ViewState["Height"] = value; }
+        }
+
         protected override void Render(HtmlTextWriter writer)
         {
             writer.AddAttribute(HtmlTextWriterAttribute.Id, ClientID);
             writer.AddAttribute(HtmlTextWriterAttribute.Class, "window");
             if (!VisibleOnLoad) writer.AddStyleAttribute(HtmlTextWriterStyle.Display, "none");
+            if (Height != "") writer.AddStyleAttribute(HtmlTextWriterStyle.Height, Height + "px");
             writer.RenderBeginTag(HtmlTextWriterTag.Div);
             if (Title != "")
             {
