@@ -55,7 +55,7 @@ Public Class ReportPagesTests
     Public Sub New(data As ReportData)
     End Sub
 
-    Private Shared Function Fields(ParamArray pairs As String()) As Dictionary(Of String, String)
+    Friend Shared Function Fields(ParamArray pairs As String()) As Dictionary(Of String, String)
         Dim result As New Dictionary(Of String, String)
         For i As Integer = 0 To pairs.Length - 2 Step 2
             result(pairs(i)) = pairs(i + 1)
@@ -63,7 +63,7 @@ Public Class ReportPagesTests
         Return result
     End Function
 
-    Private Shared Function SignIn(login As String, password As String) As WebSession
+    Friend Shared Function SignIn(login As String, password As String) As WebSession
         Dim browser As New WebSession()
         browser.Get("Default.aspx")
         browser.Post(Fields("txt_LoginName", login, "Txt_Password", password, "Btn_Ok", "Login"))
@@ -87,7 +87,7 @@ Public Class ReportPagesTests
     End Function
 
     ''' <summary>The rows of a sheet of an Excel report (title, parameters, then the columns' row) by column.</summary>
-    Private Shared Function Sheet(xml As String, name As String) As List(Of Dictionary(Of String, String))
+    Friend Shared Function Sheet(xml As String, name As String) As List(Of Dictionary(Of String, String))
         Dim ns As XNamespace = "urn:schemas-microsoft-com:office:spreadsheet"
         Dim rows = XDocument.Parse(xml).Root.Elements(ns + "Worksheet").First(Function(w) w.Attribute(ns + "Name").Value = name).
             Descendants(ns + "Row").Select(Function(r) r.Elements(ns + "Cell").Select(Function(c) c.Value).ToArray()).ToList()
