@@ -617,3 +617,17 @@ CREATE TABLE IF NOT EXISTS CustomOTSettings (
   WeeklyOffOTTransactionCode VARCHAR(50) NOT NULL DEFAULT ''
 );
 INSERT IGNORE INTO CustomOTSettings (CustomOTSettingsId) VALUES (1);
+-- Employee pages (issue J). Employees' other details and shift roster; whether a day's overtime is
+-- paid (-1); the permissions of the employee list and of the photo import.
+ALTER TABLE Employees ADD COLUMN IF NOT EXISTS ShiftRoaster VARCHAR(100) NOT NULL DEFAULT '';
+ALTER TABLE Employees ADD COLUMN IF NOT EXISTS FatherName VARCHAR(200) NOT NULL DEFAULT '';
+ALTER TABLE Employees ADD COLUMN IF NOT EXISTS MotherName VARCHAR(200) NOT NULL DEFAULT '';
+ALTER TABLE Employees ADD COLUMN IF NOT EXISTS PlaceOfBirth VARCHAR(200) NOT NULL DEFAULT '';
+ALTER TABLE Employees ADD COLUMN IF NOT EXISTS Nomenee1 VARCHAR(200) NOT NULL DEFAULT '';
+ALTER TABLE Employees ADD COLUMN IF NOT EXISTS Nomenee2 VARCHAR(200) NOT NULL DEFAULT '';
+ALTER TABLE Employees ADD COLUMN IF NOT EXISTS ResidentialAddress VARCHAR(500) NOT NULL DEFAULT '';
+ALTER TABLE Employees ADD COLUMN IF NOT EXISTS PermanentAddress VARCHAR(500) NOT NULL DEFAULT '';
+ALTER TABLE Employees ADD COLUMN IF NOT EXISTS BloodGroup VARCHAR(10) NOT NULL DEFAULT '';
+ALTER TABLE Employees ADD COLUMN IF NOT EXISTS Remarks VARCHAR(500) NOT NULL DEFAULT '';
+ALTER TABLE AttendanceLogs ADD COLUMN IF NOT EXISTS IsOTPayable INT NOT NULL DEFAULT -1;
+INSERT IGNORE INTO UserPermissions (UserId, PermissionName) VALUES (1, 'EmployeeManagement'), (1, 'ImportEmployeeBioPhotos');

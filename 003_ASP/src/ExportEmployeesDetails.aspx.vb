@@ -88,7 +88,7 @@ Partial Class Utilities_ExportEmployeesDetails
         Dim ds As New DataSet
         Dim strHeader As String = ""
         ' Date cells in the CSV use the short date pattern of the request culture.
-        Dim CSDateFormat As String = Globalization.CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern
+        Dim CSDateFormat As String = System.Globalization.CultureInfo.CurrentCulture.DateTimeFormat.ShortDatePattern
         If (Request.QueryString(0) = 2) Then
             Manage.EmployeeManagement.GetEmployeeDetailsForExportOther(ds, CType(Session("LoginUser"), Admin.User).CompanyIdList, CType(Session("LoginUser"), Admin.User).AccessInvisible, errorObj)
             ' strHeader also serves as the CSV buffer. This header is its first line, and every

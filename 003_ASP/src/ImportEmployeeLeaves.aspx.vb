@@ -161,7 +161,7 @@ Partial Class Utilities_ImportEmployeeLeaves
         Dim allData As String() = System.IO.File.ReadAllLines(strFileName)
         Dim RowIndex As Integer = allData.Length - 1
         Try
-            Dim ProcessorType As String = System.Environment.GetEnvironmentVariable("PROCESSOR_ARCHITECTURE")
+            Dim ProcessorType As String = If(System.Environment.GetEnvironmentVariable("PROCESSOR_ARCHITECTURE"), "")
             Dim ProviderType As String
             ' "AMD64" contains "64" at index 3 and gets the ACE provider, while "x86" gives -1 and
             ' falls back to Jet.

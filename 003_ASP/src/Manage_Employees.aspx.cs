@@ -141,11 +141,11 @@ public partial class Manage_Employees : System.Web.UI.Page
 									string face;
 									if (Operators.CompareString(DatabaseConnection.DBTypeCode, "123", TextCompare: false) == 0)
 									{
-										face = Encryption64.Decrypt(faceBio, "ENCRYPTION_KEY");
+										face = Encryption64.Decrypt(faceBio, "YOUR_ENCRYPTION_KEY");
 									}
 									else
 									{
-										face = Encryption64.Decrypt(Conversions.ToString(item4["Bio"]), "ENCRYPTION_KEY");
+										face = Encryption64.Decrypt(Conversions.ToString(item4["Bio"]), "YOUR_ENCRYPTION_KEY");
 									}
 									string fid = "";
 									string fp = "";

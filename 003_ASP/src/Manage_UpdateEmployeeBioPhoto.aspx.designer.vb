@@ -101,7 +101,7 @@ Partial Public Class Manage_UpdateEmployeeBioPhoto
     '''</remarks>
     Protected Shadows ReadOnly Property ApplicationInstance() As Global.System.Web.HttpApplication
         Get
-            Return CType(MyBase.ApplicationInstance, Global.System.Web.HttpApplication)
+            Return CType(Me.Context.ApplicationInstance, Global.System.Web.HttpApplication)
         End Get
     End Property
 End Class

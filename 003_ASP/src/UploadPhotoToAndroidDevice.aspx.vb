@@ -105,7 +105,7 @@ Partial Public Class UploadPhotoToAndroidDevice
 
                     ImageString = plateEncodePath
                     Dim encodString As String = ImageString
-                    tempBioTemplate = Encryption64.Encrypt(encodString, "ENCRYPTION_KEY_PLACEHOLDER")
+                    tempBioTemplate = Encryption64.Encrypt(encodString, "YOUR_ENCRYPTION_KEY")
                     test.Biotype = "Face"
                     test.Version = imageextension
                     test.BiodataIndex = _deviceType

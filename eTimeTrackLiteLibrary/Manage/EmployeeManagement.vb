@@ -15,7 +15,7 @@ Namespace Manage
             End Try
         End Sub
 
-        ''' <summary>Signs an employee in by login name and password; EmployeeId stays 0 when they don't match.</summary>
+        ''' <summary>Signs an employee in by login name and password, with the departments they head; EmployeeId stays 0 when they don't match.</summary>
         Public Shared Sub GetEmployeeLoginDetails(ByRef objEmployee As Employee, ByRef objError As ErrorObj)
             Try
                 Dim rows As DataTable = DatabaseConnection.GetTable("SELECT EmployeeId, EmployeeCode, EmployeeName, CompanyId, Email FROM Employees WHERE LoginName=@Login AND LoginPassword=@Password", "@Login", objEmployee.LoginName, "@Password", objEmployee.LoginPassword)
@@ -26,6 +26,7 @@ Namespace Manage
                 objEmployee.EmployeeName = CStr(row("EmployeeName"))
                 objEmployee.CompanyId = CInt(row("CompanyId"))
                 objEmployee.Email = CStr(row("Email"))
+                MobileServiceManagement.GetEmployeeDepartmentsList(objEmployee, objError)
             Catch ex As Exception
                 objError.Message = ex.Message
             End Try

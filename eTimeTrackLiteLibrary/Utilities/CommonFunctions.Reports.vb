@@ -4,10 +4,10 @@ Imports System.Web.UI.WebControls
 Namespace Utilities
     ''' <summary>Date checks and the day, month and year lists of the report pages (values unpadded: "5", "3", "2024").</summary>
     Partial Public Class CommonFunctions
-        ''' <summary>True when the text is a real date written yyyy-M-d.</summary>
+        ''' <summary>True when the text is a real date written yyyy-M-d, or a time of one, yyyy-M-d H:mm.</summary>
         Public Shared Function ValidateTime(strDate As String) As Boolean
             Dim value As Date
-            Return Date.TryParseExact(strDate, "yyyy-M-d", CultureInfo.InvariantCulture, DateTimeStyles.None, value)
+            Return Date.TryParseExact(strDate, {"yyyy-M-d", "yyyy-M-d H:mm"}, CultureInfo.InvariantCulture, DateTimeStyles.None, value)
         End Function
 
         Public Shared Sub LoadCalender(YearList As DropDownList, MonthList As DropDownList, DayList As DropDownList)

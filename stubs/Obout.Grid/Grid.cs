@@ -1,6 +1,7 @@
 // Stand-in for obout's Obout.Grid (Grid, Column, GridTemplate), which is not in the repo: an HTML
 // table of the bound rows, a page at a time, with a check box a row whose records come back as
-// SelectedRecords, delete buttons (DeleteCommand, then Rebind), paging (Rebind) and RowDataBound.
+// SelectedRecords, delete buttons (DeleteCommand, then Rebind), paging (Rebind) and RowDataBound;
+// a form field "<ID>$insert" posts the fields "<ID>$rec$<field>" as a record to InsertCommand.
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -67,11 +68,13 @@ namespace Obout.Grid
         private readonly List<Column> columns = new List<Column>();
         private readonly List<GridTemplate> templates = new List<GridTemplate>();
         private ArrayList selected = new ArrayList();
-        private Hashtable deleted;
+        private Hashtable deleted, inserted;
         private bool paged;
 
         public event GridRowEventHandler RowDataBound;
         public event GridRecordEventHandler DeleteCommand;
+        /// <summary>A record added or edited in the page's form; its "Error" text is shown as the delete's is.</summary>
+        public event GridRecordEventHandler InsertCommand;
         public event EventHandler Rebind;
 
         [PersistenceMode(PersistenceMode.InnerProperty)]
@@ -215,17 +218,19 @@ namespace Obout.Grid
             selected = new ArrayList((postCollection.GetValues(UniqueID + "$sel") ?? new string[0])
                 .SelectMany(v => v.Split(',')).Select(v => int.TryParse(v, out int i) && i >= 0 && i < records.Count ? records[i] : null).Where(r => r != null).ToList());
             deleted = record("delete");
+            inserted = postCollection[UniqueID + "$insert"] == null ? null : new Hashtable(postCollection.AllKeys.Where(k => k != null && k.StartsWith(UniqueID + "$rec$"))
+                .ToDictionary(k => k.Substring(UniqueID.Length + 5), k => (object)postCollection[k]));
             if (int.TryParse(postCollection[UniqueID + "$page"], out int page)) { CurrentPageIndex = page; paged = true; }
             Message = "";
-            return deleted != null || paged;
+            return deleted != null || inserted != null || paged;
         }
 
         public void RaisePostDataChangedEvent()
         {
-            if (deleted != null)
+            if (deleted != null || inserted != null)
             {
-                var e = new GridRecordEventArgs(deleted);
-                DeleteCommand?.Invoke(this, e);
+                var e = new GridRecordEventArgs(deleted ?? inserted);
+                (deleted != null ? DeleteCommand : InsertCommand)?.Invoke(this, e);
                 Message = Convert.ToString(e.Record["Error"]);
                 selected = new ArrayList();
             }
