@@ -199,7 +199,7 @@ Partial Class Utilities_ExportEmployeesDetails
                     lbl_Error.Text = "No Employees Found"
                 End If
             End If
-        Catch ex As Exception
+        Catch ex As Exception When Not TypeOf ex Is Threading.ThreadAbortException
             lbl_Error.Text = ex.ToString
         End Try
     End Sub

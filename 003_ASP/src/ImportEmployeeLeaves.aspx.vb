@@ -138,7 +138,7 @@ Partial Class Utilities_ImportEmployeeLeaves
         Dim filename As String = fleup_Employee.PostedFile.FileName
         NewFileName = Path.GetFileName(filename)
         strFileName = savePath + "\" + NewFileName
-        Dim baseFolder As String = Path.GetFullPath(savePath).TrimEnd("\"c) + "\"
+        Dim baseFolder As String = Path.GetFullPath(savePath).TrimEnd("\"c) + Path.DirectorySeparatorChar
         ' The saved file must resolve to a name directly inside App_Docs; an empty name, a path
         ' outside the folder or the folder itself is rejected before anything is written.
         If NewFileName = "" OrElse Not Path.GetFullPath(strFileName).StartsWith(baseFolder, StringComparison.OrdinalIgnoreCase) _
@@ -175,6 +175,8 @@ Partial Class Utilities_ImportEmployeeLeaves
                 ' The sheet must be named EmployeeList; IMEX=1 makes the driver read mixed-type
                 ' columns as text.
                 Dim cnnStr As String = "provider=" + ProviderType + ";Data Source='" + strFileName + "';Extended Properties='Excel 8.0;Imex=1;';"
+                ' Mono's OleDb classes throw even from their finalizers, which ends the process: none is made there.
+                If Type.GetType("Mono.Runtime") IsNot Nothing Then Throw New NotSupportedException("OleDb is not implemented in Mono.")
                 Dim cnn As New OleDb.OleDbConnection(cnnStr)
                 Dim daExcel As New OleDb.OleDbDataAdapter("select * from [EmployeeList$]", cnn)
                 daExcel.TableMappings.Add("Table", "Net-informations.com")

@@ -11,6 +11,11 @@ Public Class WebSession
     Public Shared ReadOnly BaseUrl As String = If(Environment.GetEnvironmentVariable("SITE_URL"), "http://127.0.0.1:8080/")
     Private ReadOnly client As New HttpClient(New HttpClientHandler() With {.CookieContainer = New CookieContainer()}) With {.BaseAddress = New Uri(BaseUrl)}
     Public Property Url As String
+
+    ''' <summary>Named as a browser names itself (some controls read the User-Agent).</summary>
+    Public Sub New()
+        client.DefaultRequestHeaders.UserAgent.ParseAdd("Mozilla/5.0 (WebSession)")
+    End Sub
     Public Property Html As String
 
     Public Function [Get](path As String) As String
@@ -29,6 +34,36 @@ Public Class WebSession
         ' Encoded here: FormUrlEncodedContent refuses a field as long as a big page's view state.
         Dim body As String = String.Join("&", form.Select(Function(f) WebUtility.UrlEncode(f.Key) & "=" & WebUtility.UrlEncode(f.Value)))
         Return Store(client.PostAsync(Url, New StringContent(body, System.Text.Encoding.UTF8, "application/x-www-form-urlencoded")).Result)
+    End Function
+
+    ''' <summary>The current page's hidden fields with the given fields.</summary>
+    Private Function FormOf(fields As Dictionary(Of String, String)) As Dictionary(Of String, String)
+        Dim form As New Dictionary(Of String, String)
+        For Each m As Match In Regex.Matches(Html, "<input[^>]*type=""hidden""[^>]*name=""([^""]+)""[^>]*value=""([^""]*)""")
+            form(m.Groups(1).Value) = WebUtility.HtmlDecode(m.Groups(2).Value)
+        Next
+        For Each field In fields
+            form(field.Key) = field.Value
+        Next
+        Return form
+    End Function
+
+    ''' <summary>Posts the current page's form as multipart data with the files (field name, file name, bytes).</summary>
+    Public Function PostFiles(fields As Dictionary(Of String, String), ParamArray files As Tuple(Of String, String, Byte())()) As String
+        Dim content As New MultipartFormDataContent()
+        For Each field In FormOf(fields)
+            content.Add(New StringContent(field.Value), field.Key)
+        Next
+        For Each file In files
+            content.Add(New ByteArrayContent(file.Item3), file.Item1, file.Item2)
+        Next
+        Return Store(client.PostAsync(Url, content).Result)
+    End Function
+
+    ''' <summary>Posts the current page's form and answers the response's bytes (a download); the page stays the current one.</summary>
+    Public Function PostForBytes(fields As Dictionary(Of String, String)) As Byte()
+        Dim body As String = String.Join("&", FormOf(fields).Select(Function(f) WebUtility.UrlEncode(f.Key) & "=" & WebUtility.UrlEncode(f.Value)))
+        Return client.PostAsync(Url, New StringContent(body, System.Text.Encoding.UTF8, "application/x-www-form-urlencoded")).Result.Content.ReadAsByteArrayAsync().Result
     End Function
 
     Private Function Store(response As HttpResponseMessage) As String
