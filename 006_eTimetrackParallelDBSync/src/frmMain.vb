@@ -222,9 +222,7 @@ Public Class frmMain
         ' while one is still in progress.
         If UploadLogsrunningTest1 = False Then
             StartDownloading()
-            ' After each pass, the buttons and settings return to their idle state, but the timer
-            ' keeps running and the next tick syncs again.
-            StopDownloadingAttLogs()
+            ' The timer keeps running and the next tick syncs again; Stop stays enabled to end it.
         End If
 
     End Sub
