@@ -129,7 +129,7 @@ Public Class ParallelSyncTests
         Dim pin As String = "86" & (Environment.TickCount And &HFFFFF).ToString()
         Dim firsts As Date() = Enumerable.Range(0, 3).Select(Function(i) New Date(Now.Year, Now.Month, 1, 8, 0, 0).AddMonths(-i)).ToArray()
         Dim punches As String = String.Join(vbLf, firsts.Select(Function(d, i) pin & vbTab & d.ToString("yyyy-MM-dd HH:mm:ss") & vbTab & (i Mod 2)))
-        Manage.DeviceManagement.AddDeviceLogsForWebMonthwise(61, punches, False, New ErrorObj, Nothing, "")
+        Manage.DeviceManagement.AddDeviceLogsForWebMonthwise(-61, punches, False, New ErrorObj, Nothing, "")
 
         Dim copied = Function() CInt(Sql("SELECT COUNT(*) FROM " & Parallel & ".ParallelLogs"))
         Dim total As Integer = -1
@@ -155,7 +155,7 @@ Public Class ParallelSyncTests
         Finally
             Sql("DELETE FROM ParallelDatabaseDetails; INSERT INTO ParallelDatabaseDetails (ParallelDatabaseDetailsId) VALUES (1)")
         End Try
-        Assert.Equal(firsts(0).ToString("dd/MM/yyyy") & " I 61", Sql("SELECT CONCAT(PunchDate, ' ', Dir, ' ', Terminal) FROM " & Parallel & ".ParallelLogs WHERE EmpCode = @p0 AND PunchTime = @p1", pin, firsts(0)))
+        Assert.Equal(firsts(0).ToString("dd/MM/yyyy") & " I -61", Sql("SELECT CONCAT(PunchDate, ' ', Dir, ' ', Terminal) FROM " & Parallel & ".ParallelLogs WHERE EmpCode = @p0 AND PunchTime = @p1", pin, firsts(0)))
         Assert.Equal("O", Sql("SELECT Dir FROM " & Parallel & ".ParallelLogs WHERE EmpCode = @p0 AND PunchTime = @p1", pin, firsts(1)))
     End Sub
 
