@@ -251,7 +251,7 @@ Partial Public Class Manage_FTPCustomFormat
                     If (CDate(lastruntime).ToString("MM").Length = 1) Then
                         DRP_LastRunDateMM.SelectedValue = "0" & CDate(lastruntime).ToString("MM")
                     Else
-                        DRP_LastRunDateMM.SelectedValue = CDate(lastruntime).ToString("MM")
+                        DRP_LastRunDateMM.SelectedValue = CDate(lastruntime).Month
                     End If
                     DRP_LastRunDateYYYY.SelectedValue = CDate(lastruntime).ToString("yyyy")
                     drp_HHTime.SelectedValue = CDate(dailyruntime).ToString("HH")
@@ -269,7 +269,7 @@ Partial Public Class Manage_FTPCustomFormat
                     If (CDate(lastruntime).ToString("MM").Length = 1) Then
                         DRP_LastRunDateMM.SelectedValue = "0" & CDate(lastruntime).ToString("MM")
                     Else
-                        DRP_LastRunDateMM.SelectedValue = CDate(lastruntime).ToString("MM")
+                        DRP_LastRunDateMM.SelectedValue = CDate(lastruntime).Month
                     End If
                     DRP_LastRunDateYYYY.SelectedValue = CDate(lastruntime).ToString("yyyy")
                     drp_HHTime.SelectedValue = CDate(dailyruntime).ToString("HH")

@@ -60,7 +60,10 @@ Namespace Manage
         Public Shared Sub AddDeviceLogsForWebMonthwise(DeviceId As Integer, ByRef strData As String, ByRef isDirty As Boolean, ByRef objError As ErrorObj, objParallelDatabaseDetails As ParallelDatabaseDetails, SerialNumber As String)
             Try
                 For Each objLog As DeviceLogs In ParseAttendanceLogs(DeviceId, strData, Nothing)
-                    If InsertLog(objLog) Then isDirty = True
+                    If InsertLog(objLog) Then
+                        isDirty = True
+                        ExportToParallelDatabase(objParallelDatabaseDetails, objLog)
+                    End If
                 Next
             Catch ex As Exception
                 objError.Message = ex.Message

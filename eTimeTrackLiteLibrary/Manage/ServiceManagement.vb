@@ -126,7 +126,10 @@ Namespace Manage
         Public Shared Sub AddDeviceLogsForWebMonthwise(DeviceId As Integer, ByRef strData As String, ByRef isDirty As Boolean, ByRef objError As ErrorObj, objParallelDatabaseDetails As ParallelDatabaseDetails, sSource As String, SerialNumber As String, URL As String, MasterId As Integer, ByRef dictVerifyMode As Dictionary(Of String, String))
             Try
                 For Each objLog As DeviceLogs In DeviceManagement.ParseAttendanceLogs(DeviceId, strData, dictVerifyMode)
-                    If DeviceManagement.InsertLog(objLog) Then isDirty = True
+                    If DeviceManagement.InsertLog(objLog) Then
+                        isDirty = True
+                        DeviceManagement.ExportToParallelDatabase(objParallelDatabaseDetails, objLog)
+                    End If
                 Next
             Catch ex As Exception
                 objError.Message = ex.Message

@@ -45,8 +45,8 @@ Namespace Data.Master
         Public Property Out_Dir_txtbox_Value As String = ""
         Public Property BreakIn_txtbx_value As String = ""
         Public Property BreakOut_txtbx_value As String = ""
-        Public Property SqlStatus As String = ""
-        Public Property MSAccessStatus As String = ""
-        Public Property OracleStatus As String = ""
+        Public Property SqlStatus As String = "False"
+        Public Property MSAccessStatus As String = "False"
+        Public Property OracleStatus As String = "False"
     End Class
 End Namespace
