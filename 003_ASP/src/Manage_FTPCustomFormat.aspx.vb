@@ -579,9 +579,10 @@ Partial Public Class Manage_FTPCustomFormat
             End If
             ShowMessage("FTP connection success.")
         Catch ex As Exception
-            ' A "file not found" reply means the server accepted the login and only the probe file
-            ' is absent, so it is reported as a successful connection.
-            If ex.Message.ToLower().Contains("file not found") Then
+            ' A "file not found" reply (550; Mono words it "(550) 550 Failed to open file") means the
+            ' server accepted the login and only the probe file is absent, so it is reported as a
+            ' successful connection.
+            If ex.Message.ToLower().Contains("file not found") OrElse ex.Message.Contains("(550)") Then
                 ShowMessage("FTP connection success.")
             Else
                 ShowMessage(ex.Message)
