@@ -6,8 +6,10 @@ using Xunit;
 namespace Global.Tests
 {
     /// <summary>What devices push in the service mode is kept as dumps that Global's loop imports.</summary>
-    public class BackgroundImportTests
+    public class BackgroundImportTests : IDisposable
     {
+        public void Dispose() => Site.RemoveDevices();
+
         static string Tab(params string[] fields) => string.Join("\t", fields) + "\n";
 
         [Fact]

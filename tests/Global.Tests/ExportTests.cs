@@ -20,7 +20,7 @@ namespace Global.Tests
     /// servers .ci/run starts on 127.0.0.1: vsftpd and OpenSSH with the user "transfer" (password
     /// "transfer"), and MariaDB for the parallel database.
     /// </summary>
-    public class ExportTests
+    public class ExportTests : IDisposable
     {
         const string User = "transfer";
         static readonly string SiteRoot = Path.GetFullPath(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "../../../../../003_ASP/src"));
@@ -38,8 +38,16 @@ namespace Global.Tests
             public void Dispose() => Site.Sql($"DELETE FROM {table}; INSERT INTO {table} SELECT * FROM Kept{table}; DROP TABLE Kept{table}");
         }
 
+        /// <summary>Removes the devices and employees the test made: the trial's licence allows five devices.</summary>
+        public void Dispose()
+        {
+            Site.RemoveDevices();
+            foreach (string code in new[] { "SA", "SP", "PE" }.Select(prefix => prefix + Pin).Concat(new[] { $"8{Pin}1", $"8{Pin}2" }))
+                Site.Sql("DELETE FROM Employees WHERE EmployeeCode=@Code", "@Code", code);
+        }
+
         /// <summary>A new activated device (not device 1, which the P10/P20 export leaves out) posts punches ("yyyy-MM-dd HH:mm status") of pin; Global's loop imports them.</summary>
-        static string Push(string pin, params string[] punches)
+        string Push(string pin, params string[] punches)
         {
             string serial;
             do serial = Site.NewDevice(true); while (Convert.ToInt32(Site.Sql("SELECT DeviceId FROM Devices WHERE SerialNumber=@SN", "@SN", serial)) == 1);
@@ -141,7 +149,7 @@ namespace Global.Tests
         }
 
         /// <summary>An absent employee with this mobile number, no weekly off, and one present (punched today) with the number after it.</summary>
-        static void AbsentAndPresentEmployees(string number)
+        void AbsentAndPresentEmployees(string number)
         {
             Site.Sql("INSERT INTO Employees (EmployeeCode, EmployeeName, EmployeeCodeInDevice, ContactNo, WeeklyOff1) VALUES (@Code, 'Sam Absent', @Code, @No, ''), (@Code2, 'Pat Present', @Code2, @No2, '')",
                 "@Code", "SA" + Pin, "@No", number, "@Code2", "SP" + Pin, "@No2", number + "1");

@@ -35,6 +35,9 @@ namespace Global.Tests
             return serial;
         }
 
+        /// <summary>Removes the devices NewDevice made, after a test: the trial's licence allows five devices.</summary>
+        public static void RemoveDevices() => Sql("DELETE FROM Devices WHERE SerialNumber LIKE 'G__________'");
+
         /// <summary>Waits up to 60 s for Global's background loop to make the query answer non-null.</summary>
         public static object Eventually(string statement, params object[] parameters)
         {

@@ -4,6 +4,7 @@ Imports Xunit
 ' The device endpoints as a device talks to them. One class, so that the processing mode that
 ' some tests set is not changed under another.
 Public Class DevicePushTests
+    Implements IDisposable
     Private Shared ReadOnly Client As New HttpClient() With {.BaseAddress = New Uri(WebSession.BaseUrl)}
 
     ''' <summary>Registers a device with a new serial number; an activated one carries its code.</summary>
@@ -14,6 +15,11 @@ Public Class DevicePushTests
         WebSession.Sql("INSERT INTO Devices (SerialNumber, TransactionStamp, TimeZone, ActivationCode) VALUES (@SN, '12', '60', @Code)", "@SN", serial, "@Code", code)
         Return serial
     End Function
+
+    ''' <summary>Removes the devices NewDevice made: the trial's licence allows five devices.</summary>
+    Public Sub Dispose() Implements IDisposable.Dispose
+        WebSession.Sql("DELETE FROM Devices WHERE SerialNumber LIKE 'T__________'")
+    End Sub
 
     Private Shared Function Post(path As String, body As String) As String
         Return Client.PostAsync(path, New StringContent(body)).Result.Content.ReadAsStringAsync().Result
