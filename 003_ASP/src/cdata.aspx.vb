@@ -546,7 +546,7 @@ Partial Public Class cdata
 
             Dim strConnection As String = ""
             Dim strDriverName As String = ""
-            Dim password As String = eTimeTrackLiteLibrary.Utilities.Encryption64.Decrypt(objParallelDatabaseDetails.DatabasePassword, "ENCRYPTION_KEY_PLACEHOLDER")
+            Dim password As String = eTimeTrackLiteLibrary.Utilities.Encryption64.Decrypt(objParallelDatabaseDetails.DatabasePassword, "YOUR_ENCRYPTION_KEY")
             If objParallelDatabaseDetails.DatabaseType = "Oracle" Then
                 strDriverName = "OraOLEDB.Oracle"
                 strConnection = "(DESCRIPTION=(ADDRESS_LIST=(ADDRESS=(PROTOCOL=TCP)(HOST=" & objParallelDatabaseDetails.ServerName & ")(PORT=" & objParallelDatabaseDetails.Port & ")))(CONNECT_DATA=(SERVICE_NAME=" & objParallelDatabaseDetails.Service & ")))"

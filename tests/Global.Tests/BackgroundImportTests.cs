@@ -8,8 +8,7 @@ namespace Global.Tests
     /// <summary>What devices push in the service mode is kept as dumps that Global's loop imports.</summary>
     public class BackgroundImportTests : IDisposable
     {
-        /// <summary>The devices a test registered go, so that they count against no licence limit.</summary>
-        public void Dispose() => Site.Sql("DELETE FROM Devices WHERE SerialNumber LIKE 'G%'");
+        public void Dispose() => Site.RemoveDevices();
 
         static string Tab(params string[] fields) => string.Join("\t", fields) + "\n";
 
