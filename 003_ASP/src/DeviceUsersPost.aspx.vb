@@ -87,7 +87,7 @@ Partial Public Class DeviceUsersPost
         Try
             If Face <> "" Then
                 Dim FaceData As String = ""
-                FaceData = eTimeTrackLiteLibrary.Utilities.Encryption64.Decrypt(Face, "<FACE_DATA_KEY>")
+                FaceData = eTimeTrackLiteLibrary.Utilities.Encryption64.Decrypt(Face, "YOUR_ENCRYPTION_KEY")
                 Dim abc As String = FaceData
                 If abc <> "" Then
                     ObjDeviceCommand.DeviceCommand += abc & ";"

@@ -390,9 +390,9 @@ Partial Class Manage_UploadUsersToMultipleDevice
                                             ' across FaceBio1 and FaceBio2 and must be joined
                                             ' first. If either read fails, bioFull stays empty.
                                             If eTimeTrackLiteLibrary.DatabaseConnection.DBTypeCode = "123" Then
-                                                Face = eTimeTrackLiteLibrary.Utilities.Encryption64.Decrypt(bioFull, "ENCRYPTION_KEY_PLACEHOLDER")
+                                                Face = eTimeTrackLiteLibrary.Utilities.Encryption64.Decrypt(bioFull, "YOUR_ENCRYPTION_KEY")
                                             Else
-                                                Face = eTimeTrackLiteLibrary.Utilities.Encryption64.Decrypt(CType(drv("Bio"), String), "ENCRYPTION_KEY_PLACEHOLDER")
+                                                Face = eTimeTrackLiteLibrary.Utilities.Encryption64.Decrypt(CType(drv("Bio"), String), "YOUR_ENCRYPTION_KEY")
                                             End If
 
 
@@ -766,9 +766,9 @@ Partial Class Manage_UploadUsersToMultipleDevice
 
                     End Try
                     If eTimeTrackLiteLibrary.DatabaseConnection.DBTypeCode = "123" Then
-                        msgwithcontent = eTimeTrackLiteLibrary.Utilities.Encryption64.Decrypt(strbiofull, "ENCRYPTION_KEY_PLACEHOLDER")
+                        msgwithcontent = eTimeTrackLiteLibrary.Utilities.Encryption64.Decrypt(strbiofull, "YOUR_ENCRYPTION_KEY")
                     Else
-                        msgwithcontent = eTimeTrackLiteLibrary.Utilities.Encryption64.Decrypt(CType(objMAIFACEdatatable.Rows(0)("Bio"), String), "ENCRYPTION_KEY_PLACEHOLDER")
+                        msgwithcontent = eTimeTrackLiteLibrary.Utilities.Encryption64.Decrypt(CType(objMAIFACEdatatable.Rows(0)("Bio"), String), "YOUR_ENCRYPTION_KEY")
                     End If
                     Dim strBase64 As String = msgwithcontent
                     ' An empty decrypted face adds no field, so the command ends after "0;".
