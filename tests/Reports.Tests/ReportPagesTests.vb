@@ -55,21 +55,6 @@ Public Class ReportPagesTests
     Public Sub New(data As ReportData)
     End Sub
 
-    Friend Shared Function Fields(ParamArray pairs As String()) As Dictionary(Of String, String)
-        Dim result As New Dictionary(Of String, String)
-        For i As Integer = 0 To pairs.Length - 2 Step 2
-            result(pairs(i)) = pairs(i + 1)
-        Next
-        Return result
-    End Function
-
-    Friend Shared Function SignIn(login As String, password As String) As WebSession
-        Dim browser As New WebSession()
-        browser.Get("Default.aspx")
-        browser.Post(Fields("txt_LoginName", login, "Txt_Password", password, "Btn_Ok", "Login"))
-        Return browser
-    End Function
-
     ''' <summary>Opens the page, picks the report type (a postback of its own) and generates the RP0 employees' report from..to (d-M-yyyy).</summary>
     Private Shared Function Generate(browser As WebSession, page As String, type As String, format As String, fromDate As String, toDate As String, ParamArray more As String()) As String
         browser.Get(page)

@@ -73,13 +73,13 @@ Public Class SpecialReportPagesTests
     ''' <summary>Opens the page and generates its report as Excel for the employees whose code has the text, from..to (d-M-yyyy), with more fields.</summary>
     Private Shared Function Generate(browser As WebSession, page As String, code As String, fromDate As String, toDate As String, ParamArray more As String()) As String
         browser.Get(page)
-        Dim form = ReportPagesTests.Fields("rbtn_FileFormat", "Excel", "btn_GenerateReport", "Generate", "chk_FilterEmployee", "on", "txt_EmployeeCode", code,
+        Dim form = Fields("rbtn_FileFormat", "Excel", "btn_GenerateReport", "Generate", "chk_FilterEmployee", "on", "txt_EmployeeCode", code,
             "drp_EmployeeCategory", "0", "drp_EmployeeDesignation", "All", "drp_EmployeeLocation", "All", "drp_EmployeeType", "All")
         Dim dates = {fromDate.Split("-"c), toDate.Split("-"c)}
         For Each side In {(0, "Drp_FromDate"), (1, "Drp_ToDate")}
             form(side.Item2 & "DD") = dates(side.Item1)(0) : form(side.Item2 & "MM") = dates(side.Item1)(1) : form(side.Item2 & "YYYY") = dates(side.Item1)(2)
         Next
-        For Each pair In ReportPagesTests.Fields(more)
+        For Each pair In Fields(more)
             form(pair.Key) = pair.Value
         Next
         Return browser.Post(form)
@@ -92,7 +92,7 @@ Public Class SpecialReportPagesTests
 
     <Fact>
     Public Sub SpecialReportsComeBackComputedFromThePunches()
-        Dim browser = ReportPagesTests.SignIn("admin", "admin")
+        Dim browser = SignIn("admin", "admin")
         Dim report = Function(id As Integer, more As String()) Generate(browser, Special & id, "SR0", "1-4-2024", "1-4-2024", If(more, {}))
         Assert.Equal({"Clerk 2 2", "Welder 2 3"}, Rows(report(14, Nothing), "AttendanceLog", "Designation", "Present", "Total"))
         Dim oneCompany = {"Lst_FilterCompany", "1", "Company", "rdo_DeselectAllCompany"}
@@ -116,7 +116,7 @@ Public Class SpecialReportPagesTests
         WebSession.Sql("DELETE FROM Users WHERE Login='srnoworkcode'")
         WebSession.Sql("INSERT INTO Users (Login, Password, CompanyIdList) VALUES ('srnoworkcode', @Password, '1')", "@Password", Utilities.EncryptPassword.getEncryptedPassword("pw"))
         WebSession.Sql("INSERT INTO UserPermissions (UserId, PermissionName) SELECT UserId, 'GenerateReports' FROM Users WHERE Login='srnoworkcode'")
-        Dim browser = ReportPagesTests.SignIn("srnoworkcode", "pw")
+        Dim browser = SignIn("srnoworkcode", "pw")
         For Each id In {6, 7, 8}
             browser.Get(Special & id)
             Assert.Equal(id <> 8, browser.Url.EndsWith("/UserPermissions.aspx"))
@@ -125,7 +125,7 @@ Public Class SpecialReportPagesTests
 
     <Fact>
     Public Sub CustomOTReportMultipliesTheOTBySettingsItKeeps()
-        Dim browser = ReportPagesTests.SignIn("admin", "admin")
+        Dim browser = SignIn("admin", "admin")
         Dim settings = {"txt_NormalOTValue", "1.5", "txt_HolidayOTValue", "2.5", "txt_WeeklyOffOTValue", "3", "txt_WorkDurationCode", "WD1", "txt_NormalOTCode", "NOT1", "txt_HolidayCode", "HOT1", "txt_WeeklyOffCode", "WOT1"}
         Dim report = Generate(browser, CustomOT, "SRX", "5-5-2024", "7-5-2024", settings)
         Assert.Equal({"SRX6 27:00 01:30 06:00 07:30"}, Rows(report, "EmployeeAttendance", "EmployeeCode", "PresentDays", "PayDays", "DaysOnWhichWeekEndWorked", "HolidayPresent"))
@@ -139,7 +139,7 @@ Public Class SpecialReportPagesTests
 
     <Fact>
     Public Sub SnapshotListsWhoPunchedInTheWindow()
-        Dim browser = ReportPagesTests.SignIn("admin", "admin")
+        Dim browser = SignIn("admin", "admin")
         Dim expected As New Dictionary(Of String, String()) From {
             {"All", {"SR01 Punched 09:00:00;", "SR02 Not Punched ", "SR03 Punched 09:00:00;12:30:00;", "SR04 Punched 10:00:00;", "SR05 Punched 09:00:00;13:00:00;"}},
             {"Punched", {"SR01 Punched 09:00:00;", "SR03 Punched 09:00:00;12:30:00;", "SR04 Punched 10:00:00;", "SR05 Punched 09:00:00;13:00:00;"}},
@@ -152,7 +152,7 @@ Public Class SpecialReportPagesTests
 
     <Fact>
     Public Sub LogRecordsListCountAndFilterThePunches()
-        Dim browser = ReportPagesTests.SignIn("admin", "admin")
+        Dim browser = SignIn("admin", "admin")
         For Each type In {"Device Wise", "Employee Wise", "Date Wise"}
             Dim report = Generate(browser, Logs, "SR0", "1-4-2024", "1-4-2024", "drp_ReportType", type)
             Assert.Equal({"Log Records (" & type & ")"}, Rows(report, "ReportDetails", "ReportName"))

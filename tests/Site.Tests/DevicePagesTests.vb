@@ -9,20 +9,6 @@ Public Class DevicePagesTests
     Public Sub Dispose() Implements IDisposable.Dispose
         WebSession.Sql("DELETE FROM Devices WHERE SerialNumber LIKE 'DV%'")
     End Sub
-    Private Shared Function Fields(ParamArray pairs As String()) As Dictionary(Of String, String)
-        Dim result As New Dictionary(Of String, String)
-        For i As Integer = 0 To pairs.Length - 2 Step 2
-            result(pairs(i)) = pairs(i + 1)
-        Next
-        Return result
-    End Function
-
-    Friend Shared Function SignIn(login As String, password As String) As WebSession
-        Dim browser As New WebSession()
-        browser.Get("Default.aspx")
-        browser.Post(Fields("txt_LoginName", login, "Txt_Password", password, "Btn_Ok", "Login"))
-        Return browser
-    End Function
 
     ''' <summary>The index of the grid's row that shows the text, turning the grid's pages until one does.</summary>
     Private Shared Function FindRow(browser As WebSession, grid As String, text As String) As Integer

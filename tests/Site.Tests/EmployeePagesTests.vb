@@ -23,14 +23,6 @@ Public Class EmployeePagesTests
         WebSession.Sql("DELETE FROM Users WHERE Login LIKE 'jnoperm%'")
     End Sub
 
-    Private Shared Function Fields(ParamArray pairs As String()) As Dictionary(Of String, String)
-        Dim result As New Dictionary(Of String, String)
-        For i As Integer = 0 To pairs.Length - 2 Step 2
-            result(pairs(i)) = pairs(i + 1)
-        Next
-        Return result
-    End Function
-
     ''' <summary>A session signed in through the login page and its evaluation notice.</summary>
     Private Shared Function SignIn(login As String, password As String) As WebSession
         Dim browser As New WebSession()

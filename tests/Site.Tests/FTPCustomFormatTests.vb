@@ -27,14 +27,6 @@ Public Class FTPCustomFormatTests
         WebSession.Sql("DELETE FROM FormatSettings; INSERT INTO FormatSettings SELECT * FROM KeptFormatSettingsPage; DROP TABLE KeptFormatSettingsPage")
     End Sub
 
-    Private Shared Function Fields(ParamArray pairs As String()) As Dictionary(Of String, String)
-        Dim result As New Dictionary(Of String, String)
-        For i As Integer = 0 To pairs.Length - 2 Step 2
-            result(pairs(i)) = pairs(i + 1)
-        Next
-        Return result
-    End Function
-
     ''' <summary>Posts the page with an FTP server's fields and these; answers the message it shows.</summary>
     Private Function Post(ParamArray more As String()) As String
         Dim form = Fields("chkEnable", "on", "SettingsType", "rdoFTP", "txt_HostName", "127.0.0.1", "txt_UserName", User, "txt_Password", User, "txt_Directory", "exports", "txt_Port", "21")

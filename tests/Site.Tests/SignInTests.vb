@@ -4,13 +4,6 @@ Imports System.Text.RegularExpressions
 Imports Xunit
 
 Public Class SignInTests
-    Private Shared Function Fields(ParamArray pairs As String()) As Dictionary(Of String, String)
-        Dim result As New Dictionary(Of String, String)
-        For i As Integer = 0 To pairs.Length - 2 Step 2
-            result(pairs(i)) = pairs(i + 1)
-        Next
-        Return result
-    End Function
 
     Private Shared Function AdminSignIn(password As String) As WebSession
         Dim browser As New WebSession()

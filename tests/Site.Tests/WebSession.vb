@@ -92,4 +92,21 @@ Public Class WebSession
             End Using
         End Using
     End Function
+
+    ''' <summary>Form fields from name, value pairs.</summary>
+    Public Shared Function Fields(ParamArray pairs As String()) As Dictionary(Of String, String)
+        Dim result As New Dictionary(Of String, String)
+        For i As Integer = 0 To pairs.Length - 2 Step 2
+            result(pairs(i)) = pairs(i + 1)
+        Next
+        Return result
+    End Function
+
+    ''' <summary>A session signed in through the administrator login page.</summary>
+    Public Shared Function SignIn(login As String, password As String) As WebSession
+        Dim browser As New WebSession()
+        browser.Get("Default.aspx")
+        browser.Post(Fields("txt_LoginName", login, "Txt_Password", password, "Btn_Ok", "Login"))
+        Return browser
+    End Function
 End Class

@@ -13,13 +13,6 @@ namespace Web.Tests
         /// <summary>The devices a test registered go, so that they count against no licence limit.</summary>
         public void Dispose() => WebSession.Sql("DELETE FROM Devices WHERE SerialNumber REGEXP '^D[0-9a-f]{9}$'");
 
-        private static Dictionary<string, string> Fields(params string[] pairs)
-        {
-            var result = new Dictionary<string, string>();
-            for (int i = 0; i < pairs.Length - 1; i += 2) result[pairs[i]] = pairs[i + 1];
-            return result;
-        }
-
         /// <summary>An activated device with stamps 12, 13 and 14; its serial number is its name.</summary>
         private static string NewDevice()
         {
@@ -29,29 +22,17 @@ namespace Web.Tests
             return serial;
         }
 
-        /// <summary>The index of the device's row in the grid, turning the grid's pages until it shows.</summary>
-        private static string FindRow(WebSession browser, string serial)
-        {
-            for (int page = 1; ; page++)
-            {
-                Match row = Regex.Match(browser.Html, "name=\"grid_Devices\\$sel\" value=\"(\\d+)\" /></td><td>" + serial + "</td>");
-                if (row.Success) return row.Groups[1].Value;
-                Assert.Contains("name=\"grid_Devices$page\" value=\"" + page + "\"", browser.Html);
-                browser.Post(Fields("grid_Devices$page", page.ToString()));
-            }
-        }
-
         [Fact]
         public void EachCommandQueuesForTheCheckedDeviceAndGetrequestSendsIt()
         {
             string serial = NewDevice();
             var browser = WebSession.SignIn("admin", "admin");
             browser.Get("Manage/DeviceList.aspx");
-            string row = FindRow(browser, serial);
+            string row = browser.FindInGrid("grid_Devices", "name=\"grid_Devices\\$sel\" value=\"(?<id>\\d+)\" /></td><td>" + serial + "</td>");
             var expected = new List<string>();
             Action<string, string, string, string[]> apply = (command, button, text, queued) =>
             {
-                var fields = Fields("hidSelectedCommand", command, "chkSelected", "on", "grid_Devices$sel", row, button, "Go");
+                var fields = WebSession.Fields("hidSelectedCommand", command, "chkSelected", "on", "grid_Devices$sel", row, button, "Go");
                 if (text != null) fields[command == "Enroll User FP" ? "txtDeviceCode" : "txt_ChangeIpAddress"] = text;
                 if (command == "Enroll User FP") fields["txtFingerId"] = "2";
                 browser.Post(fields);
@@ -72,7 +53,7 @@ namespace Web.Tests
             apply("Change WebServerIP", "btnChangeOk", "http://10.1.2.4:8080", new[] { "SET OPTION ICLOCKSVRURL=http://10.1.2.4:8080" });
             apply("Enroll User FP", "btnEnrollOk", "55", new[] { "ENROLL_FP PIN=55\tFID=2\tRETRY=2\tOVERWRITE=0" });
 
-            browser.Post(Fields("hidSelectedCommand", "Restart Device", "btnOk", "Apply"));
+            browser.Post(WebSession.Fields("hidSelectedCommand", "Restart Device", "btnOk", "Apply"));
             Assert.Contains("alert('Checkbox not selected')", browser.Html);
             Assert.Equal("0|0|0|10.1.2.3", WebSession.Sql("SELECT CONCAT_WS('|', TransactionStamp, OpStamp, PhotoStamp, IpAddress) FROM Devices WHERE SerialNumber=@SN", "@SN", serial));
 
@@ -90,8 +71,8 @@ namespace Web.Tests
             string serial = NewDevice();
             var browser = WebSession.SignIn("admin", "admin");
             browser.Get("Manage/DeviceList.aspx");
-            string row = FindRow(browser, serial), id = WebSession.Sql("SELECT DeviceId FROM Devices WHERE SerialNumber=@SN", "@SN", serial).ToString();
-            browser.Post(Fields("Hdn_DeviceId", id, "Hdn_DeviceName", serial, "grid_Devices$delete", row));
+            string row = browser.FindInGrid("grid_Devices", "name=\"grid_Devices\\$sel\" value=\"(?<id>\\d+)\" /></td><td>" + serial + "</td>"), id = WebSession.Sql("SELECT DeviceId FROM Devices WHERE SerialNumber=@SN", "@SN", serial).ToString();
+            browser.Post(WebSession.Fields("Hdn_DeviceId", id, "Hdn_DeviceName", serial, "grid_Devices$delete", row));
             Assert.Equal("Device deleted successfully.", browser.Text("grid_Devices_message"));
             Assert.DoesNotContain(">" + serial + "<", browser.Html);
             Assert.Equal(0L, WebSession.Sql("SELECT COUNT(*) FROM Devices WHERE SerialNumber=@SN", "@SN", serial));

@@ -18,25 +18,6 @@ namespace Web.Tests
             WebSession.Sql("DELETE FROM Users WHERE Login LIKE 'jwuser%'");
         }
 
-        private static Dictionary<string, string> Fields(params string[] pairs)
-        {
-            var result = new Dictionary<string, string>();
-            for (int i = 0; i < pairs.Length - 1; i += 2) result[pairs[i]] = pairs[i + 1];
-            return result;
-        }
-
-        /// <summary>The grid's delete button of the employee's row, turning the grid's pages until it shows.</summary>
-        private static string DeleteButton(WebSession browser, string code)
-        {
-            for (int page = 1; ; page++)
-            {
-                Match row = Regex.Match(browser.Html, "<tr><td>" + code + "</td>((?!</tr>).)*name=\"grid_Employees\\$delete\" value=\"(\\d+)\"");
-                if (row.Success) return row.Groups[2].Value;
-                Assert.Contains("name=\"grid_Employees$page\" value=\"" + page + "\"", browser.Html);
-                browser.Post(Fields("grid_Employees$page", page.ToString()));
-            }
-        }
-
         [Fact]
         public void AnEmployeeAddedAndChangedIsListedThenDeletedWithTheDevicesDeleteCommandAndAnAuditRow()
         {
@@ -44,7 +25,7 @@ namespace Web.Tests
             WebSession.Sql("INSERT INTO Devices (DeviceSName, SerialNumber) VALUES (@SN, @SN)", "@SN", serial);
             var browser = WebSession.SignIn("admin", "admin");
             browser.Get("Manage/Employees.aspx");
-            var basic = Fields("grid_Employees$insert", "1", "hdn_TypeOfSaveOperation", "Save", "hdn_WhichDetails", "BasicDetails", "Hdn_EmployeeId", "0",
+            var basic = WebSession.Fields("grid_Employees$insert", "1", "hdn_TypeOfSaveOperation", "Save", "hdn_WhichDetails", "BasicDetails", "Hdn_EmployeeId", "0",
                 "grid_Employees$rec$EmployeeCode", "JW1", "grid_Employees$rec$EmployeeName", "Web One", "grid_Employees$rec$Designation", "Clerk",
                 "grid_Employees$rec$Status", "Working", "drp_DOJYear", "2021", "drp_DOJmonth", "02", "drp_DOJday", "03");
             browser.Post(basic);
@@ -54,13 +35,13 @@ namespace Web.Tests
             browser.Post(basic);
             Assert.Equal("Employee code already exists.", browser.Text("grid_Employees_message"));
 
-            browser.Post(Fields("grid_Employees$insert", "1", "hdn_TypeOfSaveOperation", "Save", "hdn_WhichDetails", "OtherDetails", "Hdn_EmployeeId", id, "Hdn_EmployeeCode", "JW1",
+            browser.Post(WebSession.Fields("grid_Employees$insert", "1", "hdn_TypeOfSaveOperation", "Save", "hdn_WhichDetails", "OtherDetails", "Hdn_EmployeeId", id, "Hdn_EmployeeCode", "JW1",
                 "grid_Employees$rec$FatherName", "Father", "grid_Employees$rec$eMail", "jw1@localhost", "drp_DOBYear", "1990", "drp_DOBMonth", "12", "drp_DOBDay", "24"));
             Assert.Equal("Employee Details Updated Successfully. ", browser.Text("grid_Employees_message"));
             Assert.Equal("Father|jw1@localhost|1990-12-24", WebSession.Sql("SELECT CONCAT_WS('|', FatherName, Email, DOB) FROM Employees WHERE EmployeeId=@Id", "@Id", id));
-            Assert.Contains("<td>JW1</td><td>Web One</td><td>JW1</td><td>Default</td><td></td><td>Clerk</td><td>Working</td><td>2021-02-03</td>", browser.Html);
+            browser.FindInGrid("grid_Employees", "<td>JW1</td><td>Web One</td><td>JW1</td><td>Default</td><td></td><td>Clerk</td><td>Working</td><td>2021-02-03</td>(?<id>)");
 
-            browser.Post(Fields("grid_Employees$delete", DeleteButton(browser, "JW1"), "Hdn_EmployeeId", id, "Hdn_EmployeeCode", "JW1"));
+            browser.Post(WebSession.Fields("grid_Employees$delete", browser.FindInGrid("grid_Employees", "<tr><td>JW1</td>((?!</tr>).)*name=\"grid_Employees\\$delete\" value=\"(?<id>\\d+)\""), "Hdn_EmployeeId", id, "Hdn_EmployeeCode", "JW1"));
             Assert.Equal("Employee Deleted Successfully. ", browser.Text("grid_Employees_message"));
             Assert.DoesNotContain("<td>JW1</td>", browser.Html);
             Assert.Equal(0L, WebSession.Sql("SELECT COUNT(*) FROM Employees WHERE EmployeeId=@Id", "@Id", id));

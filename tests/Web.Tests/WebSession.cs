@@ -20,6 +20,26 @@ namespace Web.Tests
         public string Url { get; private set; }
         public string Html { get; private set; }
 
+        /// <summary>Form fields from name, value pairs.</summary>
+        public static Dictionary<string, string> Fields(params string[] pairs)
+        {
+            var result = new Dictionary<string, string>();
+            for (int i = 0; i < pairs.Length - 1; i += 2) result[pairs[i]] = pairs[i + 1];
+            return result;
+        }
+
+        /// <summary>The group "id" of the pattern's first match on the grid's pages, turning them until one shows it.</summary>
+        public string FindInGrid(string grid, string pattern)
+        {
+            for (int page = 1; ; page++)
+            {
+                Match row = Regex.Match(Html, pattern);
+                if (row.Success) return row.Groups["id"].Value;
+                Xunit.Assert.Contains("name=\"" + grid + "$page\" value=\"" + page + "\"", Html);
+                Post(Fields(grid + "$page", page.ToString()));
+            }
+        }
+
         /// <summary>A session signed in through the administrator login page (and its evaluation notice).</summary>
         public static WebSession SignIn(string login, string password)
         {

@@ -66,6 +66,8 @@ namespace ASP
         public void Application_End(object sender, EventArgs e)
         {
             Application.Clear();
+            // The loop runs while this item is there: without it the loop ends with the application.
+            HttpRuntime.Cache.Remove("eTimeWebService1");
 
         }
 
