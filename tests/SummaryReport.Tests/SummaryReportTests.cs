@@ -7,6 +7,7 @@ using eTimeTrackLiteLibrary.Data.Common;
 using eTimeTrackLiteLibrary.Manage;
 using Global.Tests;
 using Xunit;
+using Web.Tests;
 
 namespace SummaryReport.Tests
 {
@@ -81,7 +82,7 @@ namespace SummaryReport.Tests
         public SummaryReportTests(SummaryData data) { }
 
         /// <summary>Opens the report of this title and generates it for the SR0 employees, April 2023 or the attendance year 2023.</summary>
-        private static string Generate(Browser browser, string title, string format, params string[] more)
+        private static string Generate(WebSession browser, string title, string format, params string[] more)
         {
             browser.Get(Page + Uri.EscapeDataString(title));
             var form = new Dictionary<string, string> { { "rbtn_FileFormat", format }, { "btn_GenerateReport", "Generate" }, { "chk_FilterEmployee", "on" }, { "txt_EmployeeCode", "SR0" },
@@ -105,7 +106,7 @@ namespace SummaryReport.Tests
         [Fact]
         public void YearlySummaryCountsEachAttendanceMonthAfterCalculatingTheYear()
         {
-            var browser = Browser.SignIn("admin", "admin");
+            var browser = WebSession.SignIn("admin", "admin");
             Assert.StartsWith("%PDF-1.4", Generate(browser, "Yearly Summary Report", "PDF"));
             var rows = Sheet(Generate(browser, "Yearly Summary Report", "Excel"), "EmployeeAttendance");
             var one = Row(rows, "EmployeeCode", "SR01");
@@ -119,7 +120,7 @@ namespace SummaryReport.Tests
         [Fact]
         public void LeaveSummaryGivesAllowedTakenAndBalanceOfEachLeaveType()
         {
-            var rows = Sheet(Generate(Browser.SignIn("admin", "admin"), "Leave Summary Report", "Excel"), "LeaveSummary");
+            var rows = Sheet(Generate(WebSession.SignIn("admin", "admin"), "Leave Summary Report", "Excel"), "LeaveSummary");
             string Figures(string code, string type)
             {
                 var row = rows.Single(r => r["EmployeeCode"] == code && r["LeaveType"] == type);
@@ -134,7 +135,7 @@ namespace SummaryReport.Tests
         [Fact]
         public void EmployeeDetailsListsTheEmployeesOfTheChosenStatus()
         {
-            var browser = Browser.SignIn("admin", "admin");
+            var browser = WebSession.SignIn("admin", "admin");
             foreach (var status in new[] { ("Working", "SR01 SR02"), ("Resigned", "SR03") })
             {
                 var xml = Generate(browser, "Employee Details Report", "Excel", "drp_status", status.Item1);
@@ -146,7 +147,7 @@ namespace SummaryReport.Tests
         [Fact]
         public void MusterRollAndFormJShowTheMonthsDays()
         {
-            var browser = Browser.SignIn("admin", "admin");
+            var browser = WebSession.SignIn("admin", "admin");
             foreach (var title in new[] { "MUSTER ROLL CUM WAGES REGISTER", "FORM J", "Detailed Form J Report" })
                 Assert.StartsWith("%PDF-1.4", Generate(browser, title, "PDF"));
             var muster = Row(Sheet(Generate(browser, "MUSTER ROLL CUM WAGES REGISTER", "Excel"), "EmployeeAttendance"), "EmployeeCode", "SR01");
@@ -159,7 +160,7 @@ namespace SummaryReport.Tests
         [Fact]
         public void PayrollReportsComeFromTheMonthsPayslips()
         {
-            var browser = Browser.SignIn("admin", "admin");
+            var browser = WebSession.SignIn("admin", "admin");
             var titles = new[] { "Monthly PT Report", "Monthly ESIC Report", "Monthly TDS Report", "Monthly PF Report", "Monthly OT Details Report", "Monthly LOP Report",
                 "Generate Pay Slip", "Bank Transfer Statement", "Generate Payslip With Attendance Details", "Form 2A" };
             foreach (var title in titles)
@@ -188,10 +189,12 @@ namespace SummaryReport.Tests
         [Fact]
         public void ShiftSchedulerShowsEachDaysShiftFromTheRoster()
         {
-            var browser = Browser.SignIn("admin", "admin");
+            var browser = WebSession.SignIn("admin", "admin");
             Assert.StartsWith("%PDF-1.4", Generate(browser, "Employees Shift Scheduler", "PDF"));
             var one = Row(Sheet(Generate(browser, "Employees Shift Scheduler", "Excel"), "EmployeeAttendance"), "EmployeeCode", "SR01");
             Assert.Equal(("WO", "SR", "09:00", "SRN", "21:00", "06:00"), (one["2"], one["3"], one["3d1"], one["5"], one["5d1"], one["5d2"]));
+            browser.Get("Reports/ReportViewer.aspx");
+            Assert.Contains("SR01", browser.Html);
         }
 
         [Fact]
@@ -199,7 +202,7 @@ namespace SummaryReport.Tests
         {
             Site.Sql("DELETE FROM Users WHERE Login='srnoreports'");
             Site.Sql("INSERT INTO Users (Login, Password, CompanyIdList) VALUES ('srnoreports', @Password, '1')", "@Password", eTimeTrackLiteLibrary.Utilities.EncryptPassword.getEncryptedPassword("pw"));
-            var browser = Browser.SignIn("srnoreports", "pw");
+            var browser = WebSession.SignIn("srnoreports", "pw");
             browser.Get(Page + "Yearly%20Summary%20Report");
             Assert.EndsWith("/UserPermissions.aspx", browser.Url);
         }
