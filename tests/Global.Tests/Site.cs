@@ -38,11 +38,15 @@ namespace Global.Tests
         /// <summary>Removes the devices NewDevice made, after a test: the trial's licence allows five devices.</summary>
         public static void RemoveDevices() => Sql("DELETE FROM Devices WHERE SerialNumber LIKE 'G__________'");
 
-        /// <summary>Waits up to 60 s for Global's background loop to make the query answer non-null.</summary>
+        /// <summary>
+        /// Waits up to 60 s for Global's background loop to make the query answer non-null. A page is
+        /// asked for each time: after the host restarts the application, the next request starts it.
+        /// </summary>
         public static object Eventually(string statement, params object[] parameters)
         {
             for (var until = DateTime.Now.AddSeconds(60); DateTime.Now < until; Thread.Sleep(500))
             {
+                Client.GetAsync("LogOut.aspx").Wait();
                 object value = Sql(statement, parameters);
                 if (value != null && value != DBNull.Value) return value;
             }
