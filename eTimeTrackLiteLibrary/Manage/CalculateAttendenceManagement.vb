@@ -99,17 +99,15 @@ Namespace Manage
         ''' <summary>The punches of this code in the device in the time range, oldest first, from each month's table.</summary>
         Private Shared Function EmployeePunches(DeviceCode As String, FromTime As Date, ToTime As Date) As List(Of Punch)
             Dim punches As New List(Of Punch)
-            Dim month As New Date(FromTime.Year, FromTime.Month, 1)
-            While month <= ToTime
+            For Each table As String In DeviceManagement.DeviceLogsTables(FromTime, ToTime)
                 For Each row As DataRow In DatabaseConnection.GetTable("SELECT l.LogDate, l.Direction, l.DeviceId, IFNULL(d.DeviceSName,'') DeviceSName, IFNULL(d.DeviceDirection,'') DeviceDirection " &
-                        "FROM " & DeviceManagement.DeviceLogsTable(month) & " l LEFT JOIN Devices d ON d.DeviceId=l.DeviceId WHERE l.UserId=@Code AND l.LogDate>=@From AND l.LogDate<@To ORDER BY l.LogDate",
+                        "FROM " & table & " l LEFT JOIN Devices d ON d.DeviceId=l.DeviceId WHERE l.UserId=@Code AND l.LogDate>=@From AND l.LogDate<@To ORDER BY l.LogDate",
                         "@Code", DeviceCode, "@From", FromTime, "@To", ToTime).Rows
                     ' A device that alternates in and out itself does not know the direction.
                     punches.Add(New Punch With {.Time = CDate(row("LogDate")), .Device = If(CStr(row("DeviceSName")) = "", CStr(row("DeviceId")), CStr(row("DeviceSName"))),
                         .Direction = If(CStr(row("DeviceDirection")).ToLower() = "altinout", "", CStr(row("Direction")).ToLower())})
                 Next
-                month = month.AddMonths(1)
-            End While
+            Next
             Return punches
         End Function
 

@@ -24,6 +24,15 @@ Namespace Manage
             Return name
         End Function
 
+        ''' <summary>The monthly tables holding the punches from FromDate to ToDate, FromDate's month first.</summary>
+        Friend Shared Iterator Function DeviceLogsTables(FromDate As Date, ToDate As Date) As IEnumerable(Of String)
+            Dim month As New Date(FromDate.Year, FromDate.Month, 1)
+            Do
+                Yield DeviceLogsTable(month)
+                month = month.AddMonths(1)
+            Loop While month <= ToDate
+        End Function
+
         ''' <summary>Stores a punch in its monthly table; False when the same punch is already there.</summary>
         Friend Shared Function InsertLog(objLog As DeviceLogs) As Boolean
             Dim logDate As Date = CDate(objLog.LogDateInString)

@@ -118,13 +118,11 @@ Namespace Manage
             Dim logs As New DataTable()
             Try
                 Dim until As Date = If(ToDate = ToDate.Date, ToDate.AddDays(1), ToDate)
-                Dim month As New Date(FromDate.Year, FromDate.Month, 1)
-                While month < until
+                For Each table As String In DeviceManagement.DeviceLogsTables(FromDate, until.AddTicks(-1))
                     logs.Merge(Query("SELECT l.DeviceLogId, l.UserId, l.LogDate, l.Direction, l.IsApproved, e.EmployeeId, e.EmployeeCode, e.EmployeeName, e.CompanyId, e.DepartmentId " &
-                        "FROM " & DeviceManagement.DeviceLogsTable(month) & " l JOIN Employees e ON e.EmployeeCodeInDevice=l.UserId WHERE l.LogDate>=@From AND l.LogDate<@To",
+                        "FROM " & table & " l JOIN Employees e ON e.EmployeeCodeInDevice=l.UserId WHERE l.LogDate>=@From AND l.LogDate<@To",
                         FilterExpression, "LogDate", "@From", FromDate, "@To", until).Tables(0))
-                    month = month.AddMonths(1)
-                End While
+                Next
             Catch ex As Exception
                 objError.Message = ex.Message
             End Try

@@ -10,12 +10,7 @@ Namespace Manage
         ''' </summary>
         Friend Shared Function DeviceLogRows(FilterExpression As String, FromDate As String, ToDate As String, Order As String, Optional extraColumns As String = "", Optional extraJoin As String = "") As DataTable
             Dim first As Date = CDate(FromDate.Trim().Trim("#"c)), last As Date = CDate(ToDate.Trim().Trim("#"c))
-            Dim months As New List(Of String)
-            Dim month As New Date(first.Year, first.Month, 1)
-            Do
-                months.Add("SELECT DeviceId, UserId, LogDate, Direction, WorkCode, BodyTemperature, IsMaskOn, AttendancePhoto FROM " & DeviceManagement.DeviceLogsTable(month) & " WHERE LogDate BETWEEN @From AND @To")
-                month = month.AddMonths(1)
-            Loop While month <= last
+            Dim months = DeviceManagement.DeviceLogsTables(first, last).Select(Function(table) "SELECT DeviceId, UserId, LogDate, Direction, WorkCode, BodyTemperature, IsMaskOn, AttendancePhoto FROM " & table & " WHERE LogDate BETWEEN @From AND @To")
             Return DatabaseConnection.GetTable("SELECT * FROM (SELECT v.EmployeeId, v.EmployeeCode, v.EmployeeName, v.CompanyId, v.CompanySName, v.DepartmentId, v.DepartmentSName, " &
                 "v.CategoryId, v.CategorySName, v.Designation, v.Location, v.EmployementType, v.Logo, l.DeviceId, IFNULL(d.DeviceSName,'') DeviceSName, IFNULL(d.DeviceFName,'') DeviceFName, " &
                 "l.UserId, l.LogDate, l.Direction, l.WorkCode, l.BodyTemperature, l.IsMaskOn, l.AttendancePhoto EmployeeImage" & extraColumns & " FROM (" & String.Join(" UNION ALL ", months) & ") l " &

@@ -40,13 +40,11 @@ Namespace Manage
         Public Shared Sub GetEmployeeLogsForCustomExport(ByRef objDataView As DataView, CompanyId As String, Filter As String, ByRef objError As ErrorObj, FromDate As String, ToDate As String, sSource As String, URL As String)
             Try
                 Dim logs As New DataTable()
-                Dim month As New Date(CDate(FromDate).Year, CDate(FromDate).Month, 1)
-                While month <= CDate(ToDate)
+                For Each table As String In DeviceManagement.DeviceLogsTables(CDate(FromDate), CDate(ToDate))
                     logs.Merge(DatabaseConnection.GetTable("SELECT d.SerialNumber, d.DeviceFName, d.DeviceSName, l.DeviceId, l.UserId, IFNULL(e.EmployeeCode, '') AS EmployeeCode, l.LogDate, l.Direction " &
-                        "FROM " & DeviceManagement.DeviceLogsTable(month) & " l JOIN Devices d ON d.DeviceId=l.DeviceId LEFT JOIN Employees e ON e.EmployeeCodeInDevice=l.UserId " &
+                        "FROM " & table & " l JOIN Devices d ON d.DeviceId=l.DeviceId LEFT JOIN Employees e ON e.EmployeeCodeInDevice=l.UserId " &
                         "WHERE l.LogDate>=@From AND l.LogDate<@To ORDER BY l.LogDate", "@From", CDate(FromDate), "@To", CDate(ToDate).AddDays(1)))
-                    month = month.AddMonths(1)
-                End While
+                Next
                 objDataView = New DataView(logs, Filter, "LogDate", DataViewRowState.CurrentRows)
             Catch ex As Exception
                 objError.Message = ex.Message

@@ -25,12 +25,10 @@ Namespace Manage
         Public Shared Sub GetPunchLogs(SerialNumber As String, FromDate As Date, ToDate As Date, ByRef objDataSet As DataSet, ByRef objError As ErrorObj)
             Dim logs As New DataTable()
             Try
-                Dim month As New Date(FromDate.Year, FromDate.Month, 1)
-                While month <= ToDate
-                    logs.Merge(DatabaseConnection.GetTable("SELECT l.UserId, l.LogDate, l.Direction FROM " & DeviceManagement.DeviceLogsTable(month) & " l JOIN Devices d ON d.DeviceId=l.DeviceId " &
+                For Each table As String In DeviceManagement.DeviceLogsTables(FromDate, ToDate)
+                    logs.Merge(DatabaseConnection.GetTable("SELECT l.UserId, l.LogDate, l.Direction FROM " & table & " l JOIN Devices d ON d.DeviceId=l.DeviceId " &
                         "WHERE d.SerialNumber=@SN AND l.LogDate>=@From AND l.LogDate<=@To ORDER BY l.LogDate", "@SN", SerialNumber, "@From", FromDate, "@To", ToDate))
-                    month = month.AddMonths(1)
-                End While
+                Next
             Catch ex As Exception
                 objError.Message = ex.Message
             End Try
