@@ -121,6 +121,13 @@ namespace ASP
             }) { IsBackground = true }.Start();
         }
 
+        // Mono's cache can leave its expiry timer stopped; reading a due item removes it and calls its callback.
+        protected void Application_BeginRequest(object sender, EventArgs e)
+        {
+            HttpRuntime.Cache.Get("eTimeWebService");
+            HttpRuntime.Cache.Get("eTimeWebServiceSFTP");
+        }
+
         // Handle an application error.
         protected void Application_Error(object sender, System.EventArgs e)
         {
