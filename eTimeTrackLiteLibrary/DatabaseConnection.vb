@@ -123,15 +123,15 @@ Public Class DatabaseConnection
         End Using
     End Function
 
-        ''' <summary>Fills the properties of obj from the columns of the same names in the first row of the table.</summary>
-        Friend Shared Sub ReadSettingsRow(table As String, obj As Object)
-            Dim rows As DataTable = DatabaseConnection.GetTable("SELECT * FROM " & table)
-            If rows.Rows.Count = 0 Then Return
-            For Each column As DataColumn In rows.Columns
-                Dim field As System.Reflection.PropertyInfo = obj.GetType().GetProperty(column.ColumnName)
-                If field IsNot Nothing AndAlso Not IsDBNull(rows.Rows(0)(column)) Then field.SetValue(obj, Convert.ChangeType(rows.Rows(0)(column), field.PropertyType))
-            Next
-        End Sub
+    ''' <summary>Fills the properties of obj from the columns of the same names in the first row of the table.</summary>
+    Friend Shared Sub ReadSettingsRow(table As String, obj As Object)
+        Dim rows As DataTable = DatabaseConnection.GetTable("SELECT * FROM " & table)
+        If rows.Rows.Count = 0 Then Return
+        For Each column As DataColumn In rows.Columns
+            Dim field As System.Reflection.PropertyInfo = obj.GetType().GetProperty(column.ColumnName)
+            If field IsNot Nothing AndAlso Not IsDBNull(rows.Rows(0)(column)) Then field.SetValue(obj, Convert.ChangeType(rows.Rows(0)(column), field.PropertyType))
+        Next
+    End Sub
 
     ''' <summary>"" when the connection opens, else the error's text.</summary>
     Private Shared Function TryOpen(connection As System.Data.Common.DbConnection) As String

@@ -67,16 +67,7 @@ Namespace Manage
         End Function
 
         Public Shared Sub AddDeviceLogsForWebMonthwise(DeviceId As Integer, ByRef strData As String, ByRef isDirty As Boolean, ByRef objError As ErrorObj, objParallelDatabaseDetails As ParallelDatabaseDetails, SerialNumber As String)
-            Try
-                For Each objLog As DeviceLogs In ParseAttendanceLogs(DeviceId, strData, Nothing)
-                    If InsertLog(objLog) Then
-                        isDirty = True
-                        ExportToParallelDatabase(objParallelDatabaseDetails, objLog)
-                    End If
-                Next
-            Catch ex As Exception
-                objError.Message = ex.Message
-            End Try
+            ServiceManagement.AddDeviceLogsForWebMonthwise(DeviceId, strData, isDirty, objError, objParallelDatabaseDetails, "", SerialNumber, "", 0, Nothing)
         End Sub
 
         Public Shared Sub AddDeviceLogs(ByRef objLog As DeviceLogs, ByRef objError As ErrorObj)
