@@ -37,10 +37,7 @@ Public Class ReportData
 
     ''' <summary>Posts "code hh:mm" punches of 1 April 2024 from the Gate device, as its ATTLOG push.</summary>
     Public Shared Sub Punch(ParamArray punches As String())
-        Dim deviceId = CInt(WebSession.Sql("SELECT DeviceId FROM Devices WHERE SerialNumber='RPGATE'"))
-        Dim objError As New ErrorObj
-        DeviceManagement.AddDeviceLogsForWebMonthwise(deviceId, String.Join(vbLf, punches.Select(Function(p) p.Split(" "c)(0) & vbTab & "2024-04-01 " & p.Split(" "c)(1) & ":00" & vbTab & "0" & vbTab & "1" & vbTab & "0")), False, objError, Nothing, "RPGATE")
-        Assert.Equal("", objError.Message)
+        SpecialData.Punch("RPGATE", punches.Select(Function(p) p.Split(" "c)(0) & " 04-01 " & p.Split(" "c)(1) & " 0").ToArray())
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose

@@ -51,7 +51,7 @@ Public Class SpecialData
     End Sub
 
     ''' <summary>Posts "code MM-dd HH:mm workcode" punches of 2024 from the device, as its ATTLOG push.</summary>
-    Private Shared Sub Punch(serial As String, ParamArray punches As String())
+    Friend Shared Sub Punch(serial As String, ParamArray punches As String())
         Dim deviceId = CInt(WebSession.Sql("SELECT DeviceId FROM Devices WHERE SerialNumber=@SN", "@SN", serial))
         Dim objError As New ErrorObj
         DeviceManagement.AddDeviceLogsForWebMonthwise(deviceId, String.Join(vbLf, punches.Select(Function(p) p.Split(" "c)).Select(Function(p) p(0) & vbTab & "2024-" & p(1) & " " & p(2) & ":00" & vbTab & "0" & vbTab & "1" & vbTab & p(3))), False, objError, Nothing, serial)

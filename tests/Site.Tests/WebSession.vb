@@ -24,16 +24,14 @@ Public Class WebSession
 
     ''' <summary>Posts the current page's form with its hidden fields and the given fields.</summary>
     Public Function Post(fields As Dictionary(Of String, String)) As String
-        Dim form As New Dictionary(Of String, String)
-        For Each m As Match In Regex.Matches(Html, "<input[^>]*type=""hidden""[^>]*name=""([^""]+)""[^>]*value=""([^""]*)""")
-            form(m.Groups(1).Value) = WebUtility.HtmlDecode(m.Groups(2).Value)
-        Next
-        For Each field In fields
-            form(field.Key) = field.Value
-        Next
+        Return Store(PostForm(fields))
+    End Function
+
+    ''' <summary>Posts the current page's form, URL-encoded.</summary>
+    Private Function PostForm(fields As Dictionary(Of String, String)) As HttpResponseMessage
         ' Encoded here: FormUrlEncodedContent refuses a field as long as a big page's view state.
-        Dim body As String = String.Join("&", form.Select(Function(f) WebUtility.UrlEncode(f.Key) & "=" & WebUtility.UrlEncode(f.Value)))
-        Return Store(client.PostAsync(Url, New StringContent(body, System.Text.Encoding.UTF8, "application/x-www-form-urlencoded")).Result)
+        Dim body As String = String.Join("&", FormOf(fields).Select(Function(f) WebUtility.UrlEncode(f.Key) & "=" & WebUtility.UrlEncode(f.Value)))
+        Return client.PostAsync(Url, New StringContent(body, System.Text.Encoding.UTF8, "application/x-www-form-urlencoded")).Result
     End Function
 
     ''' <summary>The current page's hidden fields with the given fields.</summary>
@@ -62,8 +60,7 @@ Public Class WebSession
 
     ''' <summary>Posts the current page's form and answers the response's bytes (a download); the page stays the current one.</summary>
     Public Function PostForBytes(fields As Dictionary(Of String, String)) As Byte()
-        Dim body As String = String.Join("&", FormOf(fields).Select(Function(f) WebUtility.UrlEncode(f.Key) & "=" & WebUtility.UrlEncode(f.Value)))
-        Return client.PostAsync(Url, New StringContent(body, System.Text.Encoding.UTF8, "application/x-www-form-urlencoded")).Result.Content.ReadAsByteArrayAsync().Result
+        Return PostForm(fields).Content.ReadAsByteArrayAsync().Result
     End Function
 
     Private Function Store(response As HttpResponseMessage) As String
