@@ -27,13 +27,7 @@ Namespace Manage
 
         ''' <summary>The devices as Id (DeviceId) and Name (DeviceSName) entries.</summary>
         Public Shared Sub GetDeviceNamesList(ByRef DeviceList As ArrayList, ByRef objError As ErrorObj)
-            Try
-                For Each row As DataRow In DatabaseConnection.GetTable("SELECT DeviceId, DeviceSName FROM Devices ORDER BY DeviceSName").Rows
-                    DeviceList.Add(New RecordList With {.Id = CInt(row(0)), .Name = CStr(row(1))})
-                Next
-            Catch ex As Exception
-                objError.Message = ex.Message
-            End Try
+            Fill(DeviceList, objError, "SELECT DeviceId, DeviceSName FROM Devices ORDER BY DeviceSName")
         End Sub
 
         ''' <summary>The locations that devices are at, each once.</summary>
