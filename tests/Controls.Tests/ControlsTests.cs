@@ -2,6 +2,7 @@ using System;
 using System.Text;
 using System.Text.RegularExpressions;
 using System.Threading;
+using Web.Tests;
 using Xunit;
 
 namespace Controls.Tests
@@ -31,8 +32,8 @@ namespace Controls.Tests
             Assert.Contains("<td emType=\"MenuSeparator\" class=\"easyMenuSeparator\"  nohide=\"true\" id=\"contextSeparator\">", html);
             Assert.Contains("new ob_EasyMenu('ContextMenu1',new Array('Target1')", html);
             Assert.Contains("function ob_EasyMenu(", Text(browser, Resource(html, "<script language=\"javascript\" src=")));
-            browser.Post("NewItemText", "Extra item", "AddItem", "Add item");
-            browser.Post("PostBack", "Post back");
+            browser.Post(WebSession.Fields("NewItemText", "Extra item", "AddItem", "Add item"));
+            browser.Post(WebSession.Fields("PostBack", "Post back"));
             Assert.Contains("id=\"added5\"><table id=\"ob_em_mc\"><tr><td emType=\"lrc\" class=\"easyMenuItemLeftRoundCornerCell\" ></td><td emType=\"c\" colspan=\"2\" class=\"easyMenuItemContentCell\" >Extra item</td>", browser.Html);
             Assert.Equal("5", browser.Text("ItemCount"));
         }
@@ -69,10 +70,10 @@ namespace Controls.Tests
             Assert.Contains("<table border=\"0\" cellspacing=\"0\" cellpadding=\"0\" id=\"SaveButton\" class=\"osb_normal\"", html);
             Assert.Contains("function alraRo(", Text(browser, Resource(html, "<script type=\"text/javascript\" src=")));
             // What the button's client script posts: its hidden field set to 1, the postback to its dummy field.
-            browser.Post("Note", "from the test", "button_submitted_SaveButton", "1", "__EVENTTARGET", "SaveButton$dummy", "__EVENTARGUMENT", "");
+            browser.Post(WebSession.Fields("Note", "from the test", "button_submitted_SaveButton", "1", "__EVENTTARGET", "SaveButton$dummy", "__EVENTARGUMENT", ""));
             Assert.Matches("^Click at \\d\\d:\\d\\d:\\d\\d \\(from the test\\)$", browser.Text("ClickResult"));
             Assert.Equal("Command Save 42", browser.Text("CommandResult"));
-            browser.Post("Note", "no click");
+            browser.Post(WebSession.Fields("Note", "no click"));
             Assert.EndsWith("(from the test)", browser.Text("ClickResult"));
         }
 
@@ -82,18 +83,18 @@ namespace Controls.Tests
             var browser = new WebSession();
             browser.Get("Examples/TreeDB.aspx");
             string name = "node " + Guid.NewGuid().ToString("N").Substring(0, 8);
-            browser.Post("ParentId", "root_", "NodeText", name, "Add", "Add");
+            browser.Post(WebSession.Fields("ParentId", "root_", "NodeText", name, "Add", "Add"));
             int first = int.Parse(browser.Text("Result").Replace("Add: ", ""));
-            browser.Post("ParentId", "root_", "NodeText", name + " B", "Add", "Add");
+            browser.Post(WebSession.Fields("ParentId", "root_", "NodeText", name + " B", "Add", "Add"));
             int second = int.Parse(browser.Text("Result").Replace("Add: ", ""));
             Assert.Equal(1, Convert.ToInt32(WebSession.Sql("SELECT NodeLevel FROM tree WHERE NodeID = @id AND ParentID = 1", "@id", first)));
-            browser.Post("NodeId", first.ToString(), "NodeText", name + " renamed", "Rename", "Rename");
+            browser.Post(WebSession.Fields("NodeId", first.ToString(), "NodeText", name + " renamed", "Rename", "Rename"));
             Assert.Equal(name + " renamed", WebSession.Sql("SELECT NodeHTML FROM tree WHERE NodeID = @id", "@id", first));
-            browser.Post("NodeId", first.ToString(), "ParentId", second.ToString(), "Move", "Move");
+            browser.Post(WebSession.Fields("NodeId", first.ToString(), "ParentId", second.ToString(), "Move", "Move"));
             Assert.Equal("UpdateLevel: 1", browser.Text("Result"));
             Assert.Equal(second + "/2", WebSession.Sql("SELECT CONCAT(ParentID, '/', NodeLevel) FROM tree WHERE NodeID = @id", "@id", first));
             Assert.Contains("<li id=\"node_" + first + "\"><b>" + name + " renamed</b> <small>(id " + first + ", level 2, parent " + second + ")", browser.Html);
-            browser.Post("NodeId", second.ToString(), "Remove", "Remove");
+            browser.Post(WebSession.Fields("NodeId", second.ToString(), "Remove", "Remove"));
             Assert.Equal(0L, WebSession.Sql("SELECT COUNT(*) FROM tree WHERE NodeID IN (@a, @b)", "@a", first, "@b", second));
         }
 
@@ -109,7 +110,7 @@ namespace Controls.Tests
             browser.Get("Examples/Scheduler.aspx");
             foreach (string view in new[] { "Agenda", "Day" })
             {
-                browser.Post("DefaultView", view, "TimeFormat", "TwelveHours", "WeekStart", "Friday", "ShowWeekend", "on", "Save", "Save");
+                browser.Post(WebSession.Fields("DefaultView", view, "TimeFormat", "TwelveHours", "WeekStart", "Friday", "ShowWeekend", "on", "Save", "Save"));
                 Assert.Equal("Saved.", browser.Text("Result"));
                 Assert.Equal(view == "Agenda" ? "4 12h 5 1" : "0 12h 5 1",
                     WebSession.Sql("SELECT CONCAT_WS(' ', DefaultView, TimeFormat, WeekStart, ShowWeekend) FROM SchedulerUserSettings WHERE UserID = 1"));

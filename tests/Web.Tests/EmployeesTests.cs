@@ -52,11 +52,7 @@ namespace Web.Tests
         [Fact]
         public void WithoutTheEmployeeManagementPermissionThePageSendsTheUserToUserPermissions()
         {
-            string login = "jwuser" + Guid.NewGuid().ToString("N").Substring(0, 8);
-            object userId = WebSession.Sql("INSERT INTO Users (Login, Password, CompanyIdList) VALUES (@Login, @Password, '1'); SELECT LAST_INSERT_ID()",
-                "@Login", login, "@Password", eTimeTrackLiteLibrary.Utilities.EncryptPassword.getEncryptedPassword("pw"));
-            WebSession.Sql("INSERT INTO UserPermissions (UserId, PermissionName) SELECT @Id, PermissionName FROM UserPermissions WHERE UserId=1 AND PermissionName<>'EmployeeManagement'", "@Id", userId);
-            var browser = WebSession.SignIn(login, "pw");
+            var browser = WebSession.SignInWithout("EmployeeManagement");
             browser.Get("Manage/Employees.aspx");
             Assert.EndsWith("/UserPermissions.aspx", browser.Url);
         }

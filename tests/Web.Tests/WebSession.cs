@@ -20,6 +20,12 @@ namespace Web.Tests
         public string Url { get; private set; }
         public string Html { get; private set; }
 
+        public WebSession()
+        {
+            // As a browser sends it: EasyMenu reads the user agent when it renders.
+            client.DefaultRequestHeaders.UserAgent.ParseAdd("Mozilla/5.0 (Backend tests)");
+        }
+
         /// <summary>Form fields from name, value pairs.</summary>
         public static Dictionary<string, string> Fields(params string[] pairs)
         {
@@ -50,7 +56,25 @@ namespace Web.Tests
             return browser;
         }
 
+        /// <summary>Signs in as a user who has every permission of the administrator but this one.</summary>
+        public static WebSession SignInWithout(string permission)
+        {
+            string login = "user" + Guid.NewGuid().ToString("N").Substring(0, 8);
+            object userId = Sql("INSERT INTO Users (Login, Password, CompanyIdList) VALUES (@Login, @Password, '1'); SELECT LAST_INSERT_ID()",
+                "@Login", login, "@Password", eTimeTrackLiteLibrary.Utilities.EncryptPassword.getEncryptedPassword("pw"));
+            Sql("INSERT INTO UserPermissions (UserId, PermissionName) SELECT @Id, PermissionName FROM UserPermissions WHERE UserId=1 AND PermissionName<>@Name", "@Id", userId, "@Name", permission);
+            return SignIn(login, "pw");
+        }
+
         public string Get(string path) => Store(client.GetAsync(path).Result);
+
+        /// <summary>The body of a response as raw bytes (for resources such as images).</summary>
+        public byte[] Bytes(string path)
+        {
+            HttpResponseMessage response = client.GetAsync(WebUtility.HtmlDecode(path)).Result;
+            Xunit.Assert.Equal(HttpStatusCode.OK, response.StatusCode);
+            return response.Content.ReadAsByteArrayAsync().Result;
+        }
 
         /// <summary>Posts the current page's form with its hidden fields and the given fields.</summary>
         public string Post(IDictionary<string, string> fields)
@@ -69,6 +93,7 @@ namespace Web.Tests
             Url = response.RequestMessage.RequestUri.ToString();
             client.DefaultRequestHeaders.Referrer = response.RequestMessage.RequestUri;
             Html = response.Content.ReadAsStringAsync().Result;
+            Xunit.Assert.True(response.IsSuccessStatusCode, Html);
             return Html;
         }
 
