@@ -5,7 +5,6 @@ using System.Net;
 using System.Net.Http;
 using System.Text;
 using System.Text.RegularExpressions;
-using MySqlConnector;
 
 namespace Web.Tests
 {
@@ -105,18 +104,6 @@ namespace Web.Tests
         }
 
         /// <summary>Runs SQL on the site's database (the one setup-db.sh made); answers the first value.</summary>
-        public static object Sql(string statement, params object[] parameters)
-        {
-            using (var connection = new MySqlConnection("Server=127.0.0.1;Database=" + (Environment.GetEnvironmentVariable("DB_NAME") ?? "etimetracklite") +
-                ";User ID=" + (Environment.GetEnvironmentVariable("DB_USER") ?? "etimetrack") + ";Password=" + (Environment.GetEnvironmentVariable("DB_PASSWORD") ?? "etimetrack")))
-            {
-                connection.Open();
-                using (var command = new MySqlCommand(statement, connection))
-                {
-                    for (int i = 0; i < parameters.Length - 1; i += 2) command.Parameters.AddWithValue((string)parameters[i], parameters[i + 1]);
-                    return command.ExecuteScalar();
-                }
-            }
-        }
+        public static object Sql(string statement, params object[] parameters) => Global.Tests.Site.Sql(statement, parameters);
     }
 }
