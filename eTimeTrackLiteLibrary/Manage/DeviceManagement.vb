@@ -17,7 +17,7 @@ Namespace Manage
                     "WorkCode VARCHAR(20) NOT NULL DEFAULT '0', VerificationMode VARCHAR(50) NOT NULL DEFAULT '', " &
                     "IsApproved INT NOT NULL DEFAULT 0, BodyTemperature DECIMAL(6,2) NOT NULL DEFAULT 0, IsMaskOn INT NOT NULL DEFAULT 0, " &
                     "Latitude VARCHAR(30) NOT NULL DEFAULT '', Longitude VARCHAR(30) NOT NULL DEFAULT '', " &
-                    "FileName VARCHAR(200) NOT NULL DEFAULT '', AttendancePhoto LONGBLOB NULL, " &
+                    "FileName VARCHAR(200) NOT NULL DEFAULT '', AttendancePhoto LONGBLOB NULL, LocationAddress VARCHAR(500) NOT NULL DEFAULT '', " &
                     "UNIQUE KEY (DeviceId, UserId, LogDate))")
                 MadeTables(name) = True
             End If

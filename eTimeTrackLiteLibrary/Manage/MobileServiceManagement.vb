@@ -1,4 +1,3 @@
-Imports System.Collections.Concurrent
 Imports eTimeTrackLiteLibrary.Data.Master
 
 Namespace Manage
@@ -9,8 +8,6 @@ Namespace Manage
     ''' filter already accounts for, changes nothing.
     ''' </summary>
     Public Class MobileServiceManagement
-        Private Shared ReadOnly AddressTables As New ConcurrentDictionary(Of String, Boolean)
-
         Private Shared Function Query(sql As String, FilterExpression As String, order As String, ParamArray parameters As Object()) As DataSet
             Dim data As New DataSet()
             data.Tables.Add(DatabaseConnection.GetTable("SELECT * FROM (" & sql & ") v WHERE " & DatabaseConnection.AccessFilter(FilterExpression) & " ORDER BY " & order, parameters))
@@ -90,7 +87,6 @@ Namespace Manage
                                                         EmployeeCode As String, EmployeeId As Integer, IsValidGeofence As Boolean)
             Try
                 Dim table As String = DeviceManagement.DeviceLogsTable(LogDate)
-                If AddressTables.TryAdd(table, True) Then DatabaseConnection.Execute("ALTER TABLE " & table & " ADD COLUMN IF NOT EXISTS LocationAddress VARCHAR(500) NOT NULL DEFAULT ''")
                 IsAdded = DatabaseConnection.Execute("INSERT IGNORE INTO " & table & " (DownloadDate, DeviceId, UserId, LogDate, Direction, VerificationMode, IsApproved, Latitude, Longitude, FileName, AttendancePhoto, LocationAddress) " &
                     "VALUES (@Now, @Device, @User, @LogDate, @Direction, 'Mobile', @Approved, @Latitude, @Longitude, @File, @Photo, @Address)",
                     "@Now", Now, "@Device", DeviceId, "@User", EmployeeCodeInDevice, "@LogDate", New Date(LogDate.Year, LogDate.Month, LogDate.Day, LogDate.Hour, LogDate.Minute, LogDate.Second),
