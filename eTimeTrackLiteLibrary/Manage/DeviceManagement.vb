@@ -18,6 +18,7 @@ Namespace Manage
                     "IsApproved INT NOT NULL DEFAULT 0, BodyTemperature DECIMAL(6,2) NOT NULL DEFAULT 0, IsMaskOn INT NOT NULL DEFAULT 0, " &
                     "Latitude VARCHAR(30) NOT NULL DEFAULT '', Longitude VARCHAR(30) NOT NULL DEFAULT '', " &
                     "FileName VARCHAR(200) NOT NULL DEFAULT '', AttendancePhoto LONGBLOB NULL, LocationAddress VARCHAR(500) NOT NULL DEFAULT '', " &
+                    "ApprovedBy VARCHAR(200) NOT NULL DEFAULT '', Remarks VARCHAR(500) NOT NULL DEFAULT '', " &
                     "UNIQUE KEY (DeviceId, UserId, LogDate))")
                 MadeTables(name) = True
             End If

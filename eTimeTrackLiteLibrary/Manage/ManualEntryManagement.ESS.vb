@@ -1,4 +1,3 @@
-Imports System.Collections.Concurrent
 Imports System.Text.RegularExpressions
 Imports eTimeTrackLiteLibrary.Data.Master
 
@@ -9,7 +8,6 @@ Namespace Manage
     ''' </summary>
     Partial Public Class ManualEntryManagement
         Private Const ManualDevices As String = "DeviceType IN ('Manual','Mobile')"
-        Private Shared ReadOnly ApprovalTables As New ConcurrentDictionary(Of String, Boolean)
 
         ''' <summary>The name when it is a monthly punch table's (DeviceLogs_M_YYYY); else an error.</summary>
         Private Shared Function LogTable(name As String) As String
@@ -17,17 +15,8 @@ Namespace Manage
             Return name
         End Function
 
-        ''' <summary>The monthly table with the approver's and remark's columns that approvals fill, added when first used.</summary>
-        Private Shared Function ApprovalTable(name As String) As String
-            If Not ApprovalTables.ContainsKey(LogTable(name)) Then
-                DatabaseConnection.Execute("ALTER TABLE " & name & " ADD COLUMN IF NOT EXISTS ApprovedBy VARCHAR(200) NOT NULL DEFAULT '', ADD COLUMN IF NOT EXISTS Remarks VARCHAR(500) NOT NULL DEFAULT ''")
-                ApprovalTables(name) = True
-            End If
-            Return name
-        End Function
-
         Friend Shared Sub SetApproval(TableName As String, DeviceLogId As Integer, IsApproved As Integer, ApprovedBy As String, Remarks As String)
-            If DatabaseConnection.Execute("UPDATE " & ApprovalTable(TableName) & " SET IsApproved=@Approved, ApprovedBy=@By, Remarks=@Remarks WHERE DeviceLogId=@Id",
+            If DatabaseConnection.Execute("UPDATE " & LogTable(TableName) & " SET IsApproved=@Approved, ApprovedBy=@By, Remarks=@Remarks WHERE DeviceLogId=@Id",
                     "@Approved", If(IsApproved <> 0, -1, 0), "@By", If(ApprovedBy, ""), "@Remarks", If(Remarks, ""), "@Id", DeviceLogId) = 0 Then
                 Throw New ArgumentException("Manual entry " & DeviceLogId & " not found.")
             End If
@@ -43,7 +32,7 @@ Namespace Manage
         ''' </summary>
         Public Shared Sub GetESSEmployeeLogDetailsWithFilterExperession(ByRef objDataView As DataView, CompanyId As Integer, FilterExpression As String, ByRef objError As ErrorObj, Month As String, Year As String)
             Try
-                Dim table As String = ApprovalTable(DeviceManagement.DeviceLogsTable(New Date(CInt(Year), CInt(Month), 1)))
+                Dim table As String = DeviceManagement.DeviceLogsTable(New Date(CInt(Year), CInt(Month), 1))
                 objDataView = DatabaseConnection.GetTable("SELECT * FROM (SELECT l.DeviceLogId AS DEVICELOGID, l.DeviceId AS DEVICEID, d.DeviceSName AS DEVICESNAME, l.LogDate AS LOGDATE, " &
                     "l.IsApproved AS ISAPPROVED, '" & table & "' AS TABLENAME, l.FileName AS FILENAME, l.Direction, l.WorkCode, l.ApprovedBy, l.Remarks, " &
                     "IFNULL(l.DownloadDate, l.LogDate) AS CreatedDate, DATE(l.LogDate) AS FromDate, DATE(l.LogDate) AS ToDate, e.EmployeeId, e.EmployeeCode, e.EmployeeName, " &
