@@ -78,7 +78,7 @@ CREATE TABLE IF NOT EXISTS Employees (
   Status VARCHAR(30) NOT NULL DEFAULT 'Working',
   DOJ DATE NULL,
   DOC DATE NULL,
-  DOR DATE NULL,
+  DOR DATE NULL DEFAULT '3000-01-01',
   LoginName VARCHAR(100) NOT NULL DEFAULT '',
   LoginPassword VARCHAR(200) NOT NULL DEFAULT '',
   Email VARCHAR(200) NOT NULL DEFAULT '',
@@ -118,6 +118,9 @@ CREATE TABLE IF NOT EXISTS Devices (
   ActivationCode VARCHAR(200) NOT NULL DEFAULT '',
   ValidActivationStatus VARCHAR(20) NOT NULL DEFAULT ''
 );
+-- The program's own devices: 1 for manual entries, 2 for the mobile app's punches.
+INSERT IGNORE INTO Devices (DeviceId, DeviceFName, DeviceSName, SerialNumber, DeviceType) VALUES
+  (1, 'Manual Entry', 'Manual', 'Manual', 'Manual'), (2, 'Mobile', 'Mobile', 'Mobile', 'Mobile');
 
 -- What devices push, kept for Global's loop: Kind is '' for the push protocol, 'MUAI' for face terminals.
 CREATE TABLE IF NOT EXISTS DeviceTransactionDump (

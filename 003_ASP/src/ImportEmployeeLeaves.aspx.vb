@@ -185,7 +185,7 @@ Partial Class Utilities_ImportEmployeeLeaves
                 cnn.Close()
             Catch ex As Exception
                 Dim filePath As String = strFileName
-                Using workBook = New XLWorkbook(filePath)
+                Using stream As Stream = System.IO.File.OpenRead(filePath), workBook = New XLWorkbook(stream)
                     Dim workSheet As IXLWorksheet = workBook.Worksheet(1)
                     MyData2 = New DataTable
                     Dim FirstRow As Boolean = True

@@ -113,7 +113,7 @@ public partial class Manage_Employees
             EmployeeId = employeeId, EmployeeCode = Field(e, "EmployeeCode"), EmployeeName = Field(e, "EmployeeName"), DeviceCode = Field(e, "EmployeeCodeInDevice"),
             CompanyId = int.Parse(drp_Company.SelectedValue), DepartmentId = int.Parse(drp_Department.SelectedValue), CategoryId = int.Parse(drp_Category.SelectedValue),
             Designation = Field(e, "Designation"), Location = Field(e, "Location"), Grade = Field(e, "Grade"), Team = Field(e, "Team"), EmployementType = Field(e, "EmployementType"),
-            Gender = Field(e, "Gender"), Status = Field(e, "Status"), DOJ = doj, DOC = doc, DOR = Field(e, "Status") == "Resigned" ? dor : DateTime.MinValue,
+            Gender = Field(e, "Gender"), Status = Field(e, "Status"), DOJ = doj, DOC = doc, DOR = Field(e, "Status") == "Resigned" ? dor : new DateTime(3000, 1, 1),
             EmployeeRFIDNumber = Field(e, "EmployeeRFIDNumber"), EmployeeDevicePassword = Field(e, "EmployeeDevicePassword"), EmployeeDeviceGroup = Field(e, "EmployeeDeviceGroup"),
             Privilege = Field(e, "Privilege"), DeviceExpiryRule = Field(e, "DeviceExpiryRule") == "1" ? 1 : 0, DeviceExpirySartDate = start.ToString("yyyy-MM-dd"),
             DeviceExpiryEndDate = end.ToString("yyyy-MM-dd"), ShiftRoaster = Field(e, "ShiftRoaster")

@@ -100,7 +100,7 @@ Partial Public Class cdata
                         Response.End()
                     End If
 
-                    Dim receivedBuffer As Byte() = New Byte(length) {}
+                    Dim receivedBuffer As Byte() = New Byte(length - 1) {}
                     '-----------------------------------------------------------------
                     Dim ba_index As Integer = 0
 
@@ -160,7 +160,7 @@ Partial Public Class cdata
             Response.End()
         End If
 
-        Dim receivedBuffer As Byte() = New Byte(length) {}
+        Dim receivedBuffer As Byte() = New Byte(length - 1) {}
         Dim ba_index As Integer = 0
         Dim red_byte As Integer = 1
         While ba_index < length And red_byte <> 0
@@ -231,7 +231,7 @@ Partial Public Class cdata
             Response.End()
         End If
 
-        Dim receivedBuffer As Byte() = New Byte(length) {}
+        Dim receivedBuffer As Byte() = New Byte(length - 1) {}
         Dim ba_index As Integer = 0
         Dim red_byte As Integer = 1
         While ba_index < length And red_byte <> 0
@@ -749,6 +749,7 @@ Partial Public Class cdata
                         While ni < LogdataCol.Length
                             If LogdataCol(ni).Contains("Passwd=") Then
                                 Password = LogdataCol(ni).Replace("Passwd=", "")
+                            ElseIf LogdataCol(ni).Contains("Vice") Then
                             ElseIf LogdataCol(ni).Contains("Card=") Then
                                 CardNo = LogdataCol(ni).Replace("Card=", "")
                             ElseIf LogdataCol(ni).Contains("Grp=") Then

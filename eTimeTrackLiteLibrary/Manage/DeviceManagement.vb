@@ -68,7 +68,9 @@ Namespace Manage
         End Function
 
         Public Shared Sub AddDeviceLogsForWebMonthwise(DeviceId As Integer, ByRef strData As String, ByRef isDirty As Boolean, ByRef objError As ErrorObj, objParallelDatabaseDetails As ParallelDatabaseDetails, SerialNumber As String)
-            ServiceManagement.AddDeviceLogsForWebMonthwise(DeviceId, strData, isDirty, objError, objParallelDatabaseDetails, "", SerialNumber, "", 0, Nothing)
+            Dim verifyModes As New Dictionary(Of String, String)
+            ServiceManagement.GetVerificationMode(verifyModes, "", "")
+            ServiceManagement.AddDeviceLogsForWebMonthwise(DeviceId, strData, isDirty, objError, objParallelDatabaseDetails, "", SerialNumber, "", 0, verifyModes)
         End Sub
 
         Public Shared Sub AddDeviceLogs(ByRef objLog As DeviceLogs, ByRef objError As ErrorObj)
@@ -267,10 +269,10 @@ Namespace Manage
         ''' Finds the employee whose code in the device this is, making one when there is none:
         ''' EmployeeId, and the stored privilege and device expiry rule.
         ''' </summary>
-        Public Shared Sub getEmployeeIdbyDeviceCodeForWeb(DeviceCode As String, CreateIfMissing As Integer, ByRef EmployeeId As Integer, ByRef objError As ErrorObj, ByRef EmployeeOptionsId As Integer, DeviceId As String, MasterId As String, ByRef DeviceExpiryRule As String, ByRef DeviceExpiryRuleId As Integer)
+        Public Shared Sub getEmployeeIdbyDeviceCodeForWeb(DeviceCode As String, UserId As Integer, ByRef EmployeeId As Integer, ByRef objError As ErrorObj, ByRef EmployeeOptionsId As Integer, DeviceId As String, MasterId As String, ByRef DeviceExpiryRule As String, ByRef DeviceExpiryRuleId As Integer)
             Try
                 Dim rows As DataTable = DatabaseConnection.GetTable("SELECT EmployeeId, Privilege, DeviceExpiryRule FROM Employees WHERE EmployeeCodeInDevice=@Code", "@Code", DeviceCode)
-                If rows.Rows.Count = 0 AndAlso CreateIfMissing = 1 AndAlso DeviceCode <> "" Then
+                If rows.Rows.Count = 0 AndAlso DeviceCode <> "" Then
                     DatabaseConnection.Execute("INSERT INTO Employees (EmployeeCode, EmployeeName, EmployeeCodeInDevice, Privilege, DOJ) VALUES (@Code, @Code, @Code, @Privilege, CURDATE())",
                         "@Code", DeviceCode, "@Privilege", EmployeeOptionsId.ToString())
                     rows = DatabaseConnection.GetTable("SELECT EmployeeId, Privilege, DeviceExpiryRule FROM Employees WHERE EmployeeCodeInDevice=@Code", "@Code", DeviceCode)
@@ -285,8 +287,8 @@ Namespace Manage
             End Try
         End Sub
 
-        Public Shared Sub getEmployeeIdbyDeviceCodeForWeb(sSource As String, DeviceCode As String, CreateIfMissing As Integer, ByRef EmployeeId As Integer, ByRef objError As ErrorObj, ByRef EmployeeOptionsId As Integer, URL As String, DeviceId As String, MasterId As String, ByRef DeviceExpiryRule As String, ByRef DeviceExpiryRuleId As Integer)
-            getEmployeeIdbyDeviceCodeForWeb(DeviceCode, CreateIfMissing, EmployeeId, objError, EmployeeOptionsId, DeviceId, MasterId, DeviceExpiryRule, DeviceExpiryRuleId)
+        Public Shared Sub getEmployeeIdbyDeviceCodeForWeb(sSource As String, DeviceCode As String, UserId As Integer, ByRef EmployeeId As Integer, ByRef objError As ErrorObj, ByRef EmployeeOptionsId As Integer, URL As String, DeviceId As String, MasterId As String, ByRef DeviceExpiryRule As String, ByRef DeviceExpiryRuleId As Integer)
+            getEmployeeIdbyDeviceCodeForWeb(DeviceCode, UserId, EmployeeId, objError, EmployeeOptionsId, DeviceId, MasterId, DeviceExpiryRule, DeviceExpiryRuleId)
         End Sub
 
         ''' <summary>

@@ -59,11 +59,11 @@ Namespace Manage
             Try
                 Dim bioCount = Function(condition As String) "(SELECT COUNT(*) FROM EmployeeBio b WHERE b.EmployeeId=e.EmployeeId AND b.Valid<>0 AND " & condition & ")"
                 Dim table As DataTable = DatabaseConnection.GetTable("SELECT * FROM (SELECT e.EmployeeId, e.EmployeeCode, e.EmployeeName, e.EmployeeCodeInDevice, e.CompanyId, " &
-                    "'' AS CompanySName, '' AS DepartmentSName, e.Location, e.Status, e.EmployeeDeviceGroup, e.EmployeeRFIDNumber, e.EmployeeDevicePassword, " &
+                    "IFNULL(c.CompanySName,'') CompanySName, IFNULL(d.DepartmentSName,'') DepartmentSName, e.Location, e.Status, e.EmployeeDeviceGroup, e.EmployeeRFIDNumber, e.EmployeeDevicePassword, " &
                     "e.EmployeeDevicePassword AS DevicePassword, e.Privilege AS C7, e.DeviceExpiryRule, e.DeviceExpiryStartDate, e.DeviceExpiryEndDate, e.BIOPhotoPic, " &
                     bioCount("b.BioType='Fingerprint'") & " AS FPCount, " & bioCount("b.BioType='Palm'") & " AS PalmCount, " &
                     bioCount("b.BioType='Face' AND b.BioId NOT IN (121,122)") & " AS FaceCount, " & bioCount("b.BioType='Face' AND b.BioId IN (121,122)") & " AS AIFaceCount " &
-                    "FROM Employees e WHERE FIND_IN_SET(e.CompanyId, @Companies)) e" & " WHERE " & DatabaseConnection.AccessFilter(FilterExpression) &
+                    "FROM Employees e LEFT JOIN Companies c ON c.CompanyId=e.CompanyId LEFT JOIN Departments d ON d.DepartmentId=e.DepartmentId WHERE FIND_IN_SET(e.CompanyId, @Companies)) e" & " WHERE " & DatabaseConnection.AccessFilter(FilterExpression) &
                     If(WithBioOnly, " AND " & "FPCount+PalmCount+FaceCount+AIFaceCount>0", "") &
                     " ORDER BY EmployeeCode" & If(If(SortOrder, "").Trim().ToLower() = "desc", " DESC", ""), "@Companies", If(CompanyIdList, "").Replace(" ", ""))
                 table.Columns.Add("BIOPhoto1", GetType(String))

@@ -159,8 +159,8 @@ Namespace Manage
 #End Region
 
 #Region "Employees as the devices hold them"
-        Public Shared Sub getEmployeeIdbyDeviceCodeForWeb(sSource As String, DeviceCode As String, CreateIfMissing As Integer, ByRef EmployeeId As Integer, ByRef objError As ErrorObj, ByRef EmployeeOptionsId As Integer, URL As String, DeviceId As String, MasterId As String, ByRef DeviceExpiryRule As String, ByRef DeviceExpiryRuleId As Integer)
-            DeviceManagement.getEmployeeIdbyDeviceCodeForWeb(DeviceCode, CreateIfMissing, EmployeeId, objError, EmployeeOptionsId, DeviceId, MasterId, DeviceExpiryRule, DeviceExpiryRuleId)
+        Public Shared Sub getEmployeeIdbyDeviceCodeForWeb(sSource As String, DeviceCode As String, UserId As Integer, ByRef EmployeeId As Integer, ByRef objError As ErrorObj, ByRef EmployeeOptionsId As Integer, URL As String, DeviceId As String, MasterId As String, ByRef DeviceExpiryRule As String, ByRef DeviceExpiryRuleId As Integer)
+            DeviceManagement.getEmployeeIdbyDeviceCodeForWeb(DeviceCode, UserId, EmployeeId, objError, EmployeeOptionsId, DeviceId, MasterId, DeviceExpiryRule, DeviceExpiryRuleId)
         End Sub
 
         Public Shared Sub InsertToDeviceUsers(sSource As String, DeviceId As String, EmployeeId As Integer, UserGroup As String, ByRef objError As ErrorObj, URL As String)
