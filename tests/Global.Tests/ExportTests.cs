@@ -46,16 +46,23 @@ namespace Global.Tests
                 Site.Sql("DELETE FROM Employees WHERE EmployeeCode=@Code", "@Code", code);
         }
 
-        /// <summary>A new activated device (not device 1, which the P10/P20 export leaves out) posts punches ("yyyy-MM-dd HH:mm status") of pin; Global's loop imports them.</summary>
+        /// <summary>A new device posts punches ("yyyy-MM-dd HH:mm status") of pin twice, in the "Web Application" mode that stores them at once.</summary>
         string Push(string pin, params string[] punches)
         {
-            string serial;
-            do serial = Site.NewDevice(true); while (Convert.ToInt32(Site.Sql("SELECT DeviceId FROM Devices WHERE SerialNumber=@SN", "@SN", serial)) == 1);
+            string serial = Site.NewDevice();
             string body = string.Concat(punches.Select(p => string.Join("\t", pin, p.Substring(0, 16) + ":00", p.Substring(17), "1", "0") + "\n"));
-            foreach (string stamp in new[] { "1", "2" })
+            Site.Sql("UPDATE MasterSettings SET IsServiceOrWebApplication='Web Application'");
+            try
             {
-                Assert.Equal("OK\r", Site.Post($"cdata.aspx?SN={serial}&table=ATTLOG&Stamp={stamp}", new StringContent(body)));
-                Assert.NotNull(Site.Eventually("SELECT 1 FROM Devices WHERE SerialNumber=@SN AND TransactionStamp=@Stamp", "@SN", serial, "@Stamp", stamp));
+                foreach (string stamp in new[] { "1", "2" })
+                {
+                    Assert.Equal("OK\r", Site.Post($"cdata.aspx?SN={serial}&table=ATTLOG&Stamp={stamp}", new StringContent(body)));
+                    Assert.Equal(stamp, Site.Sql("SELECT TransactionStamp FROM Devices WHERE SerialNumber=@SN", "@SN", serial));
+                }
+            }
+            finally
+            {
+                Site.Sql("UPDATE MasterSettings SET IsServiceOrWebApplication=''");
             }
             return serial;
         }
@@ -193,7 +200,7 @@ namespace Global.Tests
         }
 
         [Fact]
-        public void EachImportedPunchLandsOnceInTheParallelMySqlDatabaseWithTheMappedColumns()
+        public void EachStoredPunchLandsOnceInTheParallelMySqlDatabaseWithTheMappedColumns()
         {
             string db = (Environment.GetEnvironmentVariable("DB_NAME") ?? "etimetracklite") + "_parallel", password = Environment.GetEnvironmentVariable("DB_PASSWORD") ?? "etimetrack";
             Site.Sql($"CREATE DATABASE IF NOT EXISTS {db}; CREATE TABLE IF NOT EXISTS {db}.Punches (EmpCode VARCHAR(20), DeviceCode VARCHAR(20), PunchTime DATETIME, PunchDay VARCHAR(10), Dir VARCHAR(5), Serial VARCHAR(50), Source VARCHAR(10))");

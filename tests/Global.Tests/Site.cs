@@ -26,12 +26,11 @@ namespace Global.Tests
             }
         }
 
-        /// <summary>Registers a device with a new serial number; an activated one carries its code.</summary>
-        public static string NewDevice(bool activated)
+        /// <summary>Registers a device with a new serial number, as a row of Devices (no page adds one); it carries no activation code.</summary>
+        public static string NewDevice()
         {
-            string serial = "G" + Guid.NewGuid().ToString("N").Substring(0, 10), code = "";
-            if (activated) eTimeTrackLiteLibrary.Manage.ServiceManagement.GetActualDeviceActivationCode(serial, ref code);
-            Sql("INSERT INTO Devices (SerialNumber, ActivationCode) VALUES (@SN, @Code)", "@SN", serial, "@Code", code);
+            string serial = "G" + Guid.NewGuid().ToString("N").Substring(0, 10);
+            Sql("INSERT INTO Devices (SerialNumber) VALUES (@SN)", "@SN", serial);
             return serial;
         }
 

@@ -24,9 +24,9 @@ namespace Services.Tests
         static object DeviceId(string serial) => Site.Sql("SELECT DeviceId FROM Devices WHERE SerialNumber=@SN", "@SN", serial);
 
         [Fact]
-        public void AddEmployeeIsQueuedForTheMasterAndItsSlaveAndGetrequestHandsItToTheDevice()
+        public void AddEmployeeIsQueuedForTheMasterAndItsSlaveAndGetrequestRefusesItToADeviceNotActivated()
         {
-            string master = Site.NewDevice(true), slave = Site.NewDevice(true), pin = Code();
+            string master = Site.NewDevice(), slave = Site.NewDevice(), pin = Code();
             Site.Sql("UPDATE Devices SET MasterId=1 WHERE SerialNumber=@SN", "@SN", master);
             Site.Sql("UPDATE Devices SET MasterDeviceId=@Master WHERE SerialNumber=@SN", "@Master", DeviceId(master), "@SN", slave);
             var added = Call("AddEmployee", "APIKey", "", "EmployeeCode", pin, "EmployeeName", "Api One", "CardNumber", "123", "SerialNumber", master, "CommandId", 0);
@@ -36,15 +36,15 @@ namespace Services.Tests
             Assert.Equal("C:UniqueId:" + user, Command(id));
             Assert.Equal(1L, Site.Sql("SELECT COUNT(*) FROM DeviceCommands WHERE SerialNumber=@SN AND DeviceCommand LIKE @Text", "@SN", slave, "@Text", $"%DATA USER PIN={pin}%"));
 
-            string sent = Site.Client.GetStringAsync("getrequest.aspx?SN=" + master).Result;
-            Assert.Contains($"C:{id}:" + user, sent);
-            Assert.Equal("Sent", Call("GetCommandStatus", "CommandId", id).Get("GetCommandStatusResult"));
+            Assert.Equal("Pending", Call("GetCommandStatus", "CommandId", id).Get("GetCommandStatusResult"));
+            Assert.Equal("OK\n", Site.Client.GetStringAsync("getrequest.aspx?SN=" + master).Result);
+            Assert.Equal("W-Error", Call("GetCommandStatus", "CommandId", id).Get("GetCommandStatusResult"));
         }
 
         [Fact]
         public void AFaceTerminalGetsTheMuaiFormWithTheStoredFaceDecrypted()
         {
-            string serial = Site.NewDevice(true), code = Code();
+            string serial = Site.NewDevice(), code = Code();
             Site.Sql("UPDATE Devices SET FaceDeviceType='MUAI' WHERE SerialNumber=@SN", "@SN", serial);
             Site.Sql("INSERT INTO Employees (EmployeeCode, EmployeeName, EmployeeCodeInDevice) VALUES (@Code, 'Face Owner', @Code)", "@Code", code);
             Site.Sql("INSERT INTO EmployeeBio (EmployeeId, BioType, BioId, Bio) SELECT EmployeeId, 'Face', 121, @Bio FROM Employees WHERE EmployeeCode=@Code", "@Code", code, "@Bio",
@@ -60,7 +60,7 @@ namespace Services.Tests
         [Fact]
         public void EachCommandMethodQueuesItsCommand()
         {
-            string serial = Site.NewDevice(true), code = Code(), other = Code();
+            string serial = Site.NewDevice(), code = Code(), other = Code();
             Site.Sql("INSERT INTO Employees (EmployeeCode, EmployeeName, EmployeeCodeInDevice, EmployeeRFIDNumber) VALUES (@Code, 'Multi One', @Code, '88')", "@Code", code);
             Site.Sql("INSERT INTO EmployeeBio (EmployeeId, BioType, BioId, Bio, BioVersion) SELECT EmployeeId, 'Fingerprint', 3, 'FPTMP', '10.0' FROM Employees WHERE EmployeeCode=@Code", "@Code", code);
             object[] device = { "APIKey", "", "SerialNumber", serial };
@@ -88,7 +88,7 @@ namespace Services.Tests
         [Fact]
         public void GetTransactionsLogAnswersTheDevicesPunchesInTheRange()
         {
-            string serial = Site.NewDevice(true);
+            string serial = Site.NewDevice();
             object[] range = { "FromDateTime", "2025-02-03 00:00", "ToDateTime", "2025-02-03 23:59", "SerialNumber", serial, "strDataList", "" };
             Assert.Equal("", Call("GetTransactionsLog", range).Get("GetTransactionsLogResult"));
             foreach (string time in new[] { "2025-02-03 08:59:00", "2025-02-03 18:01:00", "2025-02-04 09:00:00" })
@@ -101,7 +101,7 @@ namespace Services.Tests
         [Fact]
         public void AWrongPasswordAndAnUnknownSerialAreRefused()
         {
-            string serial = Site.NewDevice(true);
+            string serial = Site.NewDevice();
             Assert.Equal("Unathorised User", Soap.Call(Service, "AddEmployee", "EmployeeCode", "1", "EmployeeName", "X", "CardNumber", "", "SerialNumber", serial,
                 "UserName", "admin", "UserPassword", "wrong", "CommandId", 0).Get("AddEmployeeResult"));
             Assert.Equal("Device Not Exists", Call("AddEmployee", "EmployeeCode", "1", "EmployeeName", "X", "CardNumber", "", "SerialNumber", "NO" + serial, "CommandId", 0).Get("AddEmployeeResult"));

@@ -28,7 +28,7 @@ namespace Services.Tests
         [Fact]
         public void DoorControllerPunchAndConnectivityStatusOfANamedDevice()
         {
-            string serial = Site.NewDevice(true), name = "Door" + serial.Substring(1, 6), pin = serial.Substring(1, 6);
+            string serial = Site.NewDevice(), name = "Door" + serial.Substring(1, 6), pin = serial.Substring(1, 6);
             Site.Sql("UPDATE Devices SET DeviceSName=@Name, ConnectionType='TCP/IP', IpAddress='10.0.0.7', BaudRate='9600' WHERE SerialNumber=@SN", "@Name", name, "@SN", serial);
             Site.Sql("INSERT INTO Departments (DepartmentFName, DepartmentSName) VALUES ('Stores', @Name)", "@Name", "S" + pin);
             Site.Sql("INSERT INTO Employees (EmployeeCode, EmployeeName, EmployeeCodeInDevice, DepartmentId) SELECT @Code, 'Door Walker', @Pin, MAX(DepartmentId) FROM Departments WHERE DepartmentSName=@Name",
@@ -41,6 +41,12 @@ namespace Services.Tests
                 "PunchDirection", "0", "WorkCode", "0", "DeviceName", name);
             Assert.Equal("1|C" + pin + "|Door Walker|S" + pin, string.Join("|", punch.Get("AppenedLogsResult"), punch.Get("EmployeeCode"), punch.Get("EmployeeName"), punch.Get("Department")));
             Assert.Equal("in", Site.Sql("SELECT l.Direction FROM DeviceLogs_3_2025 l JOIN Devices d ON d.DeviceId=l.DeviceId WHERE d.SerialNumber=@SN AND l.UserId=@Pin", "@SN", serial, "@Pin", pin));
+            string login = "dl" + pin, newPin = "7" + pin;
+            Site.Sql("INSERT INTO Users (Login, Password, CompanyIdList) VALUES (@Login, @Password, '1'); INSERT INTO UserPermissions (UserId, PermissionName) VALUES (LAST_INSERT_ID(), 'OnlineDownloader')",
+                "@Login", login, "@Password", eTimeTrackLiteLibrary.Utilities.EncryptPassword.getEncryptedPassword("pw"));
+            var made = Soap.Call(Service, "AppenedLogs", "LoginName", login, "Password", "pw", "EmpCodeInDevice", newPin, "LogDate", "2025-03-10 09:05:00",
+                "PunchDirection", "0", "WorkCode", "0", "DeviceName", name);
+            Assert.Equal($"1|{newPin}|{newPin}", string.Join("|", made.Get("AppenedLogsResult"), made.Get("EmployeeCode"), made.Get("EmployeeName")));
             Assert.Equal("4", Soap.Call(Service, "AppenedLogs", "LoginName", "admin", "Password", "admin", "EmpCodeInDevice", pin, "LogDate", "2025-03-10 09:01:00",
                 "PunchDirection", "0", "WorkCode", "0", "DeviceName", "NoSuch" + name).Get("AppenedLogsResult"));
 

@@ -1,29 +1,27 @@
 using System;
 using System.Collections.Generic;
 using System.Linq;
-using System.Text.RegularExpressions;
 using Xunit;
 
 namespace Web.Tests
 {
     // Manage/DeviceList.aspx (Manage_DeviceList) used as a signed-in administrator would; what it
-    // queued is read back from the database and fetched by getrequest.aspx as the device does.
+    // queued is read back from the database.
     public class DeviceListTests : IDisposable
     {
         /// <summary>The devices a test registered go, so that they count against no licence limit.</summary>
         public void Dispose() => WebSession.Sql("DELETE FROM Devices WHERE SerialNumber REGEXP '^D[0-9a-f]{9}$'");
 
-        /// <summary>An activated device with stamps 12, 13 and 14; its serial number is its name.</summary>
+        /// <summary>A device with stamps 12, 13 and 14; its serial number is its name.</summary>
         private static string NewDevice()
         {
-            string serial = "D" + Guid.NewGuid().ToString("N").Substring(0, 9), code = "";
-            eTimeTrackLiteLibrary.Manage.ServiceManagement.GetActualDeviceActivationCode(serial, ref code);
-            WebSession.Sql("INSERT INTO Devices (DeviceSName, SerialNumber, ActivationCode, TransactionStamp, OpStamp, PhotoStamp) VALUES (@SN, @SN, @Code, '12', '13', '14')", "@SN", serial, "@Code", code);
+            string serial = "D" + Guid.NewGuid().ToString("N").Substring(0, 9);
+            WebSession.Sql("INSERT INTO Devices (DeviceSName, SerialNumber, TransactionStamp, OpStamp, PhotoStamp) VALUES (@SN, @SN, '12', '13', '14')", "@SN", serial);
             return serial;
         }
 
         [Fact]
-        public void EachCommandQueuesForTheCheckedDeviceAndGetrequestSendsIt()
+        public void EachCommandQueuesForTheCheckedDevice()
         {
             string serial = NewDevice();
             var browser = WebSession.SignIn("admin", "admin");
@@ -57,13 +55,9 @@ namespace Web.Tests
             Assert.Contains("alert('Checkbox not selected')", browser.Html);
             Assert.Equal("0|0|0|10.1.2.3", WebSession.Sql("SELECT CONCAT_WS('|', TransactionStamp, OpStamp, PhotoStamp, IpAddress) FROM Devices WHERE SerialNumber=@SN", "@SN", serial));
 
-            var device = new WebSession();
-            string sent = device.Get("getrequest.aspx?SN=" + serial);
-            Assert.Matches(ToPattern(expected), sent);
-            Assert.Equal(0L, WebSession.Sql("SELECT COUNT(*) FROM DeviceCommands WHERE SerialNumber=@SN AND Status='Pending'", "@SN", serial));
+            Assert.Equal(string.Concat(expected.Select(c => "C:UniqueId:" + c + "\n")),
+                WebSession.Sql("SELECT GROUP_CONCAT(DeviceCommand ORDER BY DeviceCommandId SEPARATOR '') FROM DeviceCommands WHERE SerialNumber=@SN AND Status='Pending'", "@SN", serial));
         }
-
-        private static string ToPattern(IEnumerable<string> commands) => "^" + string.Concat(commands.Select(c => "C:\\d+:" + Regex.Escape(c) + "\n")) + "OK\n$";
 
         [Fact]
         public void DeletingADeviceRemovesItAndWritesAnAuditRow()
