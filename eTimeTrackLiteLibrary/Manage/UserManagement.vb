@@ -69,5 +69,24 @@ Namespace Manage
                 objError.Message = ex.Message
             End Try
         End Sub
+
+        ''' <summary>Tells whether a password reset link names the user, its e-mail address and the code stored for it.</summary>
+        Public Shared Function CheckForgotPasswordLink(objUser As User, UniqueCode As String, ByRef objError As ErrorObj) As Boolean
+            Try
+                Return DatabaseConnection.GetTable("SELECT UserId FROM Users WHERE UserId=@UserId AND C1Email=@Email AND UniqueCode=@Code AND UniqueCode<>''", "@UserId", objUser.UserId, "@Email", objUser.C1Email, "@Code", UniqueCode).Rows.Count > 0
+            Catch ex As Exception
+                objError.Message = ex.Message
+                Return False
+            End Try
+        End Function
+
+        ''' <summary>Stores the user's new password (in its one-way form) and clears the code, so that the reset link serves once.</summary>
+        Public Shared Sub ResetForgotPassword(objUser As User, ByRef objError As ErrorObj)
+            Try
+                DatabaseConnection.Execute("UPDATE Users SET Password=@Password, MigrateToOtherCryptography=1, UniqueCode='' WHERE UserId=@UserId", "@Password", objUser.Password, "@UserId", objUser.UserId)
+            Catch ex As Exception
+                objError.Message = ex.Message
+            End Try
+        End Sub
     End Class
 End Namespace

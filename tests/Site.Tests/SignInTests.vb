@@ -59,7 +59,10 @@ Public Class SignInTests
     End Sub
 
     <Fact>
-    Public Sub ForgotPasswordMailsTheLinkToAKnownAddress()
+    Public Sub ForgotPasswordMailsALinkThatResetsThePasswordOnce()
+        WebSession.Sql("DELETE FROM Users WHERE Login='reset1'")
+        WebSession.Sql("INSERT INTO Users (Login, Password, CompanyIdList, C1Email) VALUES ('reset1', @Password, '1', 'reset1@localhost')",
+                       "@Password", eTimeTrackLiteLibrary.Utilities.EncryptPassword.getEncryptedPassword("old1"))
         Dim listener As New TcpListener(IPAddress.Loopback, 0)
         listener.Start()
         WebSession.Sql("UPDATE MailDetails SET SMTPHost='127.0.0.1', Port=@Port", "@Port", CType(listener.LocalEndpoint, IPEndPoint).Port)
@@ -71,13 +74,22 @@ Public Class SignInTests
         browser.Post(Fields("txt_EmailId", "nobody@localhost", "btnSave", "Submit"))
         Assert.Equal("Invalid Email Id.", browser.Text("lblError"))
 
-        browser.Post(Fields("txt_EmailId", "admin@localhost", "btnSave", "Submit"))
+        browser.Post(Fields("txt_EmailId", "reset1@localhost", "btnSave", "Submit"))
         Assert.Equal("eMail Sent successfully.", browser.Text("lblError"))
         Assert.True(received.Wait(10000))
         listener.Stop()
-        Assert.Contains("RCPT TO:<admin@localhost>", received.Result)
-        Assert.Contains("/ResetPassword.aspx?UserId=", received.Result.Replace("=" & vbCrLf, ""))
-        Assert.NotEqual("", CStr(WebSession.Sql("SELECT UniqueCode FROM Users WHERE Login='admin'")))
+        Assert.Contains("RCPT TO:<reset1@localhost>", received.Result)
+        Dim link = Regex.Match(received.Result.Replace("=" & vbCrLf, ""), "http\S*/ResetPassword\.aspx\?UserId=[^<\s]*").Value
+
+        browser.Get(link)
+        browser.Post(Fields("txt_NewPassword", "new1", "txt_ConfirmPassword", "new2", "btnSave", "Submit"))
+        Assert.Equal("The passwords do not match.", browser.Text("lblError"))
+        browser.Post(Fields("txt_NewPassword", "new1", "txt_ConfirmPassword", "new1", "btnSave", "Submit"))
+        Assert.Equal("Your password has been changed.", browser.Text("lblError"))
+        Assert.Contains("EvalutionPeriod.aspx?Diff=", WebSession.SignIn("reset1", "new1").Url)
+        Assert.Equal("Can't Login, Invalid UserName or Password.", WebSession.SignIn("reset1", "old1").Text("lbl_InValidError"))
+        browser.Get(link)
+        Assert.Equal("This link is not valid or has already been used.", browser.Text("lblError"))
     End Sub
 
     ''' <summary>Plays an SMTP server for one message and answers the whole conversation.</summary>
