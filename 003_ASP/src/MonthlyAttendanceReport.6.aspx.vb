@@ -290,6 +290,8 @@ Partial Public Class Reports_MonthlyAttendanceReport
             If dv1.Count = 1 Then
                 ' Sums late minutes for the "Late By Hrs" total.
                 Lat = Lat + CInt(dv1(0)("LateBy"))
+                If CInt(dv1(0)("LateBy")) > 0 Then TotalLateCount += 1
+                If CInt(dv1(0)("EarlyBy")) > 0 Then TotalEgbCount += 1
                 dr(CStr(i + 1)) = CStr(dv1(0)("StatusCode"))
                 TotalPresent += CDbl(dv1(0)("Present"))
                 TotalAbsent += CDbl(dv1(0)("Absent"))
@@ -321,6 +323,7 @@ Partial Public Class Reports_MonthlyAttendanceReport
                 End If
                 Dim OverTime As Integer = CInt(dv1(0)("OverTime"))
                 If OverTime <> 0 Then
+                    TotalOT += OverTime
                     ' An empty d3 means zero worked minutes, so overtime alone becomes the day's
                     ' duration.
                     If dr((i + 1) & "d3") = "" Then
@@ -336,6 +339,7 @@ Partial Public Class Reports_MonthlyAttendanceReport
                 Else
                     dr((i + 1) & "d3") = "00:00"
                 End If
+                TotDur += CInt(dv1(0)("Duration"))
 
             End If
             d = DateAdd(DateInterval.Day, 1, d)

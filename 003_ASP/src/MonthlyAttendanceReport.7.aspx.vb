@@ -255,6 +255,7 @@ Partial Class Reports_MonthlyAttendanceReport
         Dim ShiftDurationString As String
         Dim WeeklyCountEarlyGoing As Integer = 0
         Dim WeeklyCountLateBy As Integer = 0
+        Dim LateTotal As Integer
         Dim LateHrs As String
         Dim dateformat As New Utilities.DateFormat
         Dim AttendanceDetailsView = New DataView(dsSource.Tables(0), "EmployeeId=" & objEmployee.EmployeeId, "", DataViewRowState.CurrentRows)
@@ -281,14 +282,23 @@ Partial Class Reports_MonthlyAttendanceReport
                 NewRow(i + 1 & "d" & 1) = CStr(dv.Item(0).Item("P1Status"))
                 NewRow(i + 1 & "d" & 2) = CStr(dv.Item(0).Item("P2Status"))
                 NewRow(i + 1 & "d" & 3) = CStr(dv.Item(0).Item("P3Status"))
+                Present = Present + CDbl(dv.Item(0).Item("Present"))
+                Absent = Absent + CDbl(dv.Item(0).Item("Absent"))
+                WeeklyOff = WeeklyOff + CInt(dv.Item(0).Item("WeeklyOff"))
+                HolidayCount = HolidayCount + CInt(dv.Item(0).Item("Holiday"))
+                LeavesTaken = LeavesTaken + CDbl(dv.Item(0).Item("LeaveDuration"))
+                ShiftDurationTotal = ShiftDurationTotal + CInt(dv.Item(0).Item("Duration"))
+                OverTimeTotal1 = OverTimeTotal1 + CInt(dv.Item(0).Item("OverTime"))
+                LateTotal = LateTotal + CInt(dv.Item(0).Item("LateBy"))
+                If CInt(dv.Item(0).Item("LateBy")) > 0 Then WeeklyCountLateBy = WeeklyCountLateBy + 1
+                If CInt(dv.Item(0).Item("EarlyBy")) > 0 Then WeeklyCountEarlyGoing = WeeklyCountEarlyGoing + 1
             End If
 
             dtStartdate = DateAdd(DateInterval.Day, 1, dtStartdate)
             i = i + 1
         End While
-        OverTimeString = dateformat.ConvertMinuteToProperFormat(CInt(ShiftDurationTotal))
-        ShiftDurationString = dateformat.ConvertMinuteToProperFormat(CInt(OverTimeTotal1))
-        Dim LateTotal As Integer
+        OverTimeString = dateformat.ConvertMinuteToProperFormat(CInt(OverTimeTotal1))
+        ShiftDurationString = dateformat.ConvertMinuteToProperFormat(CInt(ShiftDurationTotal))
         LateHrs = dateformat.ConvertMinuteToProperFormat(LateTotal)
 
         NewRow("LogRecords") = " Total Duration: " & ShiftDurationString & " Hrs. Total OT: " & OverTimeString & " Hrs. Present: " & Present & " Absent: " & Absent & " WeeklyOff: " & WeeklyOff & " Holidays: " & HolidayCount & " Leaves Taken: " & LeavesTaken & " Late By Hrs: " & LateHrs & " Late By Days: " & WeeklyCountLateBy & " Early going By Days: " & WeeklyCountEarlyGoing
