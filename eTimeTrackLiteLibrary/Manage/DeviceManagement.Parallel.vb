@@ -87,7 +87,7 @@ Namespace Manage
                 Map(d.DeviceId, objDevice.DeviceId, False)
                 Map(d.VerifyMode, objLog.VerifyModeName, False)
                 For Each reserved As String() In {({CStr(d.IsReservedField1), d.ReservedField1, d.ReservedField1Value}), ({CStr(d.IsReservedField2), d.ReservedField2, d.ReservedField2Value})}
-                    If reserved(0) <> "0" AndAlso reserved(1).Trim() <> "" Then columns.Add(reserved(1)) : values.Add(reserved(2))
+                    If reserved(0) <> "0" Then Map(reserved(1), LiteralValue(reserved(2)), False)
                 Next
                 Using connection As MySqlConnection = OpenParallel(d.ServerName, If(d.DatabaseType = "My Sql", d.Port, ""), d.DatabaseName, d.DatabaseUserName, Encryption64.Decrypt(d.DatabasePassword, "YOUR_ENCRYPTION_KEY")),
                       check As New MySqlCommand("SELECT 1 FROM " & d.TableName & If(keys.Count = 0, "", " WHERE " & String.Join(" AND ", keys)), connection),

@@ -20,10 +20,15 @@ Namespace Manage
             If exists AndAlso Not DropStoredProcedure Then Return
             If exists Then DatabaseConnection.Execute("DROP PROCEDURE " & SyncProcedure)
             DatabaseConnection.Execute("CREATE PROCEDURE " & SyncProcedure & "(IN SourceTable VARCHAR(64), IN TargetTable VARCHAR(401), " &
-                "IN TargetColumns TEXT, IN SourceValues TEXT, IN MatchCondition TEXT) BEGIN " &
+                "IN TargetColumns TEXT, IN SourceValues TEXT, IN MatchCondition TEXT, IN InValue TEXT, IN OutValue TEXT, IN LogDateTimeFormat TEXT, " &
+                "IN LogDateFormat TEXT, IN LogTimeFormat TEXT, IN DownloadDateFormat TEXT, IN LogDateTime2Format TEXT, IN LogDate2Format TEXT, " &
+                "IN LogTime2Format TEXT, IN Reserved1 TEXT, IN Reserved2 TEXT) BEGIN " &
                 "IF EXISTS (SELECT 1 FROM information_schema.TABLES WHERE TABLE_SCHEMA = DATABASE() AND TABLE_NAME = SourceTable) THEN " &
                 "EXECUTE IMMEDIATE CONCAT('INSERT INTO ', TargetTable, ' (', TargetColumns, ') SELECT ', SourceValues, ' FROM ', SourceTable, " &
-                "' l WHERE NOT EXISTS (SELECT 1 FROM ', TargetTable, ' t WHERE ', MatchCondition, ')'); END IF; END")
+                "' l, (SELECT ? InValue, ? OutValue, ? LogDateTimeFormat, ? LogDateFormat, ? LogTimeFormat, ? DownloadDateFormat, ? LogDateTime2Format, " &
+                "? LogDate2Format, ? LogTime2Format, ? Reserved1, ? Reserved2) p WHERE NOT EXISTS (SELECT 1 FROM ', TargetTable, ' t WHERE ', MatchCondition, ')') " &
+                "USING InValue, OutValue, LogDateTimeFormat, LogDateFormat, LogTimeFormat, DownloadDateFormat, LogDateTime2Format, LogDate2Format, " &
+                "LogTime2Format, Reserved1, Reserved2; END IF; END")
             Created = True
         End Sub
 
@@ -42,34 +47,38 @@ Namespace Manage
             With objDetails
                 add(.EmployeeCode, "(SELECT EmployeeCode FROM Employees WHERE EmployeeCodeInDevice = l.UserId LIMIT 1)", True)
                 add(.EmployeeCodeInDevice, "l.UserId", .EmployeeCode.Trim() = "")
-                add(.LogDateTime, DateAs("l.LogDate", .LogDateTimeFormat), True)
-                add(.LogDate, DateAs("l.LogDate", .LogDateFormat), True)
-                add(.LogTime, DateAs("l.LogDate", .LogTimeFormat), True)
-                add(.DownloadDate, DateAs("l.DownloadDate", .DownloadDateFormat), False)
-                add(.LogDateTime2, DateAs("l.LogDate", .LogDateTime2Format), True)
-                add(.LogDate2, DateAs("l.LogDate", .LogDate2Format), True)
-                add(.LogTime2, DateAs("l.LogDate", .LogTime2Format), True)
-                add(.Direction, "IF(l.Direction = 'in', " & Literal(.InValue) & ", " & Literal(.OutValue) & ")", False)
+                add(.LogDateTime, "DATE_FORMAT(l.LogDate, p.LogDateTimeFormat)", True)
+                add(.LogDate, "DATE_FORMAT(l.LogDate, p.LogDateFormat)", True)
+                add(.LogTime, "DATE_FORMAT(l.LogDate, p.LogTimeFormat)", True)
+                add(.DownloadDate, "DATE_FORMAT(l.DownloadDate, p.DownloadDateFormat)", False)
+                add(.LogDateTime2, "DATE_FORMAT(l.LogDate, p.LogDateTime2Format)", True)
+                add(.LogDate2, "DATE_FORMAT(l.LogDate, p.LogDate2Format)", True)
+                add(.LogTime2, "DATE_FORMAT(l.LogDate, p.LogTime2Format)", True)
+                add(.Direction, "IF(l.Direction = 'in', p.InValue, p.OutValue)", False)
                 add(.WorkCode, "l.WorkCode", False)
                 add(.SerialNumb, "(SELECT SerialNumber FROM Devices WHERE DeviceId = l.DeviceId)", False)
                 add(.DeviceShortName, "(SELECT DeviceSName FROM Devices WHERE DeviceId = l.DeviceId)", False)
                 add(.DeviceId, "l.DeviceId", False)
                 add(.VerifyMode, "l.VerificationMode", False)
-                If .IsReservedField1 <> 0 Then add(.ReservedField1, .ReservedField1Value, False)
-                If .IsReservedField2 <> 0 Then add(.ReservedField2, .ReservedField2Value, False)
+                If .IsReservedField1 <> 0 Then add(.ReservedField1, "p.Reserved1", False)
+                If .IsReservedField2 <> 0 Then add(.ReservedField2, "p.Reserved2", False)
                 If match.Count = 0 Then match = columns.Select(Function(c, i) "t." & c & " <=> " & values(i)).ToList()
-                DatabaseConnection.Execute("CALL " & SyncProcedure & "(@Source, @Target, @Columns, @Values, @Match)", "@Source", TableName,
-                    "@Target", .DatabaseName & "." & .TableName, "@Columns", String.Join(", ", columns), "@Values", String.Join(", ", values),
-                    "@Match", String.Join(" AND ", match))
+                DatabaseConnection.Execute("CALL " & SyncProcedure & "(@Source, @Target, @Columns, @Values, @Match, @In, @Out, @F1, @F2, @F3, @F4, @F5, @F6, @F7, @R1, @R2)",
+                    "@Source", TableName, "@Target", .DatabaseName & "." & .TableName, "@Columns", String.Join(", ", columns), "@Values", String.Join(", ", values),
+                    "@Match", String.Join(" AND ", match), "@In", .InValue, "@Out", .OutValue, "@F1", DateAs(.LogDateTimeFormat), "@F2", DateAs(.LogDateFormat),
+                    "@F3", DateAs(.LogTimeFormat), "@F4", DateAs(.DownloadDateFormat), "@F5", DateAs(.LogDateTime2Format), "@F6", DateAs(.LogDate2Format),
+                    "@F7", DateAs(.LogTime2Format), "@R1", LiteralValue(.ReservedField1Value), "@R2", LiteralValue(.ReservedField2Value))
             End With
         End Sub
 
-        Private Shared Function Literal(text As String) As String
-            Return "'" & If(text, "").Replace("\", "\\").Replace("'", "''") & "'"
+        ''' <summary>The value of a reserved field's SQL literal, as the settings hold it: 'ADMS' is ADMS, 5 is 5.</summary>
+        Private Shared Function LiteralValue(text As String) As String
+            If text.Length > 1 AndAlso text.StartsWith("'") AndAlso text.EndsWith("'") Then Return text.Substring(1, text.Length - 2).Replace("''", "'")
+            Return text
         End Function
 
-        ''' <summary>DATE_FORMAT of a date column in a .NET date format ("yyyy-MM-dd HH:mm:ss", "dd/MM/yyyy", "hh:mm tt", ...).</summary>
-        Private Shared Function DateAs(column As String, format As String) As String
+        ''' <summary>The DATE_FORMAT format of a .NET date format ("yyyy-MM-dd HH:mm:ss", "dd/MM/yyyy", "hh:mm tt", ...).</summary>
+        Private Shared Function DateAs(format As String) As String
             Dim tokens As String() = {"yyyy", "%Y", "yy", "%y", "MMMM", "%M", "MMM", "%b", "MM", "%m", "M", "%c", "dddd", "%W", "ddd", "%a",
                 "dd", "%d", "d", "%e", "HH", "%H", "H", "%k", "hh", "%h", "h", "%l", "mm", "%i", "m", "%i", "ss", "%s", "s", "%s", "tt", "%p", "%", "%%"}
             If format Is Nothing OrElse format = "" Then format = "yyyy-MM-dd HH:mm:ss"
@@ -85,7 +94,7 @@ Namespace Manage
                     result.Append(format(i)) : i += 1
                 End If
             End While
-            Return "DATE_FORMAT(" & column & ", " & Literal(result.ToString()) & ")"
+            Return result.ToString()
         End Function
     End Class
 End Namespace
