@@ -117,9 +117,9 @@ Namespace Manage
                 conditions.Add("(" & DatabaseConnection.AccessFilter(SqlCriteria) & ")")
                 If Val(DeviceId) <> 0 Then conditions.Add("dl.DeviceId=@Device")
                 objDataView = DatabaseConnection.GetTable("SELECT * FROM (SELECT dl.DeviceLogId, dl.DownloadDate, dl.DeviceId, dl.UserId, dl.LogDate, d.DeviceSName, " &
-                    "d.SerialNumber, dl.Direction, dl.VerificationMode, dl.BodyTemperature, dl.IsMaskOn, dl.Latitude, dl.Longitude, '" & table & "' AS TableName, dl.FileName " &
+                    "d.SerialNumber, dl.Direction, dl.VerificationMode, dl.BodyTemperature, dl.IsMaskOn, dl.Latitude, dl.Longitude, @Table AS TableName, dl.FileName " &
                     "FROM " & table & " dl JOIN Devices d ON d.DeviceId=dl.DeviceId" & If(conditions.Count = 0, "", " WHERE " & String.Join(" AND ", conditions)) & ") l" &
-                    OrderBy(SortBy, SortOrder) & " LIMIT " & Math.Max(1, CInt(Val(DataLimit))), "@Device", CInt(Val(DeviceId))).DefaultView
+                    OrderBy(SortBy, SortOrder) & " LIMIT @Limit", "@Device", CInt(Val(DeviceId)), "@Table", table, "@Limit", Math.Max(1, CInt(Val(DataLimit)))).DefaultView
             Catch ex As Exception
                 objError.Message = ex.Message
             End Try

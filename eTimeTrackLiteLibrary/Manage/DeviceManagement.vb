@@ -225,7 +225,7 @@ Namespace Manage
         ''' <summary>The device's pending commands, oldest first, at most MaxCount; they are marked "Sent".</summary>
         Public Shared Sub GetDeviceCommandsBySerialNumber(SerialNumber As String, ByRef DeviceCommands As ArrayList, ByRef objError As ErrorObj, Optional MaxCount As Integer = 1000)
             Try
-                Dim rows As DataTable = DatabaseConnection.GetTable("SELECT * FROM DeviceCommands WHERE SerialNumber=@SN AND Status='Pending' ORDER BY DeviceCommandId LIMIT " & MaxCount, "@SN", SerialNumber)
+                Dim rows As DataTable = DatabaseConnection.GetTable("SELECT * FROM DeviceCommands WHERE SerialNumber=@SN AND Status='Pending' ORDER BY DeviceCommandId LIMIT @Max", "@SN", SerialNumber, "@Max", MaxCount)
                 For Each row As DataRow In rows.Rows
                     DeviceCommands.Add(New DeviceCommand With {.DeviceCommandId = CInt(row("DeviceCommandId")), .Title = CStr(row("Title")), .Type = CStr(row("Type")),
                         .DeviceCommand = CStr(row("DeviceCommand")), .DeviceCommandFace = If(IsDBNull(row("DeviceCommandFace")), "", CStr(row("DeviceCommandFace"))),

@@ -34,11 +34,11 @@ Namespace Manage
             Try
                 Dim table As String = DeviceManagement.DeviceLogsTable(New Date(CInt(Year), CInt(Month), 1))
                 objDataView = DatabaseConnection.GetTable("SELECT * FROM (SELECT l.DeviceLogId AS DEVICELOGID, l.DeviceId AS DEVICEID, d.DeviceSName AS DEVICESNAME, l.LogDate AS LOGDATE, " &
-                    "l.IsApproved AS ISAPPROVED, '" & table & "' AS TABLENAME, l.FileName AS FILENAME, l.Direction, l.WorkCode, l.ApprovedBy, l.Remarks, " &
+                    "l.IsApproved AS ISAPPROVED, @Table AS TABLENAME, l.FileName AS FILENAME, l.Direction, l.WorkCode, l.ApprovedBy, l.Remarks, " &
                     "IFNULL(l.DownloadDate, l.LogDate) AS CreatedDate, DATE(l.LogDate) AS FromDate, DATE(l.LogDate) AS ToDate, e.EmployeeId, e.EmployeeCode, e.EmployeeName, " &
                     "e.EmployeeCodeInDevice, e.CompanyId, e.DepartmentId FROM " & table & " l JOIN Devices d ON d.DeviceId=l.DeviceId AND d." & ManualDevices &
                     " JOIN Employees e ON e.EmployeeCodeInDevice=l.UserId) v WHERE CompanyId=@Company AND (" & DatabaseConnection.AccessFilter(FilterExpression) & ") ORDER BY LOGDATE",
-                    "@Company", CompanyId).DefaultView
+                    "@Company", CompanyId, "@Table", table).DefaultView
             Catch ex As Exception
                 objError.Message = ex.Message
             End Try
