@@ -66,10 +66,9 @@ public partial class Reports_SummaryReport
     }
 
     /// <summary>
-    /// A LeaveSummary row for each leave type: Allowed is the employee's own allowance for the
-    /// range's first year, else the type's YearlyLimit when its gender is the employee's or "All",
-    /// else 0; Taken the approved leave days inside the range (a half day counts 0.5, a quarter
-    /// 0.25, 3/4Day 0.75); Balance what is left.
+    /// A LeaveSummary row for each leave type: Allowed is the employee's allowance for the range's
+    /// first year (LeaveEntryManagement.Allowance); Taken the approved leave days inside the range,
+    /// each the part of a day that LeaveEntryManagement.LeavePart says; Balance what is left.
     /// </summary>
     private void CalculateLeaveSummary(Employee objEmployee, DataView objLeaveTypes, DataSet dsSource, ref AttendanceDetails Report, string FromDate, string ToDate)
     {
@@ -83,16 +82,15 @@ public partial class Reports_SummaryReport
         EmployeeLeaveManagement.GetEmployeeLeaveSummary(objEmployee.EmployeeId, first.Year.ToString(), ref allowances, ref error, "");
         foreach (DataRowView type in objLeaveTypes)
         {
-            string gender = Convert.ToString(type["Gender"]);
-            double allowed = gender == "All" || gender == objEmployee.Gender ? Convert.ToDouble(type["YearlyLimit"]) : 0, taken = 0;
+            object allowance = DBNull.Value;
             foreach (DataRowView own in allowances)
-                if (Convert.ToString(own["LeaveTypeId"]) == Convert.ToString(type["LeaveTypeId"])) allowed = Convert.ToDouble(own["AllowedLeaves"]);
+                if (Convert.ToString(own["LeaveTypeId"]) == Convert.ToString(type["LeaveTypeId"])) allowance = own["AllowedLeaves"];
+            double allowed = LeaveEntryManagement.Allowance(allowance, type["YearlyLimit"], Convert.ToString(type["Gender"]), objEmployee.Gender), taken = 0;
             foreach (DataRow entry in dsSource.Tables[0].Select("EmployeeId=" + objEmployee.EmployeeId + " and LeaveTypeId=" + type["LeaveTypeId"] + " and IsApproved<>0"))
             {
                 DateTime from = Convert.ToDateTime(entry["FromDate"]) < first ? first : Convert.ToDateTime(entry["FromDate"]);
                 DateTime to = Convert.ToDateTime(entry["ToDate"]) > last ? last : Convert.ToDateTime(entry["ToDate"]);
-                string status = Convert.ToString(entry["LeaveStatus"]);
-                if (to >= from) taken += ((to - from).Days + 1) * (status == "HalfDay" ? 0.5 : status == "QuarterDay" ? 0.25 : status == "3/4Day" ? 0.75 : 1);
+                if (to >= from) taken += ((to - from).Days + 1) * LeaveEntryManagement.LeavePart(Convert.ToString(entry["LeaveStatus"]));
             }
             summary.Rows.Add(objEmployee.EmployeeId, objEmployee.EmployeeCode, objEmployee.EmployeeName, objEmployee.DepartmentSName, objEmployee.CompanySName, objEmployee.CompanyLogo,
                 objEmployee.Designation, type["LeaveTypeSName"], type["LeaveTypeFName"], allowed, taken, allowed - taken);

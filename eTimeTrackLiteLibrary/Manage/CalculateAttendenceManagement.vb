@@ -180,7 +180,7 @@ Namespace Manage
                 code = If(punched, "WOP", "WO")
                 status = If(punched, "WeeklyOff Present", "WeeklyOff")
             ElseIf leave IsNot Nothing Then
-                Dim part As Double = LeavePart(CStr(leave("LeaveStatus")))
+                Dim part As Double = LeaveEntryManagement.LeavePart(CStr(leave("LeaveStatus")))
                 row("IsOnLeave") = -1
                 row("LeaveTypeId") = leave("LeaveTypeId")
                 row("LeaveType") = leave("LeaveTypeSName")
@@ -236,16 +236,6 @@ Namespace Manage
                 If test(row) Then Return row
             Next
             Return Nothing
-        End Function
-
-        ''' <summary>The part of the day a leave takes: HalfDay, QuarterDay, 3/4Day, else the whole day.</summary>
-        Private Shared Function LeavePart(LeaveStatus As String) As Double
-            Select Case LeaveStatus
-                Case "HalfDay" : Return 0.5
-                Case "QuarterDay" : Return 0.25
-                Case "3/4Day" : Return 0.75
-                Case Else : Return 1
-            End Select
         End Function
 
         Private Shared Sub Save(row As Dictionary(Of String, Object))

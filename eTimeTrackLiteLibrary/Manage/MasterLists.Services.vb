@@ -3,15 +3,28 @@ Imports eTimeTrackLiteLibrary.Data.Master
 Namespace Manage
     ''' <summary>Leave entries as the services add, change and check them.</summary>
     Partial Public Class LeaveEntryManagement
-        ''' <summary>The days a leave takes: each day of it whole, or the part that HalfDay, QuarterDay or 3/4Day says.</summary>
-        Friend Shared Function LeaveDays(FromDate As Date, ToDate As Date, LeaveStatus As String) As Double
-            Dim days As Double = Math.Abs((ToDate.Date - FromDate.Date).Days) + 1
+        ''' <summary>The part of the day a leave takes: HalfDay, QuarterDay, 3/4Day, else the whole day.</summary>
+        Public Shared Function LeavePart(LeaveStatus As String) As Double
             Select Case LeaveStatus
-                Case "HalfDay" : Return days / 2
-                Case "QuarterDay" : Return days / 4
-                Case "3/4Day" : Return days * 0.75
-                Case Else : Return days
+                Case "HalfDay" : Return 0.5
+                Case "QuarterDay" : Return 0.25
+                Case "3/4Day" : Return 0.75
+                Case Else : Return 1
             End Select
+        End Function
+
+        ''' <summary>The days a leave takes: each day of it, the part of it that its LeavePart says.</summary>
+        Friend Shared Function LeaveDays(FromDate As Date, ToDate As Date, LeaveStatus As String) As Double
+            Return (Math.Abs((ToDate.Date - FromDate.Date).Days) + 1) * LeavePart(LeaveStatus)
+        End Function
+
+        ''' <summary>
+        ''' The leaves of a type an employee may take in a year: the employee's own allowance when
+        ''' set (not DBNull), else the type's YearlyLimit when its Gender is "All" or the employee's, else 0.
+        ''' </summary>
+        Public Shared Function Allowance(OwnAllowance As Object, YearlyLimit As Object, TypeGender As String, EmployeeGender As String) As Double
+            If Not IsDBNull(OwnAllowance) Then Return CDbl(OwnAllowance)
+            Return If(TypeGender = "All" OrElse TypeGender = EmployeeGender, CDbl(YearlyLimit), 0)
         End Function
 
         ''' <summary>
@@ -27,14 +40,8 @@ Namespace Manage
                 "WHERE t.LeaveTypeId=@Type", "@Employee", EmployeeId, "@Year", year, "@Type", objLeaveEntry.LeaveTypeId)
             If types.Rows.Count = 0 Then Return True
             Dim type As DataRow = types.Rows(0)
-            Dim allowed As Double
-            If Not IsDBNull(type("AllowedLeaves")) Then
-                allowed = CDbl(type("AllowedLeaves"))
-            ElseIf CDbl(type("YearlyLimit")) > 0 Then
-                allowed = If(CStr(type("Gender")) = "All" OrElse CStr(type("Gender")) = CStr(type("EmployeeGender")), CDbl(type("YearlyLimit")), 0)
-            Else
-                Return True
-            End If
+            If IsDBNull(type("AllowedLeaves")) AndAlso CDbl(type("YearlyLimit")) <= 0 Then Return True
+            Dim allowed As Double = Allowance(type("AllowedLeaves"), type("YearlyLimit"), CStr(type("Gender")), CStr(type("EmployeeGender")))
             Dim taken As Double = LeaveDays(objLeaveEntry.FromDate, objLeaveEntry.ToDate, objLeaveEntry.LeaveStatus)
             For Each row As DataRow In DatabaseConnection.GetTable("SELECT FromDate, ToDate, LeaveStatus FROM LeaveEntries WHERE EmployeeId=@Employee AND LeaveTypeId=@Type AND YEAR(FromDate)=@Year",
                     "@Employee", EmployeeId, "@Type", objLeaveEntry.LeaveTypeId, "@Year", CInt(year)).Rows

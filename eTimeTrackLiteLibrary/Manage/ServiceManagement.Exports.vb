@@ -53,8 +53,10 @@ Namespace Manage
 
         ''' <summary>The id of the device that stands for punches from the mobile app ("0" when there is none).</summary>
         Public Shared Sub GetMobileDeviceId(ByRef DeviceId As String, sSource As String, URL As String)
-            Dim rows As DataTable = DatabaseConnection.GetTable("SELECT DeviceId FROM Devices WHERE DeviceType='Mobile' ORDER BY DeviceId LIMIT 1")
-            DeviceId = If(rows.Rows.Count = 0, "0", rows.Rows(0)(0).ToString())
+            Dim objDevice As New Device, objError As New ErrorObj
+            MobileServiceManagement.GetMobileDeviceId(objDevice, objError)
+            If objError.Message <> "" Then Throw New Exception(objError.Message)
+            DeviceId = objDevice.DeviceId.ToString()
         End Sub
 
         ''' <summary>
