@@ -125,17 +125,13 @@ Namespace Manage
             End Try
         End Sub
 
-        ''' <summary>The day's punches at temperature-measuring devices that meet the condition.</summary>
+        ''' <summary>The day's punches at temperature-measuring devices that meet the condition; a failing query throws (the callers take no ErrorObj).</summary>
         Private Shared Function Covid19Count(LogDate As String, Condition As String, Temperature As String) As Integer
-            Try
-                Dim day As Date = CDate(LogDate).Date
-                Dim table As String = DeviceLogsTable(day)
-                Return CInt(DatabaseConnection.GetTable("SELECT COUNT(*) FROM " & table & " dl JOIN Devices d ON d.DeviceId=dl.DeviceId WHERE dl.LogDate>=@From AND dl.LogDate<@To " &
-                    "AND d.FaceDeviceType IN ('FaceTMP','ExternalTMP') AND " & Condition.Replace("@Table", table),
-                    "@From", day, "@To", day.AddDays(1), "@Temp", Val(Temperature)).Rows(0)(0))
-            Catch ex As Exception
-                Return 0
-            End Try
+            Dim day As Date = CDate(LogDate).Date
+            Dim table As String = DeviceLogsTable(day)
+            Return CInt(DatabaseConnection.GetTable("SELECT COUNT(*) FROM " & table & " dl JOIN Devices d ON d.DeviceId=dl.DeviceId WHERE dl.LogDate>=@From AND dl.LogDate<@To " &
+                "AND d.FaceDeviceType IN ('FaceTMP','ExternalTMP') AND " & Condition.Replace("@Table", table),
+                "@From", day, "@To", day.AddDays(1), "@Temp", Val(Temperature)).Rows(0)(0))
         End Function
 
         ''' <summary>Punches at or below the temperature by people with no approved high reading that day.</summary>
