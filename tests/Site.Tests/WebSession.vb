@@ -17,6 +17,8 @@ Public Class WebSession
         client.DefaultRequestHeaders.UserAgent.ParseAdd("Mozilla/5.0 (WebSession)")
     End Sub
     Public Property Html As String
+    ''' <summary>The last response's body as bytes (a download).</summary>
+    Public Property Body As Byte()
 
     Public Function [Get](path As String) As String
         Return Store(client.GetAsync(path).Result)
@@ -67,6 +69,7 @@ Public Class WebSession
         Url = response.RequestMessage.RequestUri.ToString()
         client.DefaultRequestHeaders.Referrer = response.RequestMessage.RequestUri
         Html = response.Content.ReadAsStringAsync().Result
+        Body = response.Content.ReadAsByteArrayAsync().Result
         Return Html
     End Function
 

@@ -18,6 +18,8 @@ namespace Web.Tests
         private readonly HttpClient client = new HttpClient(new HttpClientHandler { CookieContainer = new CookieContainer() }) { BaseAddress = new Uri(BaseUrl) };
         public string Url { get; private set; }
         public string Html { get; private set; }
+        /// <summary>The last response's body as bytes (a download).</summary>
+        public byte[] Body { get; private set; }
 
         public WebSession()
         {
@@ -92,6 +94,7 @@ namespace Web.Tests
             Url = response.RequestMessage.RequestUri.ToString();
             client.DefaultRequestHeaders.Referrer = response.RequestMessage.RequestUri;
             Html = response.Content.ReadAsStringAsync().Result;
+            Body = response.Content.ReadAsByteArrayAsync().Result;
             Xunit.Assert.True(response.IsSuccessStatusCode, Html);
             return Html;
         }
