@@ -1,8 +1,8 @@
 // Stand-in for Microsoft.Reporting.WebForms (ReportViewer, LocalReport, ReportDataSource,
 // ReportParameter), which is not in the repo. No .rdlc layouts exist, so a report is its title
 // (the layout's name), its parameters and the rows of each data source as a table, leaving out the
-// columns that are empty in every row: rendered as PDF, as an Excel (SpreadsheetML) workbook, or as
-// HTML, which is also what the control shows on its page.
+// columns that are empty in every row: rendered as PDF (through PdfSharpCore), as an Excel workbook
+// (through ClosedXML), or as HTML, which is also what the control shows on its page.
 using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
@@ -13,6 +13,10 @@ using System.Net;
 using System.Text;
 using System.Web.UI;
 using System.Web.UI.WebControls;
+using ClosedXML.Excel;
+using PdfSharpCore;
+using PdfSharpCore.Drawing;
+using PdfSharpCore.Pdf;
 
 namespace Microsoft.Reporting.WebForms
 {
@@ -78,8 +82,8 @@ namespace Microsoft.Reporting.WebForms
                     mimeType = "application/pdf"; fileNameExtension = "pdf"; encoding = "";
                     return Pdf();
                 case "EXCEL":
-                    mimeType = "application/vnd.ms-excel"; fileNameExtension = "xls";
-                    return Encoding.UTF8.GetBytes(Excel());
+                    mimeType = "application/vnd.openxmlformats-officedocument.spreadsheetml.sheet"; fileNameExtension = "xlsx"; encoding = "";
+                    return Excel();
                 case "HTML4.0":
                 case "HTML5":
                     mimeType = "text/html"; fileNameExtension = "html";
@@ -130,24 +134,28 @@ namespace Microsoft.Reporting.WebForms
             return html.Append("</div>").ToString();
         }
 
-        private string Excel()
+        /// <summary>A workbook with a sheet a data source: the title, the parameters, the columns' row, then the rows, all as text.</summary>
+        private byte[] Excel()
         {
-            var xml = new StringBuilder("<?xml version=\"1.0\" encoding=\"utf-8\"?>\n<?mso-application progid=\"Excel.Sheet\"?>\n" +
-                "<Workbook xmlns=\"urn:schemas-microsoft-com:office:spreadsheet\" xmlns:ss=\"urn:schemas-microsoft-com:office:spreadsheet\">\n");
-            var names = new HashSet<string>();
-            foreach (var table in Tables())
+            using (var book = new XLWorkbook())
+            using (var stream = new MemoryStream())
             {
-                var name = new string((table.Name ?? "Sheet").Split('_').Last().Where(c => "[]:*?/\\".IndexOf(c) < 0).Take(28).ToArray());
-                while (!names.Add(name)) name += "1";
-                xml.Append("<Worksheet ss:Name=\"" + WebUtility.HtmlEncode(name) + "\"><Table>\n");
-                foreach (var row in new[] { new[] { Title }, new[] { ParameterLine }, table.Columns }.Concat(table.Rows).Where(r => r.Length > 0))
-                    xml.Append("<Row>" + string.Concat(row.Select(v => "<Cell><Data ss:Type=\"String\">" + WebUtility.HtmlEncode(v) + "</Data></Cell>")) + "</Row>\n");
-                xml.Append("</Table></Worksheet>\n");
+                var names = new HashSet<string>(StringComparer.OrdinalIgnoreCase);
+                foreach (var table in Tables())
+                {
+                    var name = new string((table.Name ?? "Sheet").Split('_').Last().Where(c => "[]:*?/\\".IndexOf(c) < 0).Take(28).ToArray());
+                    while (!names.Add(name)) name += "1";
+                    var sheet = book.Worksheets.Add(name);
+                    var rows = new[] { new[] { Title }, new[] { ParameterLine }, table.Columns }.Concat(table.Rows).Where(r => r.Length > 0).ToList();
+                    for (int r = 0; r < rows.Count; r++)
+                        for (int c = 0; c < rows[r].Length; c++) sheet.Cell(r + 1, c + 1).Value = rows[r][c];
+                }
+                book.SaveAs(stream);
+                return stream.ToArray();
             }
-            return xml.Append("</Workbook>\n").ToString();
         }
 
-        /// <summary>A text table in Courier on landscape A4 pages; lines too long for the page go on below.</summary>
+        /// <summary>A text table in DejaVu Sans Mono on landscape A4 pages; lines too long for the page go on below.</summary>
         private byte[] Pdf()
         {
             const int width = 185, perPage = 60;
@@ -170,44 +178,22 @@ namespace Microsoft.Reporting.WebForms
                     }
                 }
             }
-            var pages = lines.Select((l, i) => new { l, i }).GroupBy(x => x.i / perPage, x => x.l).ToList();
-            var objects = new List<string>
+            using (var document = new PdfDocument())
+            using (var stream = new MemoryStream())
             {
-                "<< /Type /Catalog /Pages 2 0 R >>",
-                "<< /Type /Pages /Kids [" + string.Join(" ", pages.Select((p, i) => (4 + 2 * i) + " 0 R")) + "] /Count " + pages.Count + " >>",
-                "<< /Type /Font /Subtype /Type1 /BaseFont /Courier /Encoding /WinAnsiEncoding >>"
-            };
-            foreach (var page in pages)
-            {
-                var text = "BT /F1 7 Tf 9 TL 30 565 Td\n" + string.Join("\n", page.Select(l => "(" + PdfText(l) + ") Tj T*")) + "\nET";
-                objects.Add("<< /Type /Page /Parent 2 0 R /MediaBox [0 0 842 595] /Resources << /Font << /F1 3 0 R >> >> /Contents " + (objects.Count + 2) + " 0 R >>");
-                objects.Add("<< /Length " + text.Length + " >>\nstream\n" + text + "\nendstream");
+                var font = new XFont("DejaVu Sans Mono", 7, XFontStyle.Regular, new XPdfFontOptions(PdfFontEncoding.Unicode));
+                for (int first = 0; first < lines.Count; first += perPage)
+                {
+                    var page = document.AddPage();
+                    page.Size = PageSize.A4;
+                    page.Orientation = PageOrientation.Landscape;
+                    using (var graphics = XGraphics.FromPdfPage(page))
+                        for (int i = first; i < Math.Min(first + perPage, lines.Count); i++)
+                            graphics.DrawString(lines[i], font, XBrushes.Black, 30, 30 + 9 * (i - first), XStringFormats.TopLeft);
+                }
+                document.Save(stream);
+                return stream.ToArray();
             }
-            var pdf = new StringBuilder("%PDF-1.4\n");
-            var offsets = new List<int>();
-            for (int i = 0; i < objects.Count; i++)
-            {
-                offsets.Add(pdf.Length);
-                pdf.Append((i + 1) + " 0 obj\n" + objects[i] + "\nendobj\n");
-            }
-            var xref = pdf.Length;
-            pdf.Append("xref\n0 " + (objects.Count + 1) + "\n0000000000 65535 f \n");
-            foreach (var offset in offsets) pdf.Append(offset.ToString("D10") + " 00000 n \n");
-            pdf.Append("trailer\n<< /Size " + (objects.Count + 1) + " /Root 1 0 R >>\nstartxref\n" + xref + "\n%%EOF\n");
-            return Encoding.GetEncoding("ISO-8859-1").GetBytes(pdf.ToString());
-        }
-
-        private static string PdfText(string value)
-        {
-            var text = new StringBuilder();
-            foreach (var c in value)
-            {
-                if (c == '\\' || c == '(' || c == ')') text.Append('\\').Append(c);
-                else if (c < 32 || c > 255) text.Append('?');
-                else if (c > 126) text.Append("\\" + Convert.ToString(c, 8));
-                else text.Append(c);
-            }
-            return text.ToString();
         }
     }
 }

@@ -1,4 +1,5 @@
-Imports System.Xml.Linq
+Imports System.IO
+Imports ClosedXML.Excel
 Imports eTimeTrackLiteLibrary
 Imports eTimeTrackLiteLibrary.Data.Common
 Imports eTimeTrackLiteLibrary.Manage
@@ -53,7 +54,7 @@ Public Class ReportPagesTests
     End Sub
 
     ''' <summary>Opens the page, picks the report type (a postback of its own) and generates the RP0 employees' report from..to (d-M-yyyy).</summary>
-    Private Shared Function Generate(browser As WebSession, page As String, type As String, format As String, fromDate As String, toDate As String, ParamArray more As String()) As String
+    Private Shared Function Generate(browser As WebSession, page As String, type As String, format As String, fromDate As String, toDate As String, ParamArray more As String()) As Byte()
         browser.Get(page)
         browser.Post(Fields("__EVENTTARGET", "drp_ReportType", "drp_ReportType", type))
         Dim form = Fields("drp_ReportType", type, "rbtn_FileFormat", format, "btn_GenerateReport", "Generate", "chk_FilterEmployee", "on", "txt_EmployeeCode", "RP0",
@@ -65,16 +66,32 @@ Public Class ReportPagesTests
         For Each pair In Fields(more)
             form(pair.Key) = pair.Value
         Next
-        Return browser.Post(form)
+        browser.Post(form)
+        Return browser.Body
     End Function
 
     ''' <summary>The rows of a sheet of an Excel report (title, parameters, then the columns' row) by column.</summary>
-    Friend Shared Function Sheet(xml As String, name As String) As List(Of Dictionary(Of String, String))
-        Dim ns As XNamespace = "urn:schemas-microsoft-com:office:spreadsheet"
-        Dim rows = XDocument.Parse(xml).Root.Elements(ns + "Worksheet").First(Function(w) w.Attribute(ns + "Name").Value = name).
-            Descendants(ns + "Row").Select(Function(r) r.Elements(ns + "Cell").Select(Function(c) c.Value).ToArray()).ToList()
-        Return rows.Skip(3).Select(Function(r) Enumerable.Range(0, r.Length).ToDictionary(Function(i) rows(2)(i), Function(i) r(i))).ToList()
+    Friend Shared Function Sheet(workbook As Byte(), name As String) As List(Of Dictionary(Of String, String))
+        Using book As New XLWorkbook(New MemoryStream(workbook))
+            Dim worksheet = book.Worksheet(name)
+            Dim columns = worksheet.Row(3).CellsUsed().Select(Function(c) c.GetString()).ToArray()
+            Return Enumerable.Range(4, Math.Max(0, worksheet.LastRowUsed().RowNumber() - 3)).Select(Function(r) Enumerable.Range(0, columns.Length).ToDictionary(Function(i) columns(i), Function(i) worksheet.Cell(r, i + 1).GetString())).ToList()
+        End Using
     End Function
+
+    ''' <summary>The texts of every cell of an Excel report.</summary>
+    Private Shared Function Cells(workbook As Byte()) As String()
+        Using book As New XLWorkbook(New MemoryStream(workbook))
+            Return book.Worksheets.SelectMany(Function(s) s.CellsUsed()).Select(Function(c) c.GetString()).ToArray()
+        End Using
+    End Function
+
+    ''' <summary>Checks that the bytes are a PDF that PdfSharpCore wrote.</summary>
+    Private Shared Sub AssertPdf(pdf As Byte())
+        Dim text = System.Text.Encoding.ASCII.GetString(pdf)
+        Assert.StartsWith("%PDF-", text)
+        Assert.Contains("/Producer (PDFsharp", text)
+    End Sub
 
     <Fact>
     Public Sub MonthlyReportTypesComeBackInEachFormatFromThePunches()
@@ -82,10 +99,10 @@ Public Class ReportPagesTests
         Dim types = {"Basic Report", "Summary Report", "Basic Work Duration", "Detailed Work Duration", "Periodwise Report", "OT Summary", "Custom Monthly Status Report",
             "Monthly Late Arrival Early Departure Report", "Monthly Hour Wise Summary", "Monthly Sheet Designation", "Monthly First In Report", "Late+Early Muster Detail", "Detailed Work Duration(Four Punch)"}
         For Each type In types
-            Assert.StartsWith("%PDF-1.4", Generate(browser, Monthly, type, "PDF", "1-4-2024", "30-4-2024"))
-            Assert.Contains(If(type = "Monthly Sheet Designation", "<Data ss:Type=""String"">Tester</Data>", "RP0"), Generate(browser, Monthly, type, "Excel", "1-4-2024", "30-4-2024"))
+            AssertPdf(Generate(browser, Monthly, type, "PDF", "1-4-2024", "30-4-2024"))
+            Assert.Contains(Cells(Generate(browser, Monthly, type, "Excel", "1-4-2024", "30-4-2024")), Function(c) If(type = "Monthly Sheet Designation", c = "Tester", c.Contains("RP0")))
         Next
-        Assert.StartsWith("%PDF-1.4", Generate(browser, Monthly & "?ReportName=Form13 Report", "Form13 Report", "PDF", "1-4-2024", "30-4-2024", "drp_SelectMonth", "4", "drp_SelectYrear", "2024"))
+        AssertPdf(Generate(browser, Monthly & "?ReportName=Form13 Report", "Form13 Report", "PDF", "1-4-2024", "30-4-2024", "drp_SelectMonth", "4", "drp_SelectYrear", "2024"))
         Dim form13 = Sheet(Generate(browser, Monthly & "?ReportName=Form13 Report", "Form13 Report", "Excel", "1-4-2024", "30-4-2024", "drp_SelectMonth", "4", "drp_SelectYrear", "2024"), "EmployeeAttendance")
         Assert.Equal(("01", "9:00"), (form13.First(Function(r) r("EmployeeCode") = "RP01")("2"), form13.First(Function(r) r("EmployeeCode") = "RP01")("2d2")))
 
@@ -94,8 +111,8 @@ Public Class ReportPagesTests
         Assert.Equal(("P", "09:20", "18:00", "00:15"), (late("1"), late("1d1"), late("1d2"), late("1d4")))
         Assert.Equal(("01:55", "02:00"), (detailed.First(Function(r) r("EmployeeCode") = "RP04")("1d5"), detailed.First(Function(r) r("EmployeeCode") = "RP08")("1d6")))
 
-        Assert.Contains(vbCrLf & "RP03,1,", Generate(browser, Monthly, "CSV Export", "Excel", "1-4-2024", "30-4-2024"))
-        Dim lines = Generate(browser, Monthly & "?ReportName=Monthly CSV Export", "Custom CSV Export", "Excel", "1-4-2024", "30-4-2024").Split({vbCrLf}, StringSplitOptions.None)
+        Assert.Contains(vbCrLf & "RP03,1,", System.Text.Encoding.UTF8.GetString(Generate(browser, Monthly, "CSV Export", "Excel", "1-4-2024", "30-4-2024")))
+        Dim lines = System.Text.Encoding.UTF8.GetString(Generate(browser, Monthly & "?ReportName=Monthly CSV Export", "Custom CSV Export", "Excel", "1-4-2024", "30-4-2024")).Split({vbCrLf}, StringSplitOptions.None)
         Assert.Equal("1", lines.First(Function(l) l.StartsWith("RP05,0,")).Split(","c)(Array.IndexOf(lines(0).Split(","c), "CL")))
     End Sub
 
@@ -125,12 +142,12 @@ Public Class ReportPagesTests
             Assert.Equal(status.Value, String.Join(" ", listed.Select(Function(r) r("EmployeeCode")).OrderBy(Function(c) c)))
         Next
         For Each type In {"Basic Report", "Detailed Report", "In Out Duration Report", "Detailed Summary Report", "Summary Report", "IN/OUT Punch Report"}
-            Assert.StartsWith("%PDF-1.4", Generate(browser, Daily, type, "PDF", "1-4-2024", "1-4-2024"))
-            Assert.Contains("RP08", Generate(browser, Daily, type, "Excel", "1-4-2024", "1-4-2024"))
+            AssertPdf(Generate(browser, Daily, type, "PDF", "1-4-2024", "1-4-2024"))
+            Assert.Contains(Cells(Generate(browser, Daily, type, "Excel", "1-4-2024", "1-4-2024")), Function(c) c.Contains("RP08"))
         Next
         Dim punches = Sheet(Generate(browser, Daily, "IN/OUT Punch Report", "Excel", "1-4-2024", "1-4-2024"), "LogRecords").First(Function(r) r("EmployeeCode") = "RP08")
         Assert.Equal(("09:00", "20:00"), (punches("Log1"), punches("Log2")))
-        Assert.Contains("2024-04-01,RP03,Report 3,", Generate(browser, Daily, "CSV Export", "Excel", "1-4-2024", "1-4-2024"))
+        Assert.Contains("2024-04-01,RP03,Report 3,", System.Text.Encoding.UTF8.GetString(Generate(browser, Daily, "CSV Export", "Excel", "1-4-2024", "1-4-2024")))
     End Sub
 
     <Fact>

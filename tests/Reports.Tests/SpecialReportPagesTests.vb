@@ -71,7 +71,7 @@ Public Class SpecialReportPagesTests
     End Sub
 
     ''' <summary>Opens the page and generates its report as Excel for the employees whose code has the text, from..to (d-M-yyyy), with more fields.</summary>
-    Private Shared Function Generate(browser As WebSession, page As String, code As String, fromDate As String, toDate As String, ParamArray more As String()) As String
+    Private Shared Function Generate(browser As WebSession, page As String, code As String, fromDate As String, toDate As String, ParamArray more As String()) As Byte()
         browser.Get(page)
         Dim form = Fields("rbtn_FileFormat", "Excel", "btn_GenerateReport", "Generate", "chk_FilterEmployee", "on", "txt_EmployeeCode", code,
             "drp_EmployeeCategory", "0", "drp_EmployeeDesignation", "All", "drp_EmployeeLocation", "All", "drp_EmployeeType", "All")
@@ -82,12 +82,13 @@ Public Class SpecialReportPagesTests
         For Each pair In Fields(more)
             form(pair.Key) = pair.Value
         Next
-        Return browser.Post(form)
+        browser.Post(form)
+        Return browser.Body
     End Function
 
     ''' <summary>The rows of the report's sheet as "column=value" texts of the columns named, one a row, sorted.</summary>
-    Private Shared Function Rows(xml As String, sheet As String, ParamArray columns As String()) As String()
-        Return ReportPagesTests.Sheet(xml, sheet).Select(Function(r) String.Join(" ", columns.Select(Function(c) If(r.ContainsKey(c), r(c), "")))).OrderBy(Function(r) r).ToArray()
+    Private Shared Function Rows(workbook As Byte(), sheet As String, ParamArray columns As String()) As String()
+        Return ReportPagesTests.Sheet(workbook, sheet).Select(Function(r) String.Join(" ", columns.Select(Function(c) If(r.ContainsKey(c), r(c), "")))).OrderBy(Function(r) r).ToArray()
     End Function
 
     <Fact>

@@ -1,7 +1,9 @@
 using System;
 using System.Collections.Generic;
+using System.IO;
 using System.Linq;
-using System.Xml.Linq;
+using System.Text;
+using ClosedXML.Excel;
 using eTimeTrackLiteLibrary;
 using eTimeTrackLiteLibrary.Data.Common;
 using eTimeTrackLiteLibrary.Manage;
@@ -82,23 +84,34 @@ namespace SummaryReport.Tests
         public SummaryReportTests(SummaryData data) { }
 
         /// <summary>Opens the report of this title and generates it for the SR0 employees, April 2023 or the attendance year 2023.</summary>
-        private static string Generate(WebSession browser, string title, string format, params string[] more)
+        private static byte[] Generate(WebSession browser, string title, string format, params string[] more)
         {
             browser.Get(Page + Uri.EscapeDataString(title));
             var form = new Dictionary<string, string> { { "rbtn_FileFormat", format }, { "btn_GenerateReport", "Generate" }, { "chk_FilterEmployee", "on" }, { "txt_EmployeeCode", "SR0" },
                 { "drp_EmployeeCategory", "0" }, { "drp_EmployeeDesignation", "All" }, { "drp_EmployeeLocation", "All" }, { "drp_EmployeeType", "All" },
                 { "drp_YearlyFromYear", "2023" }, { "drp_SelectMonth", "4" }, { "drp_SelectYrear", "2023" }, { "drp_status", "Working" } };
             for (int i = 0; i < more.Length; i += 2) form[more[i]] = more[i + 1];
-            return browser.Post(form);
+            browser.Post(form);
+            return browser.Body;
         }
 
         /// <summary>The rows of a sheet of an Excel report (title, parameters, then the columns' row) by column.</summary>
-        private static List<Dictionary<string, string>> Sheet(string xml, string name)
+        private static List<Dictionary<string, string>> Sheet(byte[] workbook, string name)
         {
-            XNamespace ns = "urn:schemas-microsoft-com:office:spreadsheet";
-            var rows = XDocument.Parse(xml).Root.Elements(ns + "Worksheet").First(w => w.Attribute(ns + "Name").Value == name)
-                .Descendants(ns + "Row").Select(r => r.Elements(ns + "Cell").Select(c => c.Value).ToArray()).ToList();
-            return rows.Skip(3).Select(r => Enumerable.Range(0, r.Length).ToDictionary(i => rows[2][i], i => r[i])).ToList();
+            using (var book = new XLWorkbook(new MemoryStream(workbook)))
+            {
+                var sheet = book.Worksheet(name);
+                var columns = sheet.Row(3).CellsUsed().Select(c => c.GetString()).ToArray();
+                return Enumerable.Range(4, Math.Max(0, sheet.LastRowUsed().RowNumber() - 3)).Select(r => Enumerable.Range(0, columns.Length).ToDictionary(i => columns[i], i => sheet.Cell(r, i + 1).GetString())).ToList();
+            }
+        }
+
+        /// <summary>Checks that the bytes are a PDF that PdfSharpCore wrote.</summary>
+        private static void AssertPdf(byte[] pdf)
+        {
+            string text = Encoding.ASCII.GetString(pdf);
+            Assert.StartsWith("%PDF-", text);
+            Assert.Contains("/Producer (PDFsharp", text);
         }
 
         private static Dictionary<string, string> Row(List<Dictionary<string, string>> rows, string column, string value) => rows.Single(r => r[column].Contains(value));
@@ -107,7 +120,7 @@ namespace SummaryReport.Tests
         public void YearlySummaryCountsEachAttendanceMonthAfterCalculatingTheYear()
         {
             var browser = WebSession.SignIn("admin", "admin");
-            Assert.StartsWith("%PDF-1.4", Generate(browser, "Yearly Summary Report", "PDF"));
+            AssertPdf(Generate(browser, "Yearly Summary Report", "PDF"));
             var rows = Sheet(Generate(browser, "Yearly Summary Report", "Excel"), "EmployeeAttendance");
             var one = Row(rows, "EmployeeCode", "SR01");
             Assert.Equal(("Apr 2023", "2", "22", "0", "5", "1"), (one["1"], one["1d1"], one["1d2"], one["1d3"], one["1d4"], one["1d5"]));
@@ -138,9 +151,9 @@ namespace SummaryReport.Tests
             var browser = WebSession.SignIn("admin", "admin");
             foreach (var status in new[] { ("Working", "SR01 SR02"), ("Resigned", "SR03") })
             {
-                var xml = Generate(browser, "Employee Details Report", "Excel", "drp_status", status.Item1);
-                Assert.Equal(status.Item2, string.Join(" ", Sheet(xml, "EmployeeAttendance").Select(r => r["EmployeeCode"]).OrderBy(c => c)));
-                Assert.Equal("Employee Details Report (" + status.Item1 + ")", Sheet(xml, "ReportDetails").Single()["ReportName"]);
+                var workbook = Generate(browser, "Employee Details Report", "Excel", "drp_status", status.Item1);
+                Assert.Equal(status.Item2, string.Join(" ", Sheet(workbook, "EmployeeAttendance").Select(r => r["EmployeeCode"]).OrderBy(c => c)));
+                Assert.Equal("Employee Details Report (" + status.Item1 + ")", Sheet(workbook, "ReportDetails").Single()["ReportName"]);
             }
         }
 
@@ -149,7 +162,7 @@ namespace SummaryReport.Tests
         {
             var browser = WebSession.SignIn("admin", "admin");
             foreach (var title in new[] { "MUSTER ROLL CUM WAGES REGISTER", "FORM J", "Detailed Form J Report" })
-                Assert.StartsWith("%PDF-1.4", Generate(browser, title, "PDF"));
+                AssertPdf(Generate(browser, title, "PDF"));
             var muster = Row(Sheet(Generate(browser, "MUSTER ROLL CUM WAGES REGISTER", "Excel"), "EmployeeAttendance"), "EmployeeCode", "SR01");
             Assert.Equal(("WO", "P", "A", "H", "2"), (muster["2"], muster["3"], muster["5"], muster["14"], muster["PresentDays"]));
             var formJ = Row(Sheet(Generate(browser, "FORM J", "Excel"), "EmployeeAttendance"), "EmployeeCode", "SR01");
@@ -165,7 +178,7 @@ namespace SummaryReport.Tests
                 "Generate Pay Slip", "Bank Transfer Statement", "Generate Payslip With Attendance Details", "Form 2A" };
             foreach (var title in titles)
             {
-                Assert.StartsWith("%PDF-1.4", Generate(browser, title, "PDF"));
+                AssertPdf(Generate(browser, title, "PDF"));
                 var rows = Sheet(Generate(browser, title, "Excel"), "PayslipDetails");
                 if (title == "Bank Transfer Statement")
                     Assert.Equal(("SR02", "6840", "SR Bank"), (rows.Single()["EmployeeCode"], rows.Single()["NetSalary"], rows.Single()["BankName"]));
@@ -190,7 +203,7 @@ namespace SummaryReport.Tests
         public void ShiftSchedulerShowsEachDaysShiftFromTheRoster()
         {
             var browser = WebSession.SignIn("admin", "admin");
-            Assert.StartsWith("%PDF-1.4", Generate(browser, "Employees Shift Scheduler", "PDF"));
+            AssertPdf(Generate(browser, "Employees Shift Scheduler", "PDF"));
             var one = Row(Sheet(Generate(browser, "Employees Shift Scheduler", "Excel"), "EmployeeAttendance"), "EmployeeCode", "SR01");
             Assert.Equal(("WO", "SR", "09:00", "SRN", "21:00", "06:00"), (one["2"], one["3"], one["3d1"], one["5"], one["5d1"], one["5d2"]));
             browser.Get("Reports/ReportViewer.aspx");
