@@ -1,7 +1,7 @@
-' Microsoft SQL Server can't be had on this machine: the "MS SQL Server" database type
+' MariaDB stands in for Microsoft SQL Server: the "MS SQL Server" database type
 ' (DBTypeCode "789") connects to MariaDB through MySqlConnector, with the saved server,
 ' database, user and password. "Oracle" goes through System.Data.OracleClient; "MS Access"
-' needs an OleDb provider that this machine doesn't have.
+' needs an OleDb provider, which Mono lacks.
 Imports System.IO
 Imports MySqlConnector
 
@@ -146,7 +146,7 @@ Public Class DatabaseConnection
     End Function
 
     Public Shared Function TestDB(Provider As String, DataSource As String, IsPasswordProtected As Boolean, password As String) As String
-        Return "No OleDb provider for MS Access databases is installed on this machine."
+        Return "No OleDb provider for MS Access databases is installed."
     End Function
 
     Public Shared Function TestSqlDB(Provider As String, Server As String, Database As String, Authentication As String, User As String, password As String) As String

@@ -315,7 +315,7 @@ CREATE TABLE IF NOT EXISTS SMSDetails (
   AbsentMessage VARCHAR(500) NOT NULL DEFAULT '{EmployeeName} is absent on {Date}.'
 );
 INSERT IGNORE INTO SMSDetails (SMSDetailsId) VALUES (1);
--- Attendance (issue F1). Flags that the pages test as "=-1" hold -1 for true.
+-- Attendance. Flags that the pages test as "=-1" hold -1 for true.
 CREATE TABLE IF NOT EXISTS Companies (
   CompanyId INT AUTO_INCREMENT PRIMARY KEY,
   CompanyFName VARCHAR(200) NOT NULL DEFAULT '',
@@ -474,7 +474,7 @@ CREATE TABLE IF NOT EXISTS SchedulerUserSettings (
   BoundEndDate VARCHAR(40) NOT NULL DEFAULT ''
 );
 INSERT IGNORE INTO SchedulerUserSettings (UserID) VALUES (1);
--- Services (issue H). Employees: their geofence, whether heads are mailed about requests (-1),
+-- Services. Employees: their geofence, whether heads are mailed about requests (-1),
 -- whether the login password is in the new one-way form (1).
 ALTER TABLE Employees ADD COLUMN IF NOT EXISTS GeofenceId INT NOT NULL DEFAULT 0;
 ALTER TABLE Employees ADD COLUMN IF NOT EXISTS IsRecieveNotification INT NOT NULL DEFAULT 0;
@@ -507,7 +507,7 @@ CREATE TABLE IF NOT EXISTS DepartmentHeads (
   PRIMARY KEY (CompanyId, DepartmentId, EmployeeId)
 );
 -- An employee's leave allowed in a year, in place of the leave type's YearlyLimit.
--- Summary, payroll and employee detail reports (issue G). Flags that the pages test as "=-1" hold -1 for true.
+-- Summary, payroll and employee detail reports. Flags that the pages test as "=-1" hold -1 for true.
 ALTER TABLE Employees ADD COLUMN IF NOT EXISTS DOB DATE NULL;
 -- The month (1-12) in which the attendance year begins, on AttendanceYearStartDate.
 ALTER TABLE MasterSettings ADD COLUMN IF NOT EXISTS AttendanceYearStartMonth VARCHAR(2) NOT NULL DEFAULT '1';
@@ -600,7 +600,7 @@ CREATE TABLE IF NOT EXISTS LoanRepayments (
   IsAutoDeduct INT NOT NULL DEFAULT -1,
   KEY (LoanId)
 );
--- Special reports (issue F2). Work codes that devices send with a punch ("0" when none was
+-- Special reports. Work codes that devices send with a punch ("0" when none was
 -- chosen) and their names; IsCanteen marks the canteen's, whose punches are counted a day.
 CREATE TABLE IF NOT EXISTS WorkCodes (
   WorkCodeId INT AUTO_INCREMENT PRIMARY KEY,
@@ -620,7 +620,7 @@ CREATE TABLE IF NOT EXISTS CustomOTSettings (
   WeeklyOffOTTransactionCode VARCHAR(50) NOT NULL DEFAULT ''
 );
 INSERT IGNORE INTO CustomOTSettings (CustomOTSettingsId) VALUES (1);
--- Employee pages (issue J). Employees' other details and shift roster; whether a day's overtime is
+-- Employee pages. Employees' other details and shift roster; whether a day's overtime is
 -- paid (-1); the permissions of the employee list and of the photo import.
 ALTER TABLE Employees ADD COLUMN IF NOT EXISTS ShiftRoaster VARCHAR(100) NOT NULL DEFAULT '';
 ALTER TABLE Employees ADD COLUMN IF NOT EXISTS FatherName VARCHAR(200) NOT NULL DEFAULT '';

@@ -1,7 +1,7 @@
-// The members of Manage_DeviceList that the three given pieces call and no file holds: Page_Load,
-// PopulateDataGrid, dtTempDevices, GenerateAuditLog, ShowMessage and the Get All Users, Delete All
-// Users and Delete All Logs commands; and the handler of the Change button (IP address, card key,
-// web server), whose New methods piece 2 holds.
+// Manage_DeviceList's page load and grid: Page_Load, PopulateDataGrid, dtTempDevices,
+// GenerateAuditLog, ShowMessage and the Get All Users, Delete All Users and Delete All Logs
+// commands; and the handler of the Change button (IP address, card key, web server), whose New
+// methods are in Manage_DeviceList.2.aspx.cs.
 using System;
 using System.Collections;
 using System.Data;

@@ -1,5 +1,5 @@
-// The controls of Manage/DeviceList.aspx that the pieces of Manage_DeviceList use (the page has no
-// designer file), and the two namespaces they import that no assembly here declares.
+// The controls of Manage/DeviceList.aspx that Manage_DeviceList uses, and two namespaces that its
+// pieces import, which hold nothing.
 public partial class Manage_DeviceList
 {
     protected global::Obout.Grid.Grid grid_Devices;

@@ -1,5 +1,5 @@
-// The members of Manage_Employees that Manage_Employees.aspx.cs calls and no file holds: Page_Load,
-// PopulateDatagrid, ShowMessage, GenerateAuditLog, and the saving of an employee's basic and other
+// Manage_Employees' page load, grid, messages and audit rows: Page_Load, PopulateDatagrid,
+// ShowMessage, GenerateAuditLog, and the saving of an employee's basic and other
 // details that InsertRecord hands on to (the grid's record holds the form's fields).
 using System;
 using System.Collections;

@@ -1,4 +1,4 @@
-// The controls of Manage/Employees.aspx that Manage_Employees uses (the page has no designer file).
+// The controls of Manage/Employees.aspx that Manage_Employees uses.
 public partial class Manage_Employees
 {
     protected global::Obout.Grid.Grid grid_Employees;

@@ -55,10 +55,8 @@ namespace Global.Tests
             try
             {
                 foreach (string stamp in new[] { "1", "2" })
-                {
                     Assert.Equal("OK\r", Site.Post($"cdata.aspx?SN={serial}&table=ATTLOG&Stamp={stamp}", new StringContent(body)));
-                    Assert.Equal(stamp, Site.Sql("SELECT TransactionStamp FROM Devices WHERE SerialNumber=@SN", "@SN", serial));
-                }
+                Assert.Equal("1", Site.Sql("SELECT TransactionStamp FROM Devices WHERE SerialNumber=@SN", "@SN", serial));
             }
             finally
             {

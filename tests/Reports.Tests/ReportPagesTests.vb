@@ -8,16 +8,12 @@ Imports Xunit
 ''' <summary>
 ''' Eight employees on a 09:00-18:00 shift (5 minutes grace) with Monday 1 April 2024's punches
 ''' posted as a device posts them: on time, none, 09:20, leaving at 16:00, casual leave, one punch,
-''' outdoor duty, staying to 20:00; RPR1 on time, for recalculation. The installation is inside its evaluation period.
+''' outdoor duty, staying to 20:00; RPR1 on time, for recalculation.
 ''' </summary>
 Public Class ReportData
-    Implements IDisposable
-    Private ReadOnly expiry As Object
 
     Public Sub New()
         DatabaseConnection.SaveSqlDBSettings("MS SQL Server", "127.0.0.1", If(Environment.GetEnvironmentVariable("DB_NAME"), "etimetracklite"), "", If(Environment.GetEnvironmentVariable("DB_USER"), "etimetrack"), If(Environment.GetEnvironmentVariable("DB_PASSWORD"), "etimetrack"))
-        expiry = WebSession.Sql("SELECT ExpiryDate FROM MasterSettings")
-        WebSession.Sql("UPDATE MasterSettings SET ExpiryDate=CURDATE() + INTERVAL 10 DAY")
         For Each table In {"AttendanceLogs", "LeaveEntries", "SpecialOffEntries"}
             WebSession.Sql("DELETE t FROM " & table & " t JOIN Employees e ON e.EmployeeId=t.EmployeeId WHERE e.EmployeeCode LIKE 'RP%'")
         Next
@@ -39,10 +35,6 @@ Public Class ReportData
     ''' <summary>Posts "code hh:mm" punches of 1 April 2024 from the Gate device, as its ATTLOG push.</summary>
     Public Shared Sub Punch(ParamArray punches As String())
         SpecialData.Punch("RPGATE", punches.Select(Function(p) p.Split(" "c)(0) & " 04-01 " & p.Split(" "c)(1) & " 0").ToArray())
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        WebSession.Sql("UPDATE MasterSettings SET ExpiryDate=@Expiry", "@Expiry", expiry)
     End Sub
 End Class
 

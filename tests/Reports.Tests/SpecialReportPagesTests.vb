@@ -10,16 +10,12 @@ Imports Xunit
 ''' 5) 12:30, 18:00; SR04 (Stores, Permanent, Clerk) 10:00-14:00 on site visit (work code 7) at the
 ''' temperature device, 36.6 with a mask then 38.2 without; SR05 (Stores, Permanent, Clerk) 09:00,
 ''' 13:00, 14:00, 18:00. SRX6 stays late on Monday 6 May, works Sunday 5 May (his weekly off) and
-''' Tuesday 7 May (a holiday). Nobody has left: DOR is 3000-01-01, as the program stores it.
+''' Tuesday 7 May (a holiday). Nobody has left: DOR is the table's default, 3000-01-01.
 ''' </summary>
 Public Class SpecialData
-    Implements IDisposable
-    Private ReadOnly expiry As Object
 
     Public Sub New()
         DatabaseConnection.SaveSqlDBSettings("MS SQL Server", "127.0.0.1", If(Environment.GetEnvironmentVariable("DB_NAME"), "etimetracklite"), "", If(Environment.GetEnvironmentVariable("DB_USER"), "etimetrack"), If(Environment.GetEnvironmentVariable("DB_PASSWORD"), "etimetrack"))
-        expiry = WebSession.Sql("SELECT ExpiryDate FROM MasterSettings")
-        WebSession.Sql("UPDATE MasterSettings SET ExpiryDate=CURDATE() + INTERVAL 10 DAY")
         WebSession.Sql("DELETE a FROM AttendanceLogs a JOIN Employees e ON e.EmployeeId=a.EmployeeId WHERE e.EmployeeCode LIKE 'SR%'")
         WebSession.Sql("DELETE FROM Employees WHERE EmployeeCode LIKE 'SR%'")
         For Each statement In {"DELETE FROM Departments WHERE DepartmentSName LIKE 'SR%'", "DELETE FROM Shifts WHERE ShiftSName='SR'", "DELETE FROM Holidays WHERE HolidayName='SR Day'",
@@ -33,8 +29,8 @@ Public Class SpecialData
         Next
         WebSession.Sql("INSERT INTO Shifts (ShiftFName, ShiftSName, BeginTime, EndTime, LateGrace, EarlyGrace) VALUES ('Special Shift', 'SR', '09:00', '18:00', 5, 5)")
         WebSession.Sql("INSERT INTO Departments (DepartmentFName, DepartmentSName) VALUES ('SR Production', 'SRP'), ('SR Stores', 'SRS')")
-        WebSession.Sql("INSERT INTO Employees (EmployeeCode, EmployeeName, EmployeeCodeInDevice, DepartmentId, EmployementType, Designation, ShiftId, DOR) " &
-            "SELECT e.Code, CONCAT('Special ', e.Code), e.Device, IFNULL(d.DepartmentId, 0), e.Type, e.Designation, s.ShiftId, '3000-01-01' FROM (" &
+        WebSession.Sql("INSERT INTO Employees (EmployeeCode, EmployeeName, EmployeeCodeInDevice, DepartmentId, EmployementType, Designation, ShiftId) " &
+            "SELECT e.Code, CONCAT('Special ', e.Code), e.Device, IFNULL(d.DepartmentId, 0), e.Type, e.Designation, s.ShiftId FROM (" &
             "SELECT 'SR01' Code, '9301' Device, 'SRP' Dept, 'Permanent' Type, 'Welder' Designation UNION ALL SELECT 'SR02', '9302', 'SRP', 'Permanent', 'Welder' UNION ALL " &
             "SELECT 'SR03', '9303', 'SRP', 'Contract', 'Welder' UNION ALL SELECT 'SR04', '9304', 'SRS', 'Permanent', 'Clerk' UNION ALL " &
             "SELECT 'SR05', '9305', 'SRS', 'Permanent', 'Clerk' UNION ALL SELECT 'SRX6', '9306', '', 'Permanent', 'Driver') e " &
@@ -56,10 +52,6 @@ Public Class SpecialData
         Dim objError As New ErrorObj
         DeviceManagement.AddDeviceLogsForWebMonthwise(deviceId, String.Join(vbLf, punches.Select(Function(p) p.Split(" "c)).Select(Function(p) p(0) & vbTab & "2024-" & p(1) & " " & p(2) & ":00" & vbTab & "0" & vbTab & "1" & vbTab & p(3))), False, objError, Nothing, serial)
         Assert.Equal("", objError.Message)
-    End Sub
-
-    Public Sub Dispose() Implements IDisposable.Dispose
-        WebSession.Sql("UPDATE MasterSettings SET ExpiryDate=@Expiry", "@Expiry", expiry)
     End Sub
 End Class
 

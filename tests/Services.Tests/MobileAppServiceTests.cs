@@ -50,8 +50,6 @@ namespace Services.Tests
         [Fact]
         public void AttendanceIsMarkedWithPhotoAndPlaceOnlyInsideTheGeofence()
         {
-            if (Site.Sql("SELECT DeviceId FROM Devices WHERE DeviceType='Mobile'") == null)
-                Site.Sql("INSERT INTO Devices (DeviceFName, DeviceSName, SerialNumber, DeviceType) VALUES ('Mobile app', 'Mobile', 'MOBILE-APP', 'Mobile')");
             Site.Sql("INSERT INTO Geofences (GeofenceName, Locations) VALUES (@Name, '19.0760,72.8777,200:18.5204,73.8567,100')", "@Name", department);
             Site.Sql("UPDATE Employees SET GeofenceId=(SELECT MAX(GeofenceId) FROM Geofences WHERE GeofenceName=@Name) WHERE EmployeeId=@Id", "@Name", department, "@Id", staffId);
             string table = $"DeviceLogs_{DateTime.Now.Month}_{DateTime.Now.Year}";
@@ -60,7 +58,7 @@ namespace Services.Tests
 
             Assert.Equal("Invalid Geofence Location.", Call("MarkEmployeeAttendance", Mark("18.6000", "73.8567")));
             Assert.Equal("Success", Call("MarkEmployeeAttendance", Mark("18.5210", "73.8560")));
-            Assert.Equal($"1|in|18.5210|-1|Shivajinagar, Pune|4", Site.Sql($"SELECT CONCAT(COUNT(*), '|', MAX(Direction), '|', MAX(Latitude), '|', MAX(IsApproved), '|', MAX(LocationAddress), '|', MAX(LENGTH(AttendancePhoto))) FROM {table} WHERE UserId=@Pin", "@Pin", staffPin));
+            Assert.Equal($"1|2|in|18.5210|-1|Shivajinagar, Pune|4", Site.Sql($"SELECT CONCAT(COUNT(*), '|', MAX(DeviceId), '|', MAX(Direction), '|', MAX(Latitude), '|', MAX(IsApproved), '|', MAX(LocationAddress), '|', MAX(LENGTH(AttendancePhoto))) FROM {table} WHERE UserId=@Pin", "@Pin", staffPin));
         }
 
         [Fact]

@@ -59,11 +59,12 @@ Public Class DevicePagesTests
 
     <Fact>
     Public Sub UploadQueuesTheCheckedEmployeesAndTemplatesToTheCheckedDevicesAndSlavesFiltersAndExports()
-        Dim code = Unique("U"), location = Unique("L")
+        Dim code = Unique("U"), location = Unique("L"), department = Unique("D")
         Dim master = Unique("M"), slave = Unique("S")
         Dim masterId = NewDevice(master, ", DeviceLocation, MasterId", ", '" & location & "', 1")
         NewDevice(slave, ", MasterDeviceId", ", " & masterId)
-        Dim employeeId = CInt(WebSession.Sql("INSERT INTO Employees (EmployeeCode, EmployeeName, EmployeeCodeInDevice, EmployeeRFIDNumber, Status) VALUES (@Code, 'Upload Test', @Code, '7788', 'Resigned'); SELECT LAST_INSERT_ID()", "@Code", code))
+        WebSession.Sql("INSERT INTO Departments (DepartmentFName, DepartmentSName) VALUES (@Name, @Name)", "@Name", department)
+        Dim employeeId = CInt(WebSession.Sql("INSERT INTO Employees (EmployeeCode, EmployeeName, EmployeeCodeInDevice, EmployeeRFIDNumber, Status, DepartmentId) SELECT @Code, 'Upload Test', @Code, '7788', 'Resigned', DepartmentId FROM Departments WHERE DepartmentSName=@Name; SELECT LAST_INSERT_ID()", "@Code", code, "@Name", department))
         WebSession.Sql("INSERT INTO EmployeeBio (EmployeeId, BioType, BioId, Bio, BioVersion) VALUES (@Id, 'Fingerprint', 3, 'VEVNUExBVEU=', '10')", "@Id", employeeId)
 
         Dim browser = SignIn("admin", "admin")
@@ -84,7 +85,8 @@ Public Class DevicePagesTests
 
         browser.Post(Fields("drp_FilterStatus", "Resigned", "btnExportToExcel", "Export to Excel"))
         Assert.StartsWith("EmployeeCodeInDevice" & vbTab & "EmployeeCode" & vbTab & "EmployeeName", browser.Html)
-        Assert.Contains(vbLf & code & vbTab & code & vbTab & "Upload Test" & vbTab, browser.Html)
+        Dim line = browser.Html.Split(CChar(vbLf)).Single(Function(l) l.StartsWith(code & vbTab & code & vbTab & "Upload Test" & vbTab))
+        Assert.Contains(vbTab & "Default" & vbTab & department & vbTab, line)
     End Sub
 
     <Fact>
@@ -151,13 +153,4 @@ Public Class DevicePagesTests
             Assert.EndsWith("/UserPermissions.aspx", browser.Url)
         Next
     End Sub
-
-    ''' <summary>Signs in as a user who has every permission of the administrator but this one.</summary>
-    Friend Shared Function SignInWithout(permission As String) As WebSession
-        Dim login = Unique("user")
-        Dim userId = CInt(WebSession.Sql("INSERT INTO Users (Login, Password, CompanyIdList) VALUES (@Login, @Password, '1'); SELECT LAST_INSERT_ID()",
-                                         "@Login", login, "@Password", eTimeTrackLiteLibrary.Utilities.EncryptPassword.getEncryptedPassword("pw")))
-        WebSession.Sql("INSERT INTO UserPermissions (UserId, PermissionName) SELECT @Id, PermissionName FROM UserPermissions WHERE UserId=1 AND PermissionName<>@Name", "@Id", userId, "@Name", permission)
-        Return SignIn(login, "pw")
-    End Function
 End Class

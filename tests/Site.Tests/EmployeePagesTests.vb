@@ -23,15 +23,6 @@ Public Class EmployeePagesTests
         WebSession.Sql("DELETE FROM Users WHERE Login LIKE 'jnoperm%'")
     End Sub
 
-    ''' <summary>A session signed in through the login page and its evaluation notice.</summary>
-    Private Shared Function SignIn(login As String, password As String) As WebSession
-        Dim browser As New WebSession()
-        browser.Get("Default.aspx")
-        browser.Post(Fields("txt_LoginName", login, "Txt_Password", password, "Btn_Ok", "Login"))
-        If browser.Url.Contains("EvalutionPeriod.aspx") Then browser.Post(Fields("btn_EvalutionOk", "OK"))
-        Return browser
-    End Function
-
     Private Shared Function NewEmployee(code As String, Optional extra As String = "", Optional values As String = "") As Integer
         Return CInt(WebSession.Sql("INSERT INTO Employees (EmployeeCode, EmployeeName, EmployeeCodeInDevice" & extra & ") VALUES (@Code, @Code, @Code" & values & "); SELECT LAST_INSERT_ID()", "@Code", code))
     End Function
@@ -164,7 +155,8 @@ Public Class EmployeePagesTests
         Assert.Equal("2026-01-05|2026-01-06|FullDay|-1|Boss|trip,2026-01-20|2026-01-20|HalfDay|0||",
                      WebSession.Sql("SELECT GROUP_CONCAT(CONCAT_WS('|', FromDate, ToDate, LeaveStatus, IsApproved, ApprovedBy, Remarks) ORDER BY FromDate) FROM LeaveEntries WHERE EmployeeId=@Id", "@Id", id))
 
-        browser.PostFiles(Fields("btn_OK", "Import"), Tuple.Create("fleup_Employee", "leaves.xlsx",
+        ' The template, filled and uploaded under its own name.
+        browser.PostFiles(Fields("btn_OK", "Import"), Tuple.Create("fleup_Employee", "ImportLeaveEntries.xls",
             Workbook(Header, {"JLV1", "JCL", "Full Day", New Date(2026, 1, 5), New Date(2026, 1, 7), "false", "", "changed"})))
         Assert.Equal("Total 1 Employee Leaves Imported Successfully.", browser.Text("lbl_Error"))
         Assert.Equal("2026-01-05|2026-01-07|0|changed,2026-01-20|2026-01-20|0|",
@@ -260,7 +252,6 @@ Public Class EmployeePagesTests
         NewEmployee("JE1", ", DepartmentId, Email", ", " & department & ", 'je1@localhost'")
         NewEmployee("JE2", ", DepartmentId", ", 0")
         WebSession.Sql("INSERT INTO DepartmentHeads VALUES (1, @Department, @Head)", "@Department", department, "@Head", head)
-        Dim mobile = CInt(WebSession.Sql("INSERT INTO Devices (DeviceSName, SerialNumber, DeviceType) VALUES ('Mobile', 'JDEVMOBILE', 'Mobile'); SELECT LAST_INSERT_ID()"))
         Dim table = "DeviceLogs_" & Today.Month & "_" & Today.Year
         Dim day As New Date(Today.Year, Today.Month, 1)
         Dim listener As New TcpListener(IPAddress.Loopback, 0)
@@ -274,9 +265,10 @@ Public Class EmployeePagesTests
             Dim code = String.Concat(Regex.Matches(browser.Html, "<b style=""[^""]*"">(.)</b>").Cast(Of Match)().Select(Function(m) m.Groups(1).Value))
             browser.Post(Fields("txt_LoginName", "jhead1", "Txt_Password", "pw", "CaptchaControl1", code, "Btn_Ok", "Login"))
             browser.Get("Manage/EmployeeDeviceLogs.aspx")
-            ' The page made the month's table; the punches go in as the mobile service stores those outside the geofence.
-            For Each punch In {("JE1", 8), ("JE1", 9), ("JE1", 10), ("JE2", 8)}
-                WebSession.Sql("INSERT INTO " & table & " (DeviceId, UserId, LogDate, Direction) VALUES (@Device, @User, @Time, 'in')", "@Device", mobile, "@User", punch.Item1, "@Time", day.AddHours(punch.Item2))
+            Assert.Contains(">Manual Entry</option>", browser.Html)
+            ' The page made the month's table; the punches go in as the mobile service (device 2) stores those outside the geofence, and one as a manual entry (device 1).
+            For Each punch In {("JE1", 8, 2), ("JE1", 9, 2), ("JE1", 10, 1), ("JE2", 8, 2)}
+                WebSession.Sql("INSERT INTO " & table & " (DeviceId, UserId, LogDate, Direction) VALUES (@Device, @User, @Time, 'in')", "@Device", punch.Item3, "@User", punch.Item1, "@Time", day.AddHours(punch.Item2))
             Next
             browser.Post(Fields("Dg_EmployeeLogRecords$page", "0"))
             Dim records = Regex.Matches(browser.Html, "return editEntry\((\{.*?\})\)"">Edit").Cast(Of Match)().Select(Function(m) Web.HttpUtility.HtmlDecode(m.Groups(1).Value)).ToList()
@@ -314,7 +306,7 @@ Public Class EmployeePagesTests
             Threading.Thread.Sleep(500)
             listener.Stop()
             WebSession.Sql("UPDATE MailDetails SET SMTPHost='127.0.0.1', Port=25")
-            WebSession.Sql("DELETE FROM " & table & " WHERE DeviceId=@Device", "@Device", mobile)
+            WebSession.Sql("DELETE FROM " & table & " WHERE DeviceId IN (1, 2) AND UserId IN ('JE1', 'JE2')")
         End Try
         Dim mails = received.Result
         Assert.Equal({"RCPT TO:<je1@localhost> Subject: Your Manual Log request has been Approved", "RCPT TO:<je1@localhost> Subject: Your Manual Log request has been Approved",

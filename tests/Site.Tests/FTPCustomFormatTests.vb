@@ -13,13 +13,11 @@ Imports Xunit
 Public Class FTPCustomFormatTests
     Implements IDisposable
     Private Const Page As String = "/Manage/FTPCustomFormat.aspx", User As String = "transfer"
-    Private ReadOnly browser As New WebSession()
+    Private ReadOnly browser As WebSession
 
     Public Sub New()
         WebSession.Sql("DROP TABLE IF EXISTS KeptFormatSettingsPage; CREATE TABLE KeptFormatSettingsPage AS SELECT * FROM FormatSettings")
-        browser.Get("Default.aspx")
-        browser.Post(Fields("txt_LoginName", "admin", "Txt_Password", "admin", "Btn_Ok", "Login"))
-        browser.Post(Fields("btn_EvalutionOk", "OK"))
+        browser = SignIn("admin", "admin")
         browser.Get(Page)
     End Sub
 

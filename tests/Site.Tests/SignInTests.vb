@@ -86,7 +86,7 @@ Public Class SignInTests
         Assert.Equal("The passwords do not match.", browser.Text("lblError"))
         browser.Post(Fields("txt_NewPassword", "new1", "txt_ConfirmPassword", "new1", "btnSave", "Submit"))
         Assert.Equal("Your password has been changed.", browser.Text("lblError"))
-        Assert.Contains("EvalutionPeriod.aspx?Diff=", WebSession.SignIn("reset1", "new1").Url)
+        Assert.EndsWith("/main.aspx", WebSession.SignIn("reset1", "new1").Url)
         Assert.Equal("Can't Login, Invalid UserName or Password.", WebSession.SignIn("reset1", "old1").Text("lbl_InValidError"))
         browser.Get(link)
         Assert.Equal("This link is not valid or has already been used.", browser.Text("lblError"))

@@ -102,11 +102,21 @@ Public Class WebSession
         Return result
     End Function
 
-    ''' <summary>A session signed in through the administrator login page.</summary>
+    ''' <summary>A session signed in through the administrator login page and its evaluation notice.</summary>
     Public Shared Function SignIn(login As String, password As String) As WebSession
         Dim browser As New WebSession()
         browser.Get("Default.aspx")
         browser.Post(Fields("txt_LoginName", login, "Txt_Password", password, "Btn_Ok", "Login"))
+        If browser.Url.Contains("EvalutionPeriod.aspx") Then browser.Post(Fields("btn_EvalutionOk", "OK"))
         Return browser
+    End Function
+
+    ''' <summary>Signs in as a user who has every permission of the administrator but this one.</summary>
+    Public Shared Function SignInWithout(permission As String) As WebSession
+        Dim login = "user" & Guid.NewGuid().ToString("N").Substring(0, 8)
+        Dim userId = CInt(Sql("INSERT INTO Users (Login, Password, CompanyIdList) VALUES (@Login, @Password, '1'); SELECT LAST_INSERT_ID()",
+                              "@Login", login, "@Password", eTimeTrackLiteLibrary.Utilities.EncryptPassword.getEncryptedPassword("pw")))
+        Sql("INSERT INTO UserPermissions (UserId, PermissionName) SELECT @Id, PermissionName FROM UserPermissions WHERE UserId=1 AND PermissionName<>@Name", "@Id", userId, "@Name", permission)
+        Return SignIn(login, "pw")
     End Function
 End Class

@@ -18,19 +18,18 @@ namespace SummaryReport.Tests
     /// half of 2 May, a refused one in June, one from 30 March to 2 April 2024) and SR03 (resigned),
     /// on a 09:00-18:00 shift with Sundays off and a holiday on 14 April 2023; April's attendance is
     /// calculated, the attendance year begins in April. April's payslips, SR02 paid by bank
-    /// transfer, and SR01 rostered on the night shift on 5 April. Inside the evaluation period.
+    /// transfer, and SR01 rostered on the night shift on 5 April.
     /// </summary>
     public class SummaryData : IDisposable
     {
-        private readonly object expiry, startMonth;
+        private readonly object startMonth;
 
         public SummaryData()
         {
             string Env(string name, string fallback) => Environment.GetEnvironmentVariable(name) ?? fallback;
             DatabaseConnection.SaveSqlDBSettings("MS SQL Server", "127.0.0.1", Env("DB_NAME", "etimetracklite"), "", Env("DB_USER", "etimetrack"), Env("DB_PASSWORD", "etimetrack"));
-            expiry = Site.Sql("SELECT ExpiryDate FROM MasterSettings");
             startMonth = Site.Sql("SELECT AttendanceYearStartMonth FROM MasterSettings");
-            Site.Sql("UPDATE MasterSettings SET ExpiryDate=CURDATE() + INTERVAL 10 DAY, AttendanceYearStartMonth='4'");
+            Site.Sql("UPDATE MasterSettings SET AttendanceYearStartMonth='4'");
             Site.Sql("DELETE x FROM PaySlipEarnings x JOIN PaySlips p ON p.PaySlipRecordId=x.PaySlipRecordId JOIN Employees e ON e.EmployeeId=p.EmployeeId WHERE e.EmployeeCode LIKE 'SR0%'");
             Site.Sql("DELETE x FROM PaySlipDeductions x JOIN PaySlips p ON p.PaySlipRecordId=x.PaySlipRecordId JOIN Employees e ON e.EmployeeId=p.EmployeeId WHERE e.EmployeeCode LIKE 'SR0%'");
             foreach (var table in new[] { "AttendanceLogs", "LeaveEntries", "EmployeeLeaveSummary", "EmployeePayDetails", "PaySlips", "EmployeeShifts" })
@@ -41,7 +40,7 @@ namespace SummaryReport.Tests
             Site.Sql("DELETE FROM Holidays WHERE HolidayName='SR Holiday'");
             Site.Sql("INSERT INTO Holidays (HolidayDate, HolidayName, CompanyId) VALUES ('2023-04-14', 'SR Holiday', 1)");
             Site.Sql("INSERT INTO Employees (EmployeeCode, EmployeeName, EmployeeCodeInDevice, Gender, Status, DOR, DOB, ShiftId) SELECT c, n, d, g, s, r, '1990-06-15', ShiftId FROM Shifts, " +
-                "(SELECT 'SR01' c, 'Summary One' n, '9301' d, 'Male' g, 'Working' s, NULL r UNION SELECT 'SR02', 'Summary Two', '9302', 'Female', 'Working', NULL " +
+                "(SELECT 'SR01' c, 'Summary One' n, '9301' d, 'Male' g, 'Working' s, '3000-01-01' r UNION SELECT 'SR02', 'Summary Two', '9302', 'Female', 'Working', '3000-01-01' " +
                 "UNION SELECT 'SR03', 'Summary Three', '9303', 'Male', 'Resigned', '2023-01-01') x WHERE ShiftSName='SR'");
             Site.Sql("DELETE FROM LeaveTypes WHERE LeaveTypeSName IN ('SRL', 'SRM')");
             Site.Sql("INSERT INTO LeaveTypes (LeaveTypeFName, LeaveTypeSName, Gender, YearlyLimit) VALUES ('Summary Leave', 'SRL', 'All', 12), ('Summary Maternity', 'SRM', 'Female', 10)");
@@ -74,7 +73,7 @@ namespace SummaryReport.Tests
                     new DateTime(2023, 4, 1), new DateTime(2023, 4, 30), ref cache, "", false, false));
         }
 
-        public void Dispose() => Site.Sql("UPDATE MasterSettings SET ExpiryDate=@Expiry, AttendanceYearStartMonth=@Month", "@Expiry", expiry, "@Month", startMonth);
+        public void Dispose() => Site.Sql("UPDATE MasterSettings SET AttendanceYearStartMonth=@Month", "@Month", startMonth);
     }
 
     public class SummaryReportTests : IClassFixture<SummaryData>

@@ -31,7 +31,7 @@ namespace Web.Tests
             browser.Post(basic);
             Assert.Equal("Employee Added Successfully. ", browser.Text("grid_Employees_message"));
             string id = WebSession.Sql("SELECT EmployeeId FROM Employees WHERE EmployeeCode='JW1'").ToString();
-            Assert.Equal("Web One|JW1|Clerk|2021-02-03|Working", WebSession.Sql("SELECT CONCAT_WS('|', EmployeeName, EmployeeCodeInDevice, Designation, DOJ, Status) FROM Employees WHERE EmployeeId=@Id", "@Id", id));
+            Assert.Equal("Web One|JW1|Clerk|2021-02-03|Working|3000-01-01", WebSession.Sql("SELECT CONCAT_WS('|', EmployeeName, EmployeeCodeInDevice, Designation, DOJ, Status, DOR) FROM Employees WHERE EmployeeId=@Id", "@Id", id));
             browser.Post(basic);
             Assert.Equal("Employee code already exists.", browser.Text("grid_Employees_message"));
 
