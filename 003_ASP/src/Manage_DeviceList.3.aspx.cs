@@ -691,10 +691,10 @@ public partial class Manage_DeviceList : System.Web.UI.Page
                 DeviceCommand objDeviceCommand = new DeviceCommand();
                 DateTime strIsuueDateTime = DateAndTime.Now;
                 string strIssueTime;
-                // Issue time has minute precision in year-month-day 24-hour form.
+                // The issuing time has minute precision in year-month-day 24-hour form.
                 strIssueTime = strIsuueDateTime.ToString("yyyy-MM-dd HH:mm");
                 string strValidDateTime;
-                // This fixed validity date is passed to AddDeviceCommand alongside the issue time.
+                // This fixed validity date is passed to AddDeviceCommand alongside the issuing time.
                 strValidDateTime = "1900-01-01";
 
                 // Tab, CR and LF are removed because they would split or end the device command

@@ -5,7 +5,6 @@ Imports System.Xml.Linq
 Imports eTimeTrackLiteLibrary
 Imports eTimeTrackLiteLibrary.Data.Common
 Imports eTimetrackParallelDBSync
-Imports MySqlConnector
 Imports Xunit
 
 ' Drives 006's form in this process (in Xvfb, as run-tests.sh runs it) against the MariaDB that
@@ -37,15 +36,6 @@ Public Class ParallelSyncTests
         Next
     End Sub
 
-    Private Shared Function Sql(text As String, ParamArray values As Object()) As Object
-        Using connection = DatabaseConnection.GetConnection(), command As New MySqlCommand(text, connection)
-            For i As Integer = 0 To values.Length - 1
-                command.Parameters.AddWithValue("@p" & i, values(i))
-            Next
-            Return command.ExecuteScalar()
-        End Using
-    End Function
-
     Private Shared Function Part(Of T)(form As frmMain, name As String) As T
         Return CType(GetType(frmMain).GetProperty(name, BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(form), T)
     End Function
@@ -73,11 +63,11 @@ Public Class ParallelSyncTests
 
     <Fact>
     Public Sub OpeningEnablesStartAndMakesTheProcedureOnlyOnSqlServer()
-        Sql("DROP PROCEDURE IF EXISTS SyncParallelDeviceLogs")
+        WebSession.Sql("DROP PROCEDURE IF EXISTS SyncParallelDeviceLogs")
         Dim form As frmMain = NewForm()
         Assert.Equal("", MessageOf(AddressOf form.Show))
         Assert.True(Part(Of Button)(form, "btn_Start").Enabled)
-        Assert.Equal(1, CInt(Sql("SELECT COUNT(*) FROM information_schema.ROUTINES WHERE ROUTINE_SCHEMA = DATABASE() AND ROUTINE_NAME = 'SyncParallelDeviceLogs'")))
+        Assert.Equal(1, CInt(WebSession.Sql("SELECT COUNT(*) FROM information_schema.ROUTINES WHERE ROUTINE_SCHEMA = DATABASE() AND ROUTINE_NAME = 'SyncParallelDeviceLogs'")))
 
         DatabaseConnection.SaveOracleDBSettings("Oracle", "127.0.0.1", "scott", "tiger", "1521", "ORCL")
         form = NewForm()
@@ -119,19 +109,19 @@ Public Class ParallelSyncTests
 
     <Fact>
     Public Sub StartCopiesTheChosenMonthsRowsOnceAcrossRunsAndStopStopsTheTimer()
-        Sql("CREATE DATABASE IF NOT EXISTS " & Parallel)
-        Sql("DROP TABLE IF EXISTS " & Parallel & ".ParallelLogs")
-        Sql("CREATE TABLE " & Parallel & ".ParallelLogs (Id INT AUTO_INCREMENT PRIMARY KEY, EmpCode VARCHAR(50), PunchTime DATETIME, PunchDate VARCHAR(10), Dir VARCHAR(5), Terminal INT)")
-        Sql("DELETE FROM ParallelDatabaseDetails; INSERT INTO ParallelDatabaseDetails (ParallelDatabaseDetailsId, DatabaseName, TableName, EmployeeCodeInDevice, " &
+        WebSession.Sql("CREATE DATABASE IF NOT EXISTS " & Parallel)
+        WebSession.Sql("DROP TABLE IF EXISTS " & Parallel & ".ParallelLogs")
+        WebSession.Sql("CREATE TABLE " & Parallel & ".ParallelLogs (Id INT AUTO_INCREMENT PRIMARY KEY, EmpCode VARCHAR(50), PunchTime DATETIME, PunchDate VARCHAR(10), Dir VARCHAR(5), Terminal INT)")
+        WebSession.Sql("DELETE FROM ParallelDatabaseDetails; INSERT INTO ParallelDatabaseDetails (ParallelDatabaseDetailsId, DatabaseName, TableName, EmployeeCodeInDevice, " &
             "LogDateTime, LogDateTimeFormat, LogDate, LogDateFormat, Direction, InValue, OutValue, DeviceId) VALUES (1, @p0, 'ParallelLogs', 'EmpCode', " &
-            "'PunchTime', 'yyyy-MM-dd HH:mm:ss', 'PunchDate', 'dd/MM/yyyy', 'Dir', 'I', 'O', 'Terminal')", Parallel)
+            "'PunchTime', 'yyyy-MM-dd HH:mm:ss', 'PunchDate', 'dd/MM/yyyy', 'Dir', 'I', 'O', 'Terminal')", "@p0", Parallel)
         ' One punch on the first of this month (in), the month before (out) and the one before that (in).
         Dim pin As String = "86" & (Environment.TickCount And &HFFFFF).ToString()
         Dim firsts As Date() = Enumerable.Range(0, 3).Select(Function(i) New Date(Now.Year, Now.Month, 1, 8, 0, 0).AddMonths(-i)).ToArray()
         Dim punches As String = String.Join(vbLf, firsts.Select(Function(d, i) pin & vbTab & d.ToString("yyyy-MM-dd HH:mm:ss") & vbTab & (i Mod 2)))
         Manage.DeviceManagement.AddDeviceLogsForWebMonthwise(-61, punches, False, New ErrorObj, Nothing, "")
 
-        Dim copied = Function() CInt(Sql("SELECT COUNT(*) FROM " & Parallel & ".ParallelLogs"))
+        Dim copied = Function() CInt(WebSession.Sql("SELECT COUNT(*) FROM " & Parallel & ".ParallelLogs"))
         Dim total As Integer = -1
         Try
             Dim form As frmMain = NewForm()
@@ -146,17 +136,17 @@ Public Class ParallelSyncTests
                     Threading.Thread.Sleep(10)
                 Loop
                 Assert.True(timer.Enabled)
-                Assert.Equal(2, CInt(Sql("SELECT COUNT(*) FROM " & Parallel & ".ParallelLogs WHERE EmpCode = @p0", pin)))
+                Assert.Equal(2, CInt(WebSession.Sql("SELECT COUNT(*) FROM " & Parallel & ".ParallelLogs WHERE EmpCode = @p0", "@p0", pin)))
                 If run = 1 Then total = copied() Else Assert.Equal(total, copied())
                 Part(Of Button)(form, "btn_Stop").PerformClick()
                 Assert.False(timer.Enabled)
                 Assert.True(Part(Of Button)(form, "btn_Start").Enabled)
             Next
         Finally
-            Sql("DELETE FROM ParallelDatabaseDetails; INSERT INTO ParallelDatabaseDetails (ParallelDatabaseDetailsId) VALUES (1)")
+            WebSession.Sql("DELETE FROM ParallelDatabaseDetails; INSERT INTO ParallelDatabaseDetails (ParallelDatabaseDetailsId) VALUES (1)")
         End Try
-        Assert.Equal(firsts(0).ToString("dd/MM/yyyy") & " I -61", Sql("SELECT CONCAT(PunchDate, ' ', Dir, ' ', Terminal) FROM " & Parallel & ".ParallelLogs WHERE EmpCode = @p0 AND PunchTime = @p1", pin, firsts(0)))
-        Assert.Equal("O", Sql("SELECT Dir FROM " & Parallel & ".ParallelLogs WHERE EmpCode = @p0 AND PunchTime = @p1", pin, firsts(1)))
+        Assert.Equal(firsts(0).ToString("dd/MM/yyyy") & " I -61", WebSession.Sql("SELECT CONCAT(PunchDate, ' ', Dir, ' ', Terminal) FROM " & Parallel & ".ParallelLogs WHERE EmpCode = @p0 AND PunchTime = @p1", "@p0", pin, "@p1", firsts(0)))
+        Assert.Equal("O", WebSession.Sql("SELECT Dir FROM " & Parallel & ".ParallelLogs WHERE EmpCode = @p0 AND PunchTime = @p1", "@p0", pin, "@p1", firsts(1)))
     End Sub
 
     Private Shared Sub Pump()
