@@ -12,12 +12,10 @@ Imports Xunit
 ' Exit ends its process, so that test starts the program itself and clicks Exit with xdotool.
 Public Class ParallelSyncTests
     Implements IDisposable
-    Private Shared ReadOnly Database As String = If(Environment.GetEnvironmentVariable("DB_NAME"), "etimetracklite")
-    Private Shared ReadOnly Parallel As String = Database & "_parallel"
+    Private Shared ReadOnly Parallel As String = WebSession.Database & "_parallel"
 
     Public Sub New()
-        DatabaseConnection.SaveSqlDBSettings("MS SQL Server", "127.0.0.1", Database, "Sql Server Authentication",
-            If(Environment.GetEnvironmentVariable("DB_USER"), "etimetrack"), If(Environment.GetEnvironmentVariable("DB_PASSWORD"), "etimetrack"))
+        WebSession.UseSiteDatabase()
     End Sub
 
     Private ReadOnly Forms As New List(Of frmMain)

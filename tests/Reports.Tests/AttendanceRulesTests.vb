@@ -14,7 +14,7 @@ Public Class AttendanceMonth
     Public ReadOnly Days As New Dictionary(Of Integer, DataRow)
 
     Public Sub New()
-        DatabaseConnection.SaveSqlDBSettings("MS SQL Server", "127.0.0.1", If(Environment.GetEnvironmentVariable("DB_NAME"), "etimetracklite"), "", If(Environment.GetEnvironmentVariable("DB_USER"), "etimetrack"), If(Environment.GetEnvironmentVariable("DB_PASSWORD"), "etimetrack"))
+        WebSession.UseSiteDatabase()
         For Each table In {"AttendanceLogs", "LeaveEntries"}
             WebSession.Sql("DELETE t FROM " & table & " t JOIN Employees e ON e.EmployeeId=t.EmployeeId WHERE e.EmployeeCode='RULES1'")
         Next

@@ -13,7 +13,7 @@ Imports Xunit
 Public Class ReportData
 
     Public Sub New()
-        DatabaseConnection.SaveSqlDBSettings("MS SQL Server", "127.0.0.1", If(Environment.GetEnvironmentVariable("DB_NAME"), "etimetracklite"), "", If(Environment.GetEnvironmentVariable("DB_USER"), "etimetrack"), If(Environment.GetEnvironmentVariable("DB_PASSWORD"), "etimetrack"))
+        WebSession.UseSiteDatabase()
         For Each table In {"AttendanceLogs", "LeaveEntries", "SpecialOffEntries"}
             WebSession.Sql("DELETE t FROM " & table & " t JOIN Employees e ON e.EmployeeId=t.EmployeeId WHERE e.EmployeeCode LIKE 'RP%'")
         Next

@@ -15,7 +15,7 @@ Imports Xunit
 Public Class SpecialData
 
     Public Sub New()
-        DatabaseConnection.SaveSqlDBSettings("MS SQL Server", "127.0.0.1", If(Environment.GetEnvironmentVariable("DB_NAME"), "etimetracklite"), "", If(Environment.GetEnvironmentVariable("DB_USER"), "etimetrack"), If(Environment.GetEnvironmentVariable("DB_PASSWORD"), "etimetrack"))
+        WebSession.UseSiteDatabase()
         WebSession.Sql("DELETE a FROM AttendanceLogs a JOIN Employees e ON e.EmployeeId=a.EmployeeId WHERE e.EmployeeCode LIKE 'SR%'")
         WebSession.Sql("DELETE FROM Employees WHERE EmployeeCode LIKE 'SR%'")
         For Each statement In {"DELETE FROM Departments WHERE DepartmentSName LIKE 'SR%'", "DELETE FROM Shifts WHERE ShiftSName='SR'", "DELETE FROM Holidays WHERE HolidayName='SR Day'",

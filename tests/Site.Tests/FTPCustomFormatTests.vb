@@ -81,7 +81,7 @@ Public Class FTPCustomFormatTests
 
     <Fact>
     Public Sub ExportUploadsTheP10P20FileOfTheSelectedDay()
-        DatabaseConnection.SaveSqlDBSettings("MS SQL Server", "127.0.0.1", If(Environment.GetEnvironmentVariable("DB_NAME"), "etimetracklite"), "", If(Environment.GetEnvironmentVariable("DB_USER"), "etimetrack"), If(Environment.GetEnvironmentVariable("DB_PASSWORD"), "etimetrack"))
+        WebSession.UseSiteDatabase()
         Dim serial As String, deviceId As Integer
         Do
             serial = "F" & Guid.NewGuid().ToString("N").Substring(0, 10)

@@ -79,10 +79,19 @@ Public Class WebSession
         Return If(m.Success, WebUtility.HtmlDecode(m.Groups(1).Value), Nothing)
     End Function
 
+    ''' <summary>The site's database, its login and password (DB_NAME, DB_USER, DB_PASSWORD; setup-db.sh's defaults).</summary>
+    Public Shared ReadOnly Database As String = If(Environment.GetEnvironmentVariable("DB_NAME"), "etimetracklite"),
+        DatabaseUser As String = If(Environment.GetEnvironmentVariable("DB_USER"), "etimetrack"),
+        DatabasePassword As String = If(Environment.GetEnvironmentVariable("DB_PASSWORD"), "etimetrack")
+
+    ''' <summary>Points the library, in this process, at the site's database, as the settings dialog saves it.</summary>
+    Public Shared Sub UseSiteDatabase()
+        eTimeTrackLiteLibrary.DatabaseConnection.SaveSqlDBSettings("MS SQL Server", "127.0.0.1", Database, "Sql Server Authentication", DatabaseUser, DatabasePassword)
+    End Sub
+
     ''' <summary>Runs SQL on the site's database (the one setup-db.sh made).</summary>
     Public Shared Function Sql(statement As String, ParamArray parameters As Object()) As Object
-        Using connection As New MySqlConnection("Server=127.0.0.1;Database=" & If(Environment.GetEnvironmentVariable("DB_NAME"), "etimetracklite") &
-                ";User ID=" & If(Environment.GetEnvironmentVariable("DB_USER"), "etimetrack") & ";Password=" & If(Environment.GetEnvironmentVariable("DB_PASSWORD"), "etimetrack"))
+        Using connection As New MySqlConnection("Server=127.0.0.1;Database=" & Database & ";User ID=" & DatabaseUser & ";Password=" & DatabasePassword)
             connection.Open()
             Using command As New MySqlCommand(statement, connection)
                 For i As Integer = 0 To parameters.Length - 2 Step 2
