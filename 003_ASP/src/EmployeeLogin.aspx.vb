@@ -35,6 +35,9 @@ Partial Public Class EmployeeLogin
             Exit Sub
         End If
 
+        Dim myString As String = Guid.NewGuid().ToString()
+        Session("AuthToken") = myString
+        Response.Cookies.Add(New HttpCookie("AuthToken", myString))
         Session.Add("LoginEmployee", ObjEmployee)
         Response.Redirect("Manage/EmployeeAttendanceLogs.aspx")
     End Sub

@@ -17,6 +17,8 @@ Partial Class Admin_ResetPassword
         Dim objerror As New Common.ErrorObj()
         If Not CheckLink(objuser) Then
             lblError.Text = "This link is not valid or has already been used."
+        ElseIf txt_NewPassword.Text = "" Then
+            lblError.Text = "Error:-Please Enter Password."
         ElseIf txt_NewPassword.Text <> txt_ConfirmPassword.Text Then
             lblError.Text = "The passwords do not match."
         Else

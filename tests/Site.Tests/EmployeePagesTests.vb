@@ -259,7 +259,7 @@ Public Class EmployeePagesTests
         WebSession.Sql("UPDATE MailDetails SET SMTPHost='127.0.0.1', Port=@Port", "@Port", CType(listener.LocalEndpoint, IPEndPoint).Port)
         Dim received = Task.Run(Function() ReceiveMails(listener))
         Try
-            Dim browser = SignIn("admin", "admin")
+            Dim browser As New WebSession()
             browser.Get("EmployeeLogin.aspx")
             browser.Post(Fields("txt_LoginName", "jhead1", "Txt_Password", "pw", "CaptchaControl1", "-", "Btn_Ok", "Login"))
             Dim code = String.Concat(Regex.Matches(browser.Html, "<b style=""[^""]*"">(.)</b>").Cast(Of Match)().Select(Function(m) m.Groups(1).Value))

@@ -82,6 +82,9 @@ Public Class SignInTests
         Dim link = Regex.Match(received.Result.Replace("=" & vbCrLf, ""), "http\S*/ResetPassword\.aspx\?UserId=[^<\s]*").Value
 
         browser.Get(link)
+        browser.Post(Fields("txt_NewPassword", "", "txt_ConfirmPassword", "", "btnSave", "Submit"))
+        Assert.Equal("Error:-Please Enter Password.", browser.Text("lblError"))
+        Assert.EndsWith("/main.aspx", WebSession.SignIn("reset1", "old1").Url)
         browser.Post(Fields("txt_NewPassword", "new1", "txt_ConfirmPassword", "new2", "btnSave", "Submit"))
         Assert.Equal("The passwords do not match.", browser.Text("lblError"))
         browser.Post(Fields("txt_NewPassword", "new1", "txt_ConfirmPassword", "new1", "btnSave", "Submit"))
