@@ -56,8 +56,15 @@ namespace ASP
       
         public void Application_Start(object sender, EventArgs e)
         {
-            Application["GlobalPageRequestURL"] = System.Web.HttpContext.Current.Request.Url.ToString();
-            ServiceManagement.CurrentPageURL = System.Web.HttpContext.Current.Request.Url.ToString();
+            try
+            {
+                Application["GlobalPageRequestURL"] = System.Web.HttpContext.Current.Request.Url.ToString();
+                ServiceManagement.CurrentPageURL = System.Web.HttpContext.Current.Request.Url.ToString();
+            }
+            catch (HttpException)
+            {
+                Application["GlobalPageRequestURL"] = "";
+            }
             RegisterCacheEntry(1);
 
 
@@ -281,6 +288,7 @@ namespace ASP
                                     //try to Import the Employee from SFTP
                                     try
                                     {
+                                        bool hasRowError = false;
                                         string[] lines = File.ReadAllLines(outPutFilePath);
                                         foreach (string SingleLine in lines)
                                         {
@@ -319,6 +327,10 @@ namespace ASP
                                                     {
                                                         ServiceManagement.ImportEmployee(ref objemployee, ref RtnError, FilePath, Application["GlobalPageRequestURL"].ToString());
                                                     }
+                                                    if (Convert.ToString(RtnError.Message) != "")
+                                                    {
+                                                        hasRowError = true;
+                                                    }
                                                 }
 
                                             }
@@ -326,7 +338,7 @@ namespace ASP
                                             i = i + 1;
                                         }
                                         File.Delete(localFilePath);
-                                        if (RtnError.Message == "")
+                                        if (RtnError.Message == "" && !hasRowError)
                                         {
                                             session1.RemoveFile(remoteFFileName);
                                         }
@@ -1239,6 +1251,7 @@ namespace ASP
             }
             catch (Exception ex)
             {
+                throw;
             }
         }
         #endregion
