@@ -722,6 +722,7 @@ public partial class Manage_DeviceList : System.Web.UI.Page
                 if (objError.Message != "")
                 {
                     strDeviceIds = strDeviceIds + strDeviceSNo + "";
+                    objErrorObj.Message = objError.Message;
                 }
                 ShowMessage(objErrorObj);
                 // The inputs are cleared on every path so the next enrollment starts empty.
