@@ -445,7 +445,7 @@ public partial class Manage_Employees : System.Web.UI.Page
 			_ = ex2.Message;
 			ProjectData.ClearProjectError();
 		}
-		hdn_EmployeePasword.Value = employees.LoginPassword;
+		hdn_EmployeePasword.Value = string.Empty;
 		error_record = new ErrorObj();
 		EmployeeManagement.GetEmployeeDepartmentsList(ref employees, ref error_record);
 		int i = 0;
