@@ -128,6 +128,9 @@ namespace Services.Tests
             Assert.Contains("OD Applied By Employee", toHead.Result);
             string id = Site.Sql("SELECT SpecialOffEntryId FROM SpecialOffEntries WHERE EmployeeId=@Id AND IsApproved=0 AND BeginTime='10:00' AND EndTime='15:30'", "@Id", staffId).ToString();
 
+            Assert.Equal("Not authorised to approve this OD entry.", Call("UpdateEmployeeOD", "LoginName", staff, "EmployeeId", staffId, "FromDate", "2025-08-05", "ToDate", "2025-08-05",
+                "BeginTime", "10:00", "EndTime", "15:30", "Duration", "330", "Remarks", "client", "IsApproved", true, "ApprovedBy", "", "ODEntryId", id,
+                "PreviousApproved", false, "CreatedDate", "2025-08-01 10:00"));
             var toStaff = Soap.ReceiveOneMail();
             Assert.Equal("OD Entry Updated Successfully. ", Call("UpdateEmployeeOD", "LoginName", head, "EmployeeId", staffId, "FromDate", "2025-08-05", "ToDate", "2025-08-05",
                 "BeginTime", "10:00", "EndTime", "16:00", "Duration", "360", "Remarks", "client", "IsApproved", true, "ApprovedBy", "", "ODEntryId", id,

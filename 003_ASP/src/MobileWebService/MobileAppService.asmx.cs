@@ -1489,7 +1489,11 @@ namespace MobileWebService
 								{
 									//Mail Functionality To Approve Department Heads
 
-									string respose = SendLeaveMailToDepartmentHead(objLeaveEntry, FromDate, ToDate, LeaveTypeId, LeaveTypeName, Convert.ToString(objEmployee.EmployeeId), objEmployee.EmployeeCode, objEmployee.EmployeeName, objEmployee.Gender, Remarks, DepartmentHeads);
+									Employee objLeaveEmployee = new Employee();
+									objLeaveEmployee.EmployeeId = Convert.ToInt32(EmployeeId);
+									EmployeeManagement.GetEmployeeDetailsById(ref objLeaveEmployee, ref objError);
+
+									string respose = SendLeaveMailToDepartmentHead(objLeaveEntry, FromDate, ToDate, LeaveTypeId, LeaveTypeName, Convert.ToString(objLeaveEmployee.EmployeeId), objLeaveEmployee.EmployeeCode, objLeaveEmployee.EmployeeName, objLeaveEmployee.Gender, Remarks, DepartmentHeads);
 
 									if (respose == "")
 									{
@@ -1532,6 +1536,13 @@ namespace MobileWebService
 			int ileaveid = Convert.ToInt32(LeaveEntryId);
 			alLeaveEntry.Add(ileaveid);
 
+			DataSet dsLeaveEntry = new DataSet();
+			eTimeTrackLiteLibrary.Manage.MobileServiceManagement.GetLeaveEntries(LoginName, " LeaveEntryId=" + ileaveid, ref dsLeaveEntry, ref objError);
+			if (dsLeaveEntry.Tables.Count == 0 || dsLeaveEntry.Tables[0].Rows.Count == 0 || !CanModifyEmployeeEntry(LoginName, dsLeaveEntry.Tables[0].Rows[0]["EmployeeId"].ToString()))
+			{
+				return "Not authorised to delete this leave entry.";
+			}
+			objError = new eTimeTrackLiteLibrary.Data.Common.ErrorObj();
 			eTimeTrackLiteLibrary.Manage.MobileServiceManagement.DeleteLeaveEntryById(alLeaveEntry, ref objError);
 
 			if (objError.Message != "")
@@ -1542,6 +1553,46 @@ namespace MobileWebService
 			{
 				return "Leave Entry Deleted Successfully. ";
 			}
+		}
+
+		private bool CanApproveForEmployee(Employee objApprover, string EmployeeId)
+		{
+			Employee objTarget = new Employee();
+			var objError = new eTimeTrackLiteLibrary.Data.Common.ErrorObj();
+			objTarget.EmployeeId = Convert.ToInt32(EmployeeId);
+			if (objTarget.EmployeeId == objApprover.EmployeeId)
+			{
+				return false;
+			}
+			EmployeeManagement.GetEmployeeDetailsById(ref objTarget, ref objError);
+			if (objError.Message != "")
+			{
+				return false;
+			}
+			foreach (var DepartmentId in objApprover.EmployeeDepartmentList)
+			{
+				if (Convert.ToInt32(DepartmentId) == objTarget.DepartmentId)
+				{
+					return true;
+				}
+			}
+			return false;
+		}
+
+		private bool CanModifyEmployeeEntry(string LoginName, string OwnerEmployeeId)
+		{
+			var objError = new eTimeTrackLiteLibrary.Data.Common.ErrorObj();
+			DataSet varDataset = new DataSet();
+			eTimeTrackLiteLibrary.Manage.MobileServiceManagement.GetEmployeesDetailsByLoginName(LoginName, ref varDataset, ref objError);
+			if (varDataset.Tables.Count == 0 || varDataset.Tables[0].Rows.Count == 0)
+			{
+				return false;
+			}
+			var objEmployee = new eTimeTrackLiteLibrary.Data.Master.Employee();
+			objEmployee.EmployeeId = Convert.ToInt32(varDataset.Tables[0].Rows[0]["EmployeeId"].ToString());
+			objEmployee.CompanyId = Convert.ToInt32(varDataset.Tables[0].Rows[0]["CompanyId"].ToString());
+			eTimeTrackLiteLibrary.Manage.MobileServiceManagement.GetEmployeeDepartmentsList(ref objEmployee, ref objError);
+			return Convert.ToString(objEmployee.EmployeeId) == OwnerEmployeeId || CanApproveForEmployee(objEmployee, OwnerEmployeeId);
 		}
 
 		#endregion
@@ -1608,6 +1659,11 @@ namespace MobileWebService
 					objLeaveEntry.ToDate = Convert.ToDateTime(ToDateVal);
 					objLeaveEntry.Remarks = Remarks;
 
+					if (IsApproved && !CanApproveForEmployee(objEmployee, EmployeeId))
+					{
+						return "Not authorised to approve this leave.";
+					}
+
 					if (IsApproved)
 					{
 						objLeaveEntry.IsApproved = Convert.ToString(-1);
@@ -1625,14 +1681,7 @@ namespace MobileWebService
 					if (IsApproved)
 					{
 						IsApprovedFlag = "Approved";
-						if (ApprovedBy != "")
-						{
-							objLeaveEntry.ApprovedBy = ApprovedBy;
-						}
-						else
-						{
-							objLeaveEntry.ApprovedBy = objEmployee.EmployeeName;
-						}
+						objLeaveEntry.ApprovedBy = objEmployee.EmployeeName;
 					}
 					else
 					{
@@ -2182,7 +2231,11 @@ namespace MobileWebService
 							{
 								//Mail Functionality To Approve Department Heads
 
-								string respose = SendODMailToDepartmentHead(FromDate, ToDate, BeginTime, EndTime, Convert.ToString(objEmployee.EmployeeId), objEmployee.EmployeeCode, objEmployee.EmployeeName, objEmployee.Gender, Remarks, DepartmentHeads);
+								Employee objODEmployee = new Employee();
+								objODEmployee.EmployeeId = objSpecialEntry.EmployeeId;
+								EmployeeManagement.GetEmployeeDetailsById(ref objODEmployee, ref objError);
+
+								string respose = SendODMailToDepartmentHead(FromDate, ToDate, BeginTime, EndTime, Convert.ToString(objODEmployee.EmployeeId), objODEmployee.EmployeeCode, objODEmployee.EmployeeName, objODEmployee.Gender, Remarks, DepartmentHeads);
 
 								if (respose == "")
 								{
@@ -2223,6 +2276,13 @@ namespace MobileWebService
 			int ileaveid = Convert.ToInt32(ODEntryId);
 			alLeaveEntry.Add(ileaveid);
 
+			DataSet dsODEntry = new DataSet();
+			eTimeTrackLiteLibrary.Manage.MobileServiceManagement.GetODEntries(LoginName, " SpecialEntryId=" + ileaveid, ref dsODEntry, ref objError);
+			if (dsODEntry.Tables.Count == 0 || dsODEntry.Tables[0].Rows.Count == 0 || !CanModifyEmployeeEntry(LoginName, dsODEntry.Tables[0].Rows[0]["EmployeeId"].ToString()))
+			{
+				return "Not authorised to delete this OD entry.";
+			}
+			objError = new eTimeTrackLiteLibrary.Data.Common.ErrorObj();
 			eTimeTrackLiteLibrary.Manage.MobileServiceManagement.DeleteODEntryById(alLeaveEntry, ref objError);
 
 			if (objError.Message != "")
@@ -2297,6 +2357,11 @@ namespace MobileWebService
 					objSpecialEntry.ToDate = Convert.ToDateTime(ToDateVal);
 					objSpecialEntry.Remarks = Remarks;
 
+					if (IsApproved && !CanApproveForEmployee(objEmployee, EmployeeId))
+					{
+						return "Not authorised to approve this OD entry.";
+					}
+
 					if (IsApproved)
 					{
 						objSpecialEntry.IsApproved = Convert.ToString(-1);
@@ -2309,14 +2374,7 @@ namespace MobileWebService
 					objSpecialEntry.ApprovedBy = "";
 					if (IsApproved)
 					{
-						if (ApprovedBy != "")
-						{
-							objSpecialEntry.ApprovedBy = ApprovedBy;
-						}
-						else
-						{
-							objSpecialEntry.ApprovedBy = objEmployee.EmployeeName;
-						}
+						objSpecialEntry.ApprovedBy = objEmployee.EmployeeName;
 					}
 					else
 					{
