@@ -419,6 +419,14 @@ public partial class Reports_MonthlyAttendanceReport : System.Web.UI.Page
             if (dvAttendance.Count == 1)
             {
                 LateByMinutes = LateByMinutes + Conversions.ToInteger(dvAttendance[0]["LateBy"]);
+                if (dateFormat.ConvertMinuteToProperFormat(Conversions.ToInteger(dvAttendance[0]["LateBy"])) != "00:00")
+                {
+                    EmpLateDays += 1;
+                }
+                if (dateFormat.ConvertMinuteToProperFormat(Conversions.ToInteger(dvAttendance[0]["EarlyBy"])) != "00:00")
+                {
+                    EmpEarlyDays += 1;
+                }
                 objRow[(i + 1).ToString()] = dvAttendance[0]["StatusCode"].ToString();
                 TotalPresent = TotalPresent + Convert.ToDouble(dvAttendance[0]["Present"]);
                 TotalAbsent = TotalAbsent + Convert.ToDouble(dvAttendance[0]["Absent"]);
@@ -458,6 +466,8 @@ public partial class Reports_MonthlyAttendanceReport : System.Web.UI.Page
                 }
 
                 int OTDuration = Conversions.ToInteger(dvAttendance[0]["OverTime"]);
+                TotalOTMinutes += OTDuration;
+                TotalDurationMinutes = TotalDurationMinutes + Conversions.ToInteger(dvAttendance[0]["Duration"]);
 
                 if (OTDuration != 0)
                 {
