@@ -88,9 +88,8 @@ public partial class Reports_SummaryReport : System.Web.UI.Page
     private void GetReportDetails(ref PayrollDetails TargetDataset)
     {
 
-        // The DataTable built here is never added to the dataset. Tables.Add creates a new,
-        // column-less table instead, and a second table named ReportDetails would be a duplicate
-        // name.
+        // The DataTable built here is not added to the dataset. Its columns are copied by name
+        // onto the existing ReportDetails table.
         if ((TargetDataset.Tables["ReportDetails"].Columns.Count == 0))
         {
             DataTable Dt = new DataTable();
@@ -101,7 +100,10 @@ public partial class Reports_SummaryReport : System.Web.UI.Page
             Dt.Columns.Add("UserName");
             Dt.Columns.Add("UserRole");
             Dt.TableName = "AttendanceDetails_ReportDetails";
-            TargetDataset.Tables.Add("ReportDetails");
+            foreach (DataColumn Col in Dt.Columns)
+            {
+                TargetDataset.Tables["ReportDetails"].Columns.Add(Col.ColumnName);
+            }
         }
 
         DataRow TargetNewROw = TargetDataset.Tables["ReportDetails"].NewRow();
