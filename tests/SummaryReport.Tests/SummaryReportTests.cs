@@ -162,10 +162,12 @@ namespace SummaryReport.Tests
             var browser = WebSession.SignIn("admin", "admin");
             foreach (var title in new[] { "MUSTER ROLL CUM WAGES REGISTER", "FORM J", "Detailed Form J Report" })
                 AssertPdf(Generate(browser, title, "PDF"));
+            // Thirty years old tomorrow: 29 completed years.
+            Site.Sql("UPDATE Employees SET DOB=@DOB WHERE EmployeeCode='SR01'", "@DOB", DateTime.Today.AddDays(1).AddYears(-30));
             var muster = Row(Sheet(Generate(browser, "MUSTER ROLL CUM WAGES REGISTER", "Excel"), "EmployeeAttendance"), "EmployeeCode", "SR01");
-            Assert.Equal(("WO", "P", "A", "H", "2"), (muster["2"], muster["3"], muster["5"], muster["14"], muster["PresentDays"]));
+            Assert.Equal(("WO", "P", "A", "H", "2", "29"), (muster["2"], muster["3"], muster["5"], muster["14"], muster["PresentDays"], muster["Age"]));
             var formJ = Row(Sheet(Generate(browser, "FORM J", "Excel"), "EmployeeAttendance"), "EmployeeCode", "SR01");
-            Assert.Equal(("09:00", "18:00", "09:00", "M"), (formJ["3d1"], formJ["3d2"], formJ["3d5"], formJ["Sex"]));
+            Assert.Equal(("09:00", "18:00", "09:00", "M", "29"), (formJ["3d1"], formJ["3d2"], formJ["3d5"], formJ["Sex"], formJ["Age"]));
             Assert.Equal("2", Row(Sheet(Generate(browser, "Detailed Form J Report", "Excel"), "EmployeeAttendance"), "EmployeeCode", "SR02")["LeaveTaken"]);
         }
 
