@@ -197,9 +197,9 @@ public partial class Reports_SummaryReport : System.Web.UI.Page, IRequiresSessio
             string FinancialStartDate;
             string FinancialEndDate;
 
-            // Rebuilding today's date from year, month and day drops the time part, so the
-            // comparison with dt2 is by date only.
-            dt1 = DateAndTime.Now;
+            // Rebuilding the selected month's date from year, month and day drops any time part,
+            // so the comparison with dt2 is by date only.
+            dt1 = dt;
             FinancialStartDate = Conversions.ToString(dt1.Year) + "-" + dt1.Month + "-" + dt1.Day;
             dt1 = Conversions.ToDate(FinancialStartDate);
 
@@ -208,8 +208,8 @@ public partial class Reports_SummaryReport : System.Web.UI.Page, IRequiresSessio
             FinancialEndDate = Conversions.ToString(dt.Year) + "-" + ((MasterSettings)Session["MasterSettings"]).AttendanceYearStartMonth + "-" + ((MasterSettings)Session["MasterSettings"]).AttendanceYearStartDate;
             dt2 = Conversions.ToDate(FinancialEndDate);
 
-            // If today is before that start, the current attendance year began a year earlier.
-            // Example: with start month 4, day 1, selected year 2024 and today 2024-02-10, the
+            // If the selected month is before that start, its attendance year began a year earlier.
+            // Example: with start month 4, day 1 and selected month 2024-02, the
             // window becomes 2023-04-01 to 2024-03-31.
             if (DateTime.Compare(dt1, dt2) < 0)
             {
