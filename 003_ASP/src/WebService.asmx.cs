@@ -74,6 +74,20 @@ public class WebService : System.Web.Services.WebService
     {
         eTimeTrackLiteLibrary.Data.Common.ErrorObj objErrorObj = new eTimeTrackLiteLibrary.Data.Common.ErrorObj();
 
+        int UserLoginReturn = UserLogin(UserName, Password);
+        if (UserLoginReturn == -1)
+        {
+            return 3;
+        }
+        else if (UserLoginReturn == 0)
+        {
+            return 5;
+        }
+        else if (UserLoginReturn == 2)
+        {
+            return 6;
+        }
+
         int intDeviceId = 0;
         eTimeTrackLiteLibrary.Data.Master.Device objDevice = new eTimeTrackLiteLibrary.Data.Master.Device();
         eTimeTrackLiteLibrary.Data.Common.ErrorObj objErrorObj1 = new eTimeTrackLiteLibrary.Data.Common.ErrorObj();

@@ -34,7 +34,8 @@ namespace Services.Tests
             Site.Sql("INSERT INTO Employees (EmployeeCode, EmployeeName, EmployeeCodeInDevice, DepartmentId) SELECT @Code, 'Door Walker', @Pin, MAX(DepartmentId) FROM Departments WHERE DepartmentSName=@Name",
                 "@Code", "C" + pin, "@Pin", pin, "@Name", "S" + pin);
 
-            var door = Soap.Call(Service, "GetDoorControllerDetails", "UserName", "", "Password", "", "CompanyId", 1, "DoorControllerName", name);
+            Assert.Equal("5", Soap.Call(Service, "GetDoorControllerDetails", "UserName", "admin", "Password", "wrong", "CompanyId", 1, "DoorControllerName", name).Get("GetDoorControllerDetailsResult"));
+            var door = Soap.Call(Service, "GetDoorControllerDetails", "UserName", "admin", "Password", "admin", "CompanyId", 1, "DoorControllerName", name);
             Assert.Equal("1|TCP/IP|10.0.0.7|9600", string.Join("|", door.Get("GetDoorControllerDetailsResult"), door.Get("ConnectionType"), door.Get("IPAddress"), door.Get("BaudRate")));
 
             var punch = Soap.Call(Service, "AppenedLogs", "LoginName", "admin", "Password", "admin", "EmpCodeInDevice", pin, "LogDate", "2025-03-10 09:01:00",
