@@ -820,6 +820,10 @@ public partial class cdata : System.Web.UI.Page
                     string EmployeeCode = "";
                     int ResultCount = 0;
                     DeviceManagement.getEmployeeIdbyDeviceCodeForWeb(empCode,IsMachineCodeOriginal, ref EmployeeId, ref objErrorObj, ref EmployeeNo, DBPri, DataExist, ref EmployeeCode, ref ResultCount);
+                    if (ErrorOccured(objErrorObj, datalist[i]+"/"+strData))
+                    {
+                        return false;
+                    }
 
                     privi = Convert.ToString(EmployeeNo);
                     //********** Save Employee **********
@@ -903,7 +907,16 @@ public partial class cdata : System.Web.UI.Page
                     string DataExist = Convert.ToString(EmployeeNo);
                     string ECode = "";
                     int ResultCount = 0;
+                    EmployeeId = 0;
                     DeviceManagement.getEmployeeIdbyDeviceCodeForWeb(empCode,IsMachineCodeOriginal, ref EmployeeId, ref objErrorObj, ref EmployeeNo, DBPri, DataExist, ref ECode, ref ResultCount);
+                    if (ErrorOccured(objErrorObj, datalist[i]+"/"+strData))
+                    {
+                        return false;
+                    }
+                    if (EmployeeId == 0)
+                    {
+                        continue;
+                    }
 
                     objErrorObj = new eTimeTrackLiteLibrary.Data.Common.ErrorObj();
                     EmployeeName = "";
