@@ -984,6 +984,7 @@ namespace DrameTec.EasyMenu_Pro
 				{
 					if(easymenus[i].ID == null || easymenus[i].ID.Length == 0)
 					{
+						easymenus[i].collectionIndex = -1;
 						easymenus.RemoveAt(i);
 						i--;
 						continue;
@@ -1041,11 +1042,11 @@ namespace DrameTec.EasyMenu_Pro
 							stylePairs[i] = stylePairs[i-1];
 						}
 
-						// collectionIndex is set again to the menu's position after removals, so
-						// the stylePairs lookup in Render uses the adjusted index. Slot 0 keeps
-						// the index from PreRender.
-						easymenus[i].collectionIndex = i;
 					}
+
+					// collectionIndex is set again to the menu's position after removals, so
+					// the stylePairs lookup in Render uses the adjusted index.
+					easymenus[i].collectionIndex = i;
 
 					esaymenu_parentmenus += esaymenu_parentmenus.Length == 0 ? "" : ",";
 					esaymenu_parentmenus += "'ob_em_" + easymenus[i].ID + "'";
@@ -1057,10 +1058,10 @@ namespace DrameTec.EasyMenu_Pro
 
 				
 				// With a single menu, or several menus sharing one folder, only one plain
-				// stylesheet link is written. easymenus[0] assumes at least one menu with an ID is
-				// left.
+				// stylesheet link is written. easymenus[0] is read only when at least one menu
+				// with an ID is left.
 				bool manyMenus = easymenus.Count > 1;
-				if(!manyMenus || (manyMenus && !differentStyles))
+				if(easymenus.Count > 0 && (!manyMenus || (manyMenus && !differentStyles)))
 				{
 					if(easymenus[0].StyleFolder != string.Empty)
 						writer.WriteLine("<link rel=\"stylesheet\" type=\"text/css\" href=\"" + ArrangePath(easymenus[0].StyleFolder, "style.css") + "\" />");
@@ -1107,7 +1108,6 @@ namespace DrameTec.EasyMenu_Pro
 			}
 			if(ShowEvent != MenuShowEvent.Always)
 			{ 
-				string userAgent = Page.Request.UserAgent.ToLower();
 				// When the menu is a pop-up, a hidden iframe and div are written with ids based on
 				// the control ID, for the client script to use beneath the menu.
 				writer.Write("<iframe id=\"" +ID+ "__iframe\" src=\"javascript:false;\" frameBorder=\"0\" class=\"menuContainerIframeUnderlay\" style=\"display:none;\"></iframe>");
@@ -1327,7 +1327,7 @@ namespace DrameTec.EasyMenu_Pro
 			// first-rendered menu filled in ob_em_stylePairs. EventList is reduced to letters and
 			// commas before it is quoted into a JavaScript array. For example, "show, hide()"
 			// becomes ['show','hide'].
-			hw.Write(",'" + ((ArrayList)Page.Session["ob_em_stylePairs"])[collectionIndex] + "'," + (Position == MenuPosition.Vertical).ToString().ToLower() + ", '" + (this.IconsFolder).Replace("'","\\'") + "', ['" + System.Text.RegularExpressions.Regex.Replace(EventList, "[^a-zA-Z,]*", "").Replace(",", "','") + "']" );
+			hw.Write(",'" + (collectionIndex >= 0 ? ((ArrayList)Page.Session["ob_em_stylePairs"])[collectionIndex] : "") + "'," + (Position == MenuPosition.Vertical).ToString().ToLower() + ", '" + (this.IconsFolder).Replace("'","\\'") + "', ['" + System.Text.RegularExpressions.Regex.Replace(EventList, "[^a-zA-Z,]*", "").Replace(",", "','") + "']" );
 			hw.Write(",'" + this.UniqueRenderdMenuID + "'");
             hw.Write("," + (SelectTreeNode ? "true" : "false") +"");
 			hw.Write(")}catch(ex){}");
