@@ -1159,8 +1159,8 @@ namespace DrameTec.Show
 			XmlDocument doc = new XmlDocument();
 			XmlElement root = doc.CreateElement("Changer");
 
-			// The element name comes from ID, so this relies on ID being a valid XML name.
-			XmlElement elem = doc.CreateElement(this.ID);
+			// The element name comes from ID when one is set, so this relies on ID being a valid XML name.
+			XmlElement elem = doc.CreateElement(this.ID ?? "Changer");
 
 			Changer.Serialize(ref elem);
 
