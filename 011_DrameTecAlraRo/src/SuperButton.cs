@@ -503,7 +503,7 @@ namespace DrameTec.AlraRo {
             }
             else output.Write(" align=\"center\"");
             output.Write(">");
-            if (RightText) { if (ImageNormal.Length > 0) { output.Write("<span><img border=\"0\" vspace=\"0\" hspace=\"0\" src=\"" + HttpUtility.HtmlAttributeEncode(getSrc()) + "\""); if (ImageHeight.Length > 0) output.Write(" height=\"" + HttpUtility.HtmlAttributeEncode(ImageHeight) + "\""); if (ImageWidth.Length > 0) output.Write(" width=\"" + HttpUtility.HtmlAttributeEncode(ImageWidth) + "\""); output.Write("></span>"); } } else { if (Text.Length > 0) output.Write("<span>" + Text + "</span>"); }
+            if (RightText) { if (ImageNormal.Length > 0) { output.Write("<span><img border=\"0\" vspace=\"0\" hspace=\"0\" src=\"" + HttpUtility.HtmlAttributeEncode(getSrc()) + "\""); if (ImageHeight.Length > 0) output.Write(" height=\"" + HttpUtility.HtmlAttributeEncode(ImageHeight) + "\""); if (ImageWidth.Length > 0) output.Write(" width=\"" + HttpUtility.HtmlAttributeEncode(ImageWidth) + "\""); output.Write("></span>"); } } else { if (Text.Length > 0) output.Write("<span>" + HttpUtility.HtmlEncode(Text) + "</span>"); }
             output.Write("</td>");
             output.Write("<td nowrap valign=middle class='tr2td" + ((!RightText) ? "2" : "3") + "'");
             if (ImageNormal.Length > 0 && Text.Length > 0) {
@@ -512,7 +512,7 @@ namespace DrameTec.AlraRo {
             }
             else output.Write(" align=\"center\"");
             output.Write(">");
-            if (!RightText) { if (ImageNormal.Length > 0) { output.Write("<span><img border=\"0\" vspace=\"0\" hspace=\"0\" src=\"" + HttpUtility.HtmlAttributeEncode(getSrc()) + "\""); if (ImageHeight.Length > 0) output.Write(" height=\"" + HttpUtility.HtmlAttributeEncode(ImageHeight) + "\""); if (ImageWidth.Length > 0) output.Write(" width=\"" + HttpUtility.HtmlAttributeEncode(ImageWidth) + "\""); output.Write("></span>"); } } else { if (Text.Length > 0) output.Write("<span>" + Text + "</span>"); }
+            if (!RightText) { if (ImageNormal.Length > 0) { output.Write("<span><img border=\"0\" vspace=\"0\" hspace=\"0\" src=\"" + HttpUtility.HtmlAttributeEncode(getSrc()) + "\""); if (ImageHeight.Length > 0) output.Write(" height=\"" + HttpUtility.HtmlAttributeEncode(ImageHeight) + "\""); if (ImageWidth.Length > 0) output.Write(" width=\"" + HttpUtility.HtmlAttributeEncode(ImageWidth) + "\""); output.Write("></span>"); } } else { if (Text.Length > 0) output.Write("<span>" + HttpUtility.HtmlEncode(Text) + "</span>"); }
             output.Write("</td>"); output.Write("<td class='tr2td4'></td>"); output.Write("</tr>"); output.Write("<tr>"); output.Write("<td class='tr3td1'></td>"); output.Write("<td class='tr3td2'></td>"); output.Write("<td class='tr3td3'></td>"); output.Write("<td class='tr3td4'></td>"); output.Write("</tr>"); output.Write("</table>"); output.Write("</div>"); output.Write("</td></tr></table>");
             if (CanBeFocused) output.Write("</a>");
             // Renders the children added earlier, such as the hidden field, the skin link and the
