@@ -351,7 +351,7 @@ namespace Obout.Tree_DB
                 + (HTMLFieldIgnore ? "" : (NodeHtmlFieldType == "text" || NodeHtmlFieldType == "unicode" ? (NodeHtmlFieldType == "unicode" ? "N" : "") + "'" + text[2].Replace("'", "''") + "'" : CheckNumeric(text[2])) + ", ")
                 + (IconFieldIgnore ? "" : (NodeIconFieldType == "text" || NodeIconFieldType == "unicode" ? (NodeIconFieldType == "unicode" ? "N" : "") + "'" + text[3].Replace("'", "''") + "'" : CheckNumeric(text[3])) + ", ")
                 + (LevelFieldIgnore ? "" : NodeLevelIndexField + " + 1, ")
-                + (ExpandedFieldIgnore ? "" : NodeExpandedFieldType == "text" || NodeExpandedFieldType == "unicode" ? (NodeExpandedFieldType == "unicode" ? "N" : "") + "'" + text[4].Replace("'", "''") + "'" : CheckNumeric(text[4])) + ", "
+                + (ExpandedFieldIgnore ? "" : (NodeExpandedFieldType == "text" || NodeExpandedFieldType == "unicode" ? (NodeExpandedFieldType == "unicode" ? "N" : "") + "'" + text[4].Replace("'", "''") + "'" : CheckNumeric(text[4])) + ", ")
                 + (KeepNodePosition ? cPosition + ", " : "");
             if (Fields.UseAdditionalData && FieldValues != null)
             {
@@ -1045,6 +1045,8 @@ namespace Obout.Tree_DB
             Connection.Open();
 
             int ret = 0;
+            try
+            {
             switch (eventtype)
             {
                 case EventTypes.Add:
@@ -1065,10 +1067,13 @@ namespace Obout.Tree_DB
                 default:
                     throw new Exception("Event " + eventtype + " is invalid or not supported.");
             }
-
+            }
+            finally
+            {
             if (Connection.State == ConnectionState.Open)
             {
                 Connection.Close();
+            }
             }
             return ret.ToString();
         }
