@@ -47,15 +47,25 @@ namespace RequestLoggerExample
 
         private void WriteToLog(string content)
         {
-            using (StreamWriter sw = new StreamWriter(@"C:\refreshlog.txt", true))
+            try
             {
-                sw.WriteLine(content);
+                using (StreamWriter sw = new StreamWriter(@"C:\refreshlog.txt", true))
+                {
+                    sw.WriteLine(content);
+                }
+            }
+            catch (IOException)
+            {
+            }
+            catch (UnauthorizedAccessException)
+            {
             }
         }
 
         public void Dispose()
         {
-            // Clears only this instance's table; the timer is left running.
+            // Stops this instance's timer and clears only this instance's table.
+            timer.Dispose();
             dtSubCategoriesCache.Clear();
             dtSubCategoriesCache = null;
         }
