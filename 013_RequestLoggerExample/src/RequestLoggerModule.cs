@@ -35,9 +35,20 @@ namespace RequestLoggerExample
             // file.
             lock (someAction)
             {
-                using (StreamWriter sw = new StreamWriter(@"C:\log.txt", true))
+                try
                 {
-                    sw.WriteLine(DateTime.Now.ToString());
+                    using (StreamWriter sw = new StreamWriter(@"C:\log.txt", true))
+                    {
+                        sw.WriteLine(DateTime.Now.ToString());
+                    }
+                }
+                catch (IOException)
+                {
+                    // The file is in use elsewhere; skip this tick and try again on the next one.
+                }
+                catch (UnauthorizedAccessException)
+                {
+                    // The file cannot be accessed; skip this tick and try again on the next one.
                 }
             }
         }
