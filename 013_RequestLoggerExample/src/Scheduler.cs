@@ -24,21 +24,24 @@ namespace RequestLoggerExample
     }
 
     /// <summary>
-    /// Only local variables hold the timers, so nothing keeps them reachable once Scheduler_Start
+    /// Static fields hold the timers, so they stay reachable once Scheduler_Start
     /// returns.
     /// </summary>
     public sealed class Scheduler
     {
+        private static Timer timerItemDailyJob;
+        private static Timer timerItemHourlyJob;
+
         public void Scheduler_Start()
         {
             TimerCallback timerDelegateDailyJob = new TimerCallback(Jobs.DailyJob);
             // Both jobs run at once on start because the due time is zero.
-            Timer timerItemDailyJob = new Timer(timerDelegateDailyJob, null, TimeSpan.Zero, TimeSpan.FromHours(24));
+            timerItemDailyJob = new Timer(timerDelegateDailyJob, null, TimeSpan.Zero, TimeSpan.FromHours(24));
 
             TimerCallback timerDelegateHourlyJob = new TimerCallback(Jobs.HourlyJob);
             // Appends to the same file as RequestLoggerModule without its lock, so writes from the
             // two can collide.
-            Timer timerItemHourlyJob = new Timer(timerDelegateHourlyJob, null, TimeSpan.Zero, TimeSpan.FromMinutes(1));
+            timerItemHourlyJob = new Timer(timerDelegateHourlyJob, null, TimeSpan.Zero, TimeSpan.FromMinutes(1));
         }
     }
 }
