@@ -32,8 +32,12 @@ Public Class global_asax
     Private Shared ErrorMessage As String = ""
 
     Sub Application_Start(ByVal sender As Object, ByVal e As EventArgs)
-        Application("GlobalPageRequestURL") = System.Web.HttpContext.Current.Request.Url.ToString()
-        eTimeTrackLiteLibrary.Manage.ServiceManagement.CurrentPageURL = System.Web.HttpContext.Current.Request.Url.ToString()
+        Try
+            Application("GlobalPageRequestURL") = System.Web.HttpContext.Current.Request.Url.ToString()
+            eTimeTrackLiteLibrary.Manage.ServiceManagement.CurrentPageURL = System.Web.HttpContext.Current.Request.Url.ToString()
+        Catch ex As System.Web.HttpException
+            Application("GlobalPageRequestURL") = ""
+        End Try
         RegisterCacheEntry()
     End Sub
 
@@ -809,7 +813,7 @@ Public Class global_asax
 
             End If
         Catch ex As Exception
-
+            Throw
         End Try
     End Sub
     Public Function CheckDuplicateValue(ByVal LogFormat As String, ByVal FileName As String) As Boolean
