@@ -79,6 +79,15 @@ Public Class WebService
     Public Function GetDoorControllerDetails(ByVal UserName As String, ByVal Password As String, ByVal CompanyId As Integer, ByVal DoorControllerName As String, ByRef ConnectionType As String, ByRef DeviceNo As String, ByRef BaudRate As String, ByRef IPAddress As String) As Integer
 
         Dim Error1 As New ErrorObj
+        Dim returned As Integer = UserLogin(UserName, Password)
+        If returned = -1 Then
+            Return 3
+        ElseIf returned = 0 Then
+            Return 5
+        ElseIf returned = 2 Then
+            Return 6
+        End If
+
         Dim DeviceId As Integer = 0
         Dim DoorControllerDetails As New Master.Device
         Dim Error2 As New ErrorObj
