@@ -770,6 +770,9 @@ Partial Public Class cdata
                     intDeviceType = Privilege
 
                     eTimeTrackLiteLibrary.Manage.DeviceManagement.getEmployeeIdbyDeviceCodeForWeb(objEmployee.DeviceCode, 1, EmployeeId, objErrorObject, Privilege, intOldPrivilege, intNewPrivilege, "", 0)
+                    If ErrorOccured(objErrorObject, allmsgs(i) & "/" & strData) Then
+                        Return False
+                    End If
 
                     objErrorObject = New Data.Common.ErrorObj
 
@@ -855,6 +858,12 @@ Partial Public Class cdata
 
 
                     eTimeTrackLiteLibrary.Manage.DeviceManagement.getEmployeeIdbyDeviceCodeForWeb(objEmployee.DeviceCode, 1, EmployeeId, objErrorObject, 0, 0, 0, "", 0)
+                    If ErrorOccured(objErrorObject, allmsgs(i) & "/" & strData) Then
+                        Return False
+                    End If
+                    If EmployeeId = 0 Then
+                        Continue For
+                    End If
 
                     objErrorObject = New Data.Common.ErrorObj
                     Dim Name As String = ""
