@@ -950,7 +950,10 @@ Public Class MobileAppService
                     End If
 
                     If DepartmentHeads <> "" Then
-                        Dim strResponse As String = SendLeaveMailToDepartmentHead(objleaveentry, FromDate, ToDate, LeaveTypeId, LeaveTypeName, objEmployee.EmployeeId, objEmployee.EmployeeCode, objEmployee.EmployeeName, objEmployee.Gender, Remarks, DepartmentHeads)
+                        Dim objLeaveEmployee As New eTimeTrackLiteLibrary.Data.Master.Employee
+                        objLeaveEmployee.EmployeeId = EmployeeId
+                        eTimeTrackLiteLibrary.Manage.EmployeeManagement.GetEmployeeDetailsById(objLeaveEmployee, varError)
+                        Dim strResponse As String = SendLeaveMailToDepartmentHead(objleaveentry, FromDate, ToDate, LeaveTypeId, LeaveTypeName, objLeaveEmployee.EmployeeId, objLeaveEmployee.EmployeeCode, objLeaveEmployee.EmployeeName, objLeaveEmployee.Gender, Remarks, DepartmentHeads)
                         If strResponse = "" Then
                             Dim strMessage As String = "Leave Request Submitted Successfully. "
                             Return strMessage
@@ -983,6 +986,12 @@ Public Class MobileAppService
         Dim arrList As New ArrayList
         Dim Leave_Entry_Id As Integer = LeaveEntryId
         arrList.Add(Leave_Entry_Id)
+        Dim datasetEntry As New DataSet
+        eTimeTrackLiteLibrary.Manage.MobileServiceManagement.GetLeaveEntries(LoginName, " LeaveEntryId=" & Leave_Entry_Id, datasetEntry, varError)
+        If datasetEntry.Tables.Count = 0 OrElse datasetEntry.Tables(0).Rows.Count = 0 OrElse Not CanModifyEmployeeEntry(LoginName, datasetEntry.Tables(0).Rows(0).Item("EmployeeId").ToString) Then
+            Return "Not authorised to delete this leave entry."
+        End If
+        varError = New eTimeTrackLiteLibrary.Data.Common.ErrorObj
         eTimeTrackLiteLibrary.Manage.MobileServiceManagement.DeleteLeaveEntryById(arrList, varError)
         If varError.Message <> "" Then
             Dim strMessage As String = varError.Message
@@ -991,6 +1000,39 @@ Public Class MobileAppService
             Dim strResult As String = "Leave Entry Deleted Successfully. "
             Return strResult
         End If
+    End Function
+
+    Private Function CanApproveForEmployee(ByVal objApprover As eTimeTrackLiteLibrary.Data.Master.Employee, ByVal EmployeeId As String) As Boolean
+        Dim objTarget As New eTimeTrackLiteLibrary.Data.Master.Employee
+        Dim varError As New eTimeTrackLiteLibrary.Data.Common.ErrorObj
+        objTarget.EmployeeId = EmployeeId
+        If objTarget.EmployeeId = objApprover.EmployeeId Then
+            Return False
+        End If
+        eTimeTrackLiteLibrary.Manage.EmployeeManagement.GetEmployeeDetailsById(objTarget, varError)
+        If varError.Message <> "" Then
+            Return False
+        End If
+        For Each DepartmentId In objApprover.EmployeeDepartmentList
+            If CInt(DepartmentId) = objTarget.DepartmentId Then
+                Return True
+            End If
+        Next
+        Return False
+    End Function
+
+    Private Function CanModifyEmployeeEntry(ByVal LoginName As String, ByVal OwnerEmployeeId As String) As Boolean
+        Dim varError As New eTimeTrackLiteLibrary.Data.Common.ErrorObj
+        Dim datasetTemp As New DataSet
+        eTimeTrackLiteLibrary.Manage.MobileServiceManagement.GetEmployeesDetailsByLoginName(LoginName, datasetTemp, varError)
+        If datasetTemp.Tables.Count = 0 OrElse datasetTemp.Tables(0).Rows.Count = 0 Then
+            Return False
+        End If
+        Dim objEmployee As New eTimeTrackLiteLibrary.Data.Master.Employee
+        objEmployee.EmployeeId = datasetTemp.Tables(0).Rows(0).Item("EmployeeId").ToString
+        objEmployee.CompanyId = datasetTemp.Tables(0).Rows(0).Item("CompanyId").ToString
+        eTimeTrackLiteLibrary.Manage.MobileServiceManagement.GetEmployeeDepartmentsList(objEmployee, varError)
+        Return objEmployee.EmployeeId.ToString = OwnerEmployeeId OrElse CanApproveForEmployee(objEmployee, OwnerEmployeeId)
     End Function
 
     <WebMethod()> _
@@ -1027,6 +1069,9 @@ Public Class MobileAppService
                 objleaveentry.FromDate = CDate(strfromdate)
                 objleaveentry.ToDate = CDate(strToDate)
                 objleaveentry.Remarks = Remarks
+                If IsApproved AndAlso Not CanApproveForEmployee(objEmployee, EmployeeId) Then
+                    Return "Not authorised to approve this leave."
+                End If
                 If IsApproved Then
                     objleaveentry.IsApproved = -1
                 Else
@@ -1039,11 +1084,7 @@ Public Class MobileAppService
 
                 If IsApproved Then
                     strapprovalstatus = "Approved"
-                    If ApprovedBy <> "" Then
-                        objleaveentry.ApprovedBy = ApprovedBy
-                    Else
-                        objleaveentry.ApprovedBy = objEmployee.EmployeeName
-                    End If
+                    objleaveentry.ApprovedBy = objEmployee.EmployeeName
                 Else
                     strapprovalstatus = "Not Approved"
                     objleaveentry.ApprovedBy = ""
@@ -1459,7 +1500,10 @@ Public Class MobileAppService
                     End If
 
                     If DepartmentHeads <> "" Then
-                        Dim strResponse As String = SendODMailToDepartmentHead(FromDate, ToDate, BeginTime, EndTime, objEmployee.EmployeeId, objEmployee.EmployeeCode, objEmployee.EmployeeName, objEmployee.Gender, Remarks, DepartmentHeads)
+                        Dim objODEmployee As New eTimeTrackLiteLibrary.Data.Master.Employee
+                        objODEmployee.EmployeeId = objSpecialentry.EmployeeId
+                        eTimeTrackLiteLibrary.Manage.EmployeeManagement.GetEmployeeDetailsById(objODEmployee, varError)
+                        Dim strResponse As String = SendODMailToDepartmentHead(FromDate, ToDate, BeginTime, EndTime, objODEmployee.EmployeeId, objODEmployee.EmployeeCode, objODEmployee.EmployeeName, objODEmployee.Gender, Remarks, DepartmentHeads)
                         If strResponse = "" Then
                             Dim strMessage As String = "OD Request Submitted Successfully. "
                             Return strMessage
@@ -1492,6 +1536,12 @@ Public Class MobileAppService
         Dim arrList As New ArrayList
         Dim OD_Entry_Id As Integer = ODEntryId
         arrList.Add(OD_Entry_Id)
+        Dim datasetEntry As New DataSet
+        eTimeTrackLiteLibrary.Manage.MobileServiceManagement.GetODEntries(LoginName, " SpecialEntryId=" & OD_Entry_Id, datasetEntry, varError)
+        If datasetEntry.Tables.Count = 0 OrElse datasetEntry.Tables(0).Rows.Count = 0 OrElse Not CanModifyEmployeeEntry(LoginName, datasetEntry.Tables(0).Rows(0).Item("EmployeeId").ToString) Then
+            Return "Not authorised to delete this OD entry."
+        End If
+        varError = New eTimeTrackLiteLibrary.Data.Common.ErrorObj
         eTimeTrackLiteLibrary.Manage.MobileServiceManagement.DeleteODEntryById(arrList, varError)
         If varError.Message <> "" Then
             Dim strMessage As String = varError.Message
@@ -1537,6 +1587,9 @@ Public Class MobileAppService
                 objSpecialentry.FromDate = CDate(strfromdate)
                 objSpecialentry.ToDate = CDate(strToDate)
                 objSpecialentry.Remarks = Remarks
+                If IsApproved AndAlso Not CanApproveForEmployee(objEmployee, EmployeeId) Then
+                    Return "Not authorised to approve this OD entry."
+                End If
                 If IsApproved Then
                     objSpecialentry.IsApproved = -1
                 Else
@@ -1546,11 +1599,7 @@ Public Class MobileAppService
                 objSpecialentry.ApprovedBy = ""
 
                 If IsApproved Then
-                    If ApprovedBy <> "" Then
-                        objSpecialentry.ApprovedBy = ApprovedBy
-                    Else
-                        objSpecialentry.ApprovedBy = objEmployee.EmployeeName
-                    End If
+                    objSpecialentry.ApprovedBy = objEmployee.EmployeeName
                 Else
                     objSpecialentry.ApprovedBy = ""
                 End If
