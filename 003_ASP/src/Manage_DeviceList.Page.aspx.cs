@@ -1,7 +1,7 @@
 // Manage_DeviceList's page load and grid: Page_Load, PopulateDataGrid, dtTempDevices,
 // GenerateAuditLog, ShowMessage and the Get All Users, Delete All Users and Delete All Logs
 // commands; and the handler of the Change button (IP address, card key, web server), whose New
-// methods are in Manage_DeviceList.2.aspx.cs.
+// methods are in Manage_DeviceList.DeviceSettings.aspx.cs.
 using System;
 using System.Collections;
 using System.Data;
