@@ -13,6 +13,13 @@ using eTimeTrackLiteLibrary.Manage;
 /// </summary>
 public partial class Reports_SummaryReport
 {
+    /// <summary>The years completed from the date of birth to today: a birthday later this year is not yet counted.</summary>
+    private static int CompletedYears(DateTime DOB)
+    {
+        int age = DateTime.Today.Year - DOB.Year;
+        return DOB.Date.AddYears(age) > DateTime.Today ? age - 1 : age;
+    }
+
     /// <summary>A new EmployeeAttendance row with the employee's details.</summary>
     private static DataRow NewEmployeeRow(DataSet dsTarget, Employee employee)
     {
@@ -153,9 +160,8 @@ public partial class Reports_SummaryReport
         {
             DataRow row = NewEmployeeRow(Report, employee);
             row["Sex"] = employee.Gender;
-            int age = DateTime.Today.Year - employee.DOB.Year;
             if (employee.DOB.ToString("yyyy-MM-dd") != "1900-01-01")
-                row["Age"] = employee.DOB.AddYears(age) > DateTime.Today ? age - 1 : age;
+                row["Age"] = CompletedYears(employee.DOB);
             Report.Tables["EmployeeAttendance"].Rows.Add(row);
         }
         GetReportDetails(ref Report, FromDate, ToDate, ReportProtoType.Title);

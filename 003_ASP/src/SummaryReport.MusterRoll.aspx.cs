@@ -256,12 +256,7 @@ public partial class Reports_SummaryReport : System.Web.UI.Page
             // A 1900-01-01 date of birth is treated as unknown and leaves Age unset; otherwise Age
             // is the number of completed years up to today's date, so a birthday later this year
             // is not yet counted.
-            long Age = DateAndTime.DateDiff(DateInterval.Year, objEmployee.DOB, Convert.ToDateTime(DateAndTime.Now.ToString("yyyy-MM-dd")), Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1);
-            if (objEmployee.DOB.Date.AddYears((int)Age) > DateTime.Today)
-            {
-                Age--;
-            }
-            Targetrow["Age"] = Age;
+            Targetrow["Age"] = CompletedYears(objEmployee.DOB);
         }
         Targetrow["Designation"] = objEmployee.Designation;
 
@@ -445,12 +440,7 @@ public partial class Reports_SummaryReport : System.Web.UI.Page
         }
         if (objEmployee.DOB.ToString("yyyy-MM-dd") != "1900-01-01")
         {
-            long Age = DateAndTime.DateDiff(DateInterval.Year, objEmployee.DOB, Convert.ToDateTime(DateAndTime.Now.ToString("yyyy-MM-dd")), Microsoft.VisualBasic.FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1);
-            if (objEmployee.DOB.Date.AddYears((int)Age) > DateTime.Today)
-            {
-                Age--;
-            }
-            Targetrow["Age"] = Age;
+            Targetrow["Age"] = CompletedYears(objEmployee.DOB);
         }
 
             Targetrow["Designation"] = objEmployee.Designation;
