@@ -49,12 +49,17 @@ Partial Public Class Covid19Dashboard
     Protected Sub btn_Refresh_Click(sender As Object, e As EventArgs) Handles btn_Refresh.Click
         lblError.Text = ""
         Try
-            Dim tempValue As Integer
-            tempValue = Convert.ToInt16(txt_NormalTemp.Text)
-            LoadCounts()
+            Dim tempValue As Decimal
+            tempValue = Convert.ToDecimal(txt_NormalTemp.Text)
         Catch ex As Exception
             lblError.Text = "Please enter valid temperature value as input."
             txt_NormalTemp.Text = "38"
+            Exit Sub
+        End Try
+        Try
+            LoadCounts()
+        Catch ex As Exception
+            lblError.Text = ex.Message
         End Try
 
     End Sub

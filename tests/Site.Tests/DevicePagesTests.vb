@@ -134,6 +134,8 @@ Public Class DevicePagesTests
         browser.Post(dateFields("38"))
         Assert.Matches("id=""Hidden_Date"" name=""Hidden_Date"" value=""" & day.ToString("yyyy-MM-dd") & """", browser.Html)
         Assert.Equal({before(0) + 2, before(1) + 1, before(2) + 1}, {CInt(browser.Text("anchor_NormalTempCount")), CInt(browser.Text("anchor_HighTempCount")), CInt(browser.Text("anchor_WithoutMaskCount"))})
+        browser.Post(dateFields("37.5"))
+        Assert.Matches("id=""Hidden_Temp"" name=""Hidden_Temp"" value=""37.5""", browser.Html)
 
         Dim shown = Function(type As String)
                         browser.Get(list & type)
