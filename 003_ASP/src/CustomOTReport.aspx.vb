@@ -66,6 +66,7 @@ Public Class Reports_CustomOTReport
 
     Private objError As New Data.Common.ErrorObj
     Private ReportType As String
+    Private attendanceCalculationFailed As Boolean = False
     Dim ObjSourceDataset As New DataSet
     Dim dtDistinctResult As New DataTable
     Private Shared dictWeekList As New System.Collections.Generic.Dictionary(Of String, String)
@@ -220,6 +221,7 @@ Public Class Reports_CustomOTReport
 
         'Update custom OT Settings
         Manage.ReportManagement.UpdateCustomOTSettings(txt_WorkDurationCode.Text.Trim(), txt_NormalOTCode.Text.Trim(), txt_HolidayCode.Text.Trim(), txt_WeeklyOffCode.Text.Trim(), CStr(dblNormalOT), CStr(dblHolidayOT), CStr(dblWeeklyOffOT), objError)
+        If objError.Message <> "" Then Me.DisplayMessageBox(objError.Message) : Exit Sub
 
         ' The settings have already been saved at this point, before any date check, so even a
         ' request rejected below stores them. A multiplier that fails to convert is saved as "1".
@@ -271,6 +273,7 @@ Public Class Reports_CustomOTReport
 
         'Calculate Attendance of selected  Date
         calculateAttendance(CType(FromDate, DateTime), CType(ToDate, DateTime), FilterExpression)
+        If attendanceCalculationFailed Then Exit Sub
         ' Attendance is calculated before the report data is loaded, so the report reads logs that
         ' were just recalculated or completed.
         Generate_Monthly_Status_Report(FilterExpression, FromDate, ToDate, objEmployeeList)
@@ -474,7 +477,7 @@ Public Class Reports_CustomOTReport
             ' When recalculation is chosen, the logs in the range are deleted first. If the delete
             ' fails, no employee is calculated.
             Manage.CalculateAttendenceManagement.DeleteAttendanceLogByFilter(DirectCast(Session("LoginUser"), Data.Admin.User).CompanyIdList, FilterExpression, FromDate, Todate, objError)
-            If (objError.Message <> "") Then Me.DisplayMessageBox(objError.Message) : Exit Sub
+            If (objError.Message <> "") Then attendanceCalculationFailed = True : Me.DisplayMessageBox(objError.Message) : Exit Sub
         End If
 
         While (i < EmployeeIdList.Count)
@@ -483,6 +486,7 @@ Public Class Reports_CustomOTReport
             objMessage = Manage.CalculateAttendenceManagement.CalculateEmployeeAttendance(CType(EmployeeIdList(i), Integer), FromDate, Todate, ds, FilterExpression, chk_RecalculateAttendance.Checked, False)
             ' The first failing employee stops the loop. Employees after it are not calculated.
             If (objMessage <> "") Then
+                attendanceCalculationFailed = True
                 Me.DisplayMessageBox(objMessage)
                 Exit While
             End If
