@@ -207,7 +207,7 @@ Partial Public Class Reports_DailyAttendanceReport
         Dim TargetDatset As DataSet = Nothing
         Dim objDeleteError As New ErrorObj
         If chk_RecalculateAttendance.Checked = True Then
-            CalculateAttendenceManagement.DeleteAttendanceLogByFilter(CType(Session("LoginUser"), User).CompanyIdList, FilterExpression, FromDate, Todate, objError)
+            CalculateAttendenceManagement.DeleteAttendanceLogByFilter(CType(Session("LoginUser"), User).CompanyIdList, FilterExpression, FromDate, Todate, objDeleteError)
             If objDeleteError.Message <> "" Then
                 DisplayMessageBox(objDeleteError.Message)
                 Exit Sub
@@ -267,6 +267,10 @@ Partial Public Class Reports_DailyAttendanceReport
                     If Item.Selected = True Then
 
 
+                        If index > 0 Then
+                            FilterExpression = FilterExpression & " or "
+                        End If
+                        index = index + 1
                         If Item.Text = "Present" Then
                             FilterExpression = FilterExpression & "Present > 0"
                         ElseIf Item.Text = "Absent" Then
@@ -292,6 +296,10 @@ Partial Public Class Reports_DailyAttendanceReport
                     End If
                 Next
 
+                If index = 0 Then
+                    DisplayMessageBox("Please select Atleast One Status.")
+                    Return False
+                End If
                 FilterExpression = FilterExpression & " ) and "
             Else
                 DisplayMessageBox("Please select Atleast One Status.")

@@ -144,6 +144,8 @@ Public Class ReportPagesTests
             Dim listed = Sheet(Generate(browser, Daily, "Basic Report", "Excel", "1-4-2024", "1-4-2024", "chk_SelectStatus", "on", "Lst_SelectStatus", status.Key), "AttendanceLog")
             Assert.Equal(status.Value, String.Join(" ", listed.Select(Function(r) r("EmployeeCode")).OrderBy(Function(c) c)))
         Next
+        Dim lateOrEarly = Sheet(Generate(browser, Daily, "Basic Report", "Excel", "1-4-2024", "1-4-2024", "chk_SelectStatus", "on", "Lst_SelectStatus", "Late Coming" & vbLf & "Early Going"), "AttendanceLog")
+        Assert.Equal("RP03 RP04", String.Join(" ", lateOrEarly.Select(Function(r) r("EmployeeCode")).OrderBy(Function(c) c)))
         For Each type In {"Basic Report", "Detailed Report", "In Out Duration Report", "Detailed Summary Report", "Summary Report", "IN/OUT Punch Report"}
             AssertPdf(Generate(browser, Daily, type, "PDF", "1-4-2024", "1-4-2024"))
             Assert.Contains(Cells(Generate(browser, Daily, type, "Excel", "1-4-2024", "1-4-2024")), Function(c) c.Contains("RP08"))

@@ -29,10 +29,10 @@ Public Class WebSession
         Return Store(PostForm(fields))
     End Function
 
-    ''' <summary>Posts the current page's form, URL-encoded.</summary>
+    ''' <summary>Posts the current page's form, URL-encoded; a value of several lines posts each line, as a list box's several choices.</summary>
     Private Function PostForm(fields As Dictionary(Of String, String)) As HttpResponseMessage
         ' Encoded here: FormUrlEncodedContent refuses a field as long as a big page's view state.
-        Dim body As String = String.Join("&", FormOf(fields).Select(Function(f) WebUtility.UrlEncode(f.Key) & "=" & WebUtility.UrlEncode(f.Value)))
+        Dim body As String = String.Join("&", FormOf(fields).SelectMany(Function(f) f.Value.Split(ChrW(10)).Select(Function(v) WebUtility.UrlEncode(f.Key) & "=" & WebUtility.UrlEncode(v))))
         Return client.PostAsync(Url, New StringContent(body, System.Text.Encoding.UTF8, "application/x-www-form-urlencoded")).Result
     End Function
 

@@ -29,7 +29,7 @@
                         Category <asp:DropDownList ID="drp_EmployeeCategory" runat="server" /> Designation <asp:DropDownList ID="drp_EmployeeDesignation" runat="server" />
                         Location <asp:DropDownList ID="drp_EmployeeLocation" runat="server" /> Employment Type <asp:DropDownList ID="drp_EmployeeType" runat="server" /></td></tr>
                 <tr><td><asp:CheckBox ID="chk_SelectStatus" runat="server" Text="Status" /></td>
-                    <td><asp:ListBox ID="Lst_SelectStatus" runat="server" SelectionMode="Single" /> <asp:CheckBox ID="chk_ContactNo" runat="server" Text="Show Contact No" /></td></tr>
+                    <td><asp:ListBox ID="Lst_SelectStatus" runat="server" SelectionMode="Multiple" /> <asp:CheckBox ID="chk_ContactNo" runat="server" Text="Show Contact No" /></td></tr>
                 <tr><td><asp:CheckBox ID="chk_FilterCompany" runat="server" Text="Filter Companies" /></td>
                     <td><asp:ListBox ID="Lst_FilterCompany" runat="server" SelectionMode="Multiple" />
                         <asp:RadioButton ID="rdo_SelectAllCompany" runat="server" GroupName="Company" Text="All" Checked="true" />
