@@ -185,6 +185,10 @@ Public Class Reports_DailySnapshotReport
         'date should be saved in Format yyyy-MM-dd
         Dim ReportFromDate_NewFormat As String = Drp_FromDateYYYY.SelectedItem.Value & "-" & Drp_FromDateMM.SelectedItem.Value & "-" & Drp_FromDateDD.SelectedItem.Value
         Dim ReportToDate_NewFormat As String = Drp_ToDateYYYY.SelectedItem.Value & "-" & Drp_ToDateMM.SelectedItem.Value & "-" & Drp_ToDateDD.SelectedItem.Value
+        If CommonFunctions.ValidateTime(ReportFromDate_NewFormat) = False Then
+            DisplayMessageBox("Invalid From Date.")
+            Exit Sub
+        End If
         Dim WorkDateRange(4) As String
         ' Start and end are built as "yyyy-MM-dd HH:mm" strings, i.e. the chosen day followed by a
         ' time such as " 08:30". That form converts directly to Date further down.
@@ -205,10 +209,6 @@ Public Class Reports_DailySnapshotReport
         'date should be saved into Format yyyy-MM-dd having time also.
         ReportToDate = String.Concat(WorkDateRangeTo)
 
-        If CommonFunctions.ValidateTime(ReportFromDate_NewFormat) = False Then
-            DisplayMessageBox("Invalid From Date.")
-            Exit Sub
-        End If
         If CommonFunctions.ValidateTime(ReportToDate_NewFormat) = False Then
             DisplayMessageBox("Invalid To Date.")
             Exit Sub
