@@ -107,7 +107,7 @@ Partial Public Class Dashboard
             DG_DeviceLogRecords.DataSource = dtEmployees
             DG_DeviceLogRecords.DataBind()
         Catch ex As Exception
-
+            lblError.Text = ex.Message
         End Try
 
     End Sub
