@@ -102,7 +102,8 @@ Partial Public Class _Default
 
 
             Catch eg As Exception
-
+                lbl_InValidError.Text = "Error:-Unable to verify password. Please try again."
+                Return
             End Try
         Else
 
