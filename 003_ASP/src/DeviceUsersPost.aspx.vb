@@ -11,7 +11,7 @@ Partial Public Class DeviceUsersPost
         Dim objerrorobj As New eTimeTrackLiteLibrary.Data.Common.ErrorObj
         Response.ContentType = "text/plain"
         eTimeTrackLiteLibrary.DatabaseConnection.CurrentURL = Request.Url.ToString()
-        Dim DeviceCode As String = Request.QueryString("DeviceCode").ToString
+        Dim DeviceCode As String = Request.QueryString("DeviceCode")
 
         Dim ObjReturnStatusResponse As New eTimeTrackLiteLibrary.Utilities.ReturnStatusResponse
         Try
@@ -39,11 +39,11 @@ Partial Public Class DeviceUsersPost
                 Response.Flush()
                 Response.End()
             End If
-            Dim buffer(Len) As Byte
+            Dim buffer(Len - 1) As Byte
             Do While APPB < Len
                 APPB += Request.InputStream.Read(buffer, APPB, Math.Min(2048, buffer.Length - APPB))
             Loop
-            postdata = System.Text.Encoding.ASCII.GetString(buffer)
+            postdata = System.Text.Encoding.UTF8.GetString(buffer)
 
             Dim DeviceUsers As New List(Of eTimeTrackLiteLibrary.Utilities.UsersData)
             DeviceUsers = JsonConvert.DeserializeObject(Of List(Of eTimeTrackLiteLibrary.Utilities.UsersData))(postdata)
