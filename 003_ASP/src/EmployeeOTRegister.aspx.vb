@@ -78,6 +78,11 @@ Partial Class Manage_EmployeeOTRegister
         Dim FilterExpression As String = ""
         GenerateFilterExpression(FilterExpression)
         eTimeTrackLiteLibrary.Manage.AttendenceManagement.GetEmployeeAttendanceOvertimeDetails(objDataSet, CType(Session("LoginUser"), eTimeTrackLiteLibrary.Data.Admin.User).CompanyIdList, CType(Session("LoginUser"), eTimeTrackLiteLibrary.Data.Admin.User).AccessInvisible, FilterExpression, objErr, mydate)
+        If Not objErr.Message = "" OrElse objDataSet.Tables.Count = 0 Then
+            dg_AttendanceLogsForOT.DataSource = Nothing
+            dg_AttendanceLogsForOT.DataBind()
+            Exit Sub
+        End If
         Dim k As Integer = 3
         i = 28
         For i = i To System.DateTime.DaysInMonth(mydate.Year, mydate.Month) - 1
@@ -107,7 +112,8 @@ Partial Class Manage_EmployeeOTRegister
         ArrCompany.Add(objRecordList)
         eTimeTrackLiteLibrary.Manage.CompanyManagement.GetCompanyNamesList(ArrCompany, CType(Session("LoginUser"), eTimeTrackLiteLibrary.Data.Admin.User).AccessInvisible, CType(Session("LoginUser"), eTimeTrackLiteLibrary.Data.Admin.User).CompanyIdList, objErrCompany)
         If Not objErrCompany.Message = "" Then
-
+            drpCompny.Items.Clear()
+            drpCompny.Items.Add(New ListItem("All", "0"))
         Else
             If ArrCompany.Count > 0 Then
                 drpCompny.DataSource = ArrCompany
@@ -123,7 +129,8 @@ Partial Class Manage_EmployeeOTRegister
         Dim ArrDepartment As New ArrayList
         eTimeTrackLiteLibrary.Manage.DepartmentManagement.GetDepartmentNamesList(ArrDepartment, objErrDepartment)
         If Not objErrDepartment.Message = "" Then
-
+            drpDepartment.Items.Clear()
+            drpDepartment.Items.Add(New ListItem("All", "0"))
         Else
             If ArrDepartment.Count > 0 Then
                 drpDepartment.DataSource = ArrDepartment
@@ -253,7 +260,7 @@ Partial Class Manage_EmployeeOTRegister
         Dim ColumnOverTime As Integer = 3
         Dim PayableDays As String = ""
         Dim EmployeeCode As String = dg_AttendanceLogsForOT.Rows(e.RowIndex).Cells(0).Text
-        Dim mydate As New DateTime(drpYear.SelectedValue, drpMonth.SelectedValue, 1, 0, 0, 0)
+        Dim mydate As New DateTime(CInt(lblYear.Text), CInt(lblMonth.Text), 1, 0, 0, 0)
         Dim firstDayDate As Date = mydate.ToString("yyyy-MM-01")
         mydate = firstDayDate.AddMonths(1).AddDays(-1)
         For a = 0 To mydate.Day - 1
@@ -277,6 +284,10 @@ Partial Class Manage_EmployeeOTRegister
                     Status = chkPayable.Checked
                     objError = New ErrorObj
                     eTimeTrackLiteLibrary.Manage.AttendenceManagement.UpdateOverTime(LogIdArray, txtPayable.Text, Status, objError)
+                    If Not objError.Message = "" Then
+                        e.Cancel = True
+                        Exit Sub
+                    End If
                 End If
             End If
         Next

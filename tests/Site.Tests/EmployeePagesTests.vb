@@ -213,6 +213,11 @@ Public Class EmployeePagesTests
         browser.Post(Fields(box, "2:30", "__EVENTTARGET", "dg_AttendanceLogsForOT", "__EVENTARGUMENT", "Update$0"))
         Assert.Equal("150|0", WebSession.Sql("SELECT CONCAT(OverTime, '|', IsOTPayable) FROM AttendanceLogs WHERE EmployeeId=@Id", "@Id", id))
         Assert.Contains("<td>2:30</td>", browser.Html)
+        ' April's grid is updated after May is picked without Go: April's days are the ones stored.
+        browser.Post(Fields("txtCode", "JOT1", "drpMonth", "04", "btnGo", "Go"))
+        browser.Post(Fields("__EVENTTARGET", "dg_AttendanceLogsForOT", "__EVENTARGUMENT", "Edit$0"))
+        browser.Post(Fields("drpMonth", "05", "__EVENTTARGET", "dg_AttendanceLogsForOT", "__EVENTARGUMENT", "Update$0"))
+        Assert.Contains("<td>JOT1</td><td>JOT1</td><td><a", browser.Html)
     End Sub
 
     ''' <summary>Plays an SMTP server until stopped; answers the recipients and subjects of the mails it took.</summary>
