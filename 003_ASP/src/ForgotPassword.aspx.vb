@@ -29,6 +29,10 @@ Partial Class Admin_ForgotPassword
             Else
                 strConfirmationStraing = Convert.ToString(Guid.NewGuid())
                 UserManagement.UpdateUniqueCodeToValidateForgotPasswordLink(objuser, strConfirmationStraing, objerror)
+                If objerror.Message <> "" Then
+                    lblError.Text = "Error:-" + objerror.Message
+                    Return
+                End If
                 Dim AdminURL As String = Request.Url.AbsoluteUri.ToString()
                 AdminURL = AdminURL.Substring(0, AdminURL.LastIndexOf("/")).Trim()
                 Dim FromEmailAddress As String = "(eTimeTrackLite) Forgot Password"
