@@ -162,7 +162,7 @@ Partial Class Utilities_ImportEmployeeBioPhoto
                 ' iCount includes failed files, so this total is shown only when none failed.
                 ShowMessage("Total " & iCount & " Employees Bio Photo Imported Successfully.")
             Else
-                ShowMessage("Some Error Occured while import." & vbCrLf + "Click on Display Error button")
+                ShowMessage("Some Error Occured while import.\nClick on Display Error button")
             End If
         Else
             ShowMessage("No files selected.")
@@ -174,8 +174,7 @@ Partial Class Utilities_ImportEmployeeBioPhoto
         Dim jgpEncoder As ImageCodecInfo = GetEncoder(ImageFormat.Jpeg)
         Using mstream As New System.IO.MemoryStream(data)
             Using Output As New System.IO.MemoryStream()
-                Dim img As Drawing.Image
-                img = Drawing.Image.FromStream(mstream)
+                Using img As Drawing.Image = Drawing.Image.FromStream(mstream)
                 ' Falls back to the default JPEG settings when no codec matches.
                 If jgpEncoder Is Nothing Then
                     'No matching codec found. Save image in jpg format
@@ -189,6 +188,7 @@ Partial Class Utilities_ImportEmployeeBioPhoto
                     myEncoderParameters.Param(0) = myEncoderParameter
                     img.Save(Output, jgpEncoder, myEncoderParameters)
                 End If
+                End Using
                 Return Output.ToArray()
             End Using
         End Using
