@@ -835,7 +835,7 @@ Public Class Reports_LogRecords
                 End Try
 
                 If CovidVal Then
-                    If Lst_FilterDevice.Rows <> 0 Then
+                    If Lst_FilterDevice.Items.Count <> 0 Then
                         Dim strDeviceIdList As String = ""
                         Dim i As Integer = 0
                         For Each Item As ListItem In Lst_FilterDevice.Items
