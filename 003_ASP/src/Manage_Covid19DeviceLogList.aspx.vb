@@ -12,6 +12,7 @@ Partial Class Manage_Covid19DeviceLogList
     ''' </summary>
     Private Shared dictVerifyMode As New Dictionary(Of String, String)
     Private Shared dictAttendanceState As New Dictionary(Of String, String)
+    Private strDeviceError As String = ""
 
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         ' The session token must match the cookie. If either is missing, the user is sent to
@@ -40,12 +41,14 @@ Partial Class Manage_Covid19DeviceLogList
     End Sub
 
     Private Sub LoadVerificationMode()
-        dictVerifyMode = New Dictionary(Of String, String)
-        eTimeTrackLiteLibrary.Manage.DeviceManagement.GetVerificationMode(dictVerifyMode, Nothing)
+        Dim newVerifyMode As New Dictionary(Of String, String)
+        eTimeTrackLiteLibrary.Manage.DeviceManagement.GetVerificationMode(newVerifyMode, Nothing)
+        dictVerifyMode = newVerifyMode
     End Sub
     Private Sub LoadAttendanceStates()
-        dictAttendanceState = New Dictionary(Of String, String)
-        eTimeTrackLiteLibrary.Manage.DeviceManagement.GetAttendanceStates(dictAttendanceState)
+        Dim newAttendanceState As New Dictionary(Of String, String)
+        eTimeTrackLiteLibrary.Manage.DeviceManagement.GetAttendanceStates(newAttendanceState)
+        dictAttendanceState = newAttendanceState
     End Sub
     Private Sub LoadDevice()
         Dim objError As New eTimeTrackLiteLibrary.Data.Common.ErrorObj
@@ -55,6 +58,7 @@ Partial Class Manage_Covid19DeviceLogList
 
         eTimeTrackLiteLibrary.Manage.ManualEntryManagement.GetDeviceList(arrDevices, objError, Condition)
         If Not objError.Message = "" Then
+            strDeviceError = objError.Message
         ElseIf arrDevices.Count > 0 Then
             Dim objRecord As New eTimeTrackLiteLibrary.Data.Common.RecordList
             objRecord.Id = 0
@@ -74,7 +78,7 @@ Partial Class Manage_Covid19DeviceLogList
         selectedDate = CDate(selectedDate).ToString("yyyy-MM-dd")
         ' The month is not zero-padded, so 2021-03-05 gives "DeviceLogs_3_2021".
         Dim tableName As String = "DeviceLogs_" & Convert.ToDateTime(selectedDate).Month & "_" & Convert.ToDateTime(selectedDate).Year
-        lblError.Text = ""
+        lblError.Text = strDeviceError
         Dim sqlCrit As String = ""
         sqlCrit &= " dl.LogDate >= #" & Convert.ToDateTime(selectedDate).ToString("yyyy-MM-dd") & " 00:00 # And "
         sqlCrit &= " dl.LogDate <= #" & Convert.ToDateTime(selectedDate).ToString("yyyy-MM-dd") & " 23:59:59 #  "
@@ -110,6 +114,7 @@ Partial Class Manage_Covid19DeviceLogList
         Dim objError As New eTimeTrackLiteLibrary.Data.Common.ErrorObj
         eTimeTrackLiteLibrary.Manage.DeviceManagement.GetCovid19DeviceLogListForWeb(dvDeviceLogRecords, Convert.ToDateTime(selectedDate).Month.ToString(), Convert.ToDateTime(selectedDate).Year.ToString(), drp_Devices.SelectedValue.ToString, objError, Session("DataLimit").ToString, sqlCrit, ddlSortBy.SelectedValue.ToString, ddlSortOrder.SelectedValue.ToString)
         If Not objError.Message = "" Then
+            lblError.Text = objError.Message
         Else
             Try
                 ' A non-numeric page size keeps the grid's current PageSize.
