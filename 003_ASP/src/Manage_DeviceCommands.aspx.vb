@@ -62,6 +62,11 @@ Public Partial Class Manage_DeviceCommands
         Dim FromDate As String = (Drp_FromDateYYYY.SelectedItem.Value & "-" & Drp_FromDateMM.SelectedItem.Value & "-" & Drp_FromDateDD.SelectedItem.Value)
 
 
+        If Not IsDate(FromDate) OrElse Not IsDate(ToDate) Then
+            ShowMessage("Please select a valid date. ")
+            Exit Sub
+        End If
+
         If CDate(FromDate) > CDate(ToDate) Then
             ShowMessage("From date should be less than  to date. ")
             Exit Sub
@@ -80,6 +85,7 @@ Public Partial Class Manage_DeviceCommands
 
         eTimeTrackLiteLibrary.Manage.DeviceManagement.GetDeviceCommands(dt, whereClause, err)
         If err.Message <> "" Then
+            ShowMessage(err.Message)
             Exit Sub
         End If
 
@@ -96,7 +102,7 @@ Public Partial Class Manage_DeviceCommands
         eTimeTrackLiteLibrary.Manage.DeviceManagement.GetDeviceNamesList(ArrDeviceNames, err)
 
         If err.Message <> "" Then
-
+            ShowMessage(err.Message)
             Exit Sub
         End If
         If ArrDeviceNames.Count > 0 Then
@@ -121,13 +127,19 @@ Public Partial Class Manage_DeviceCommands
 
         If Dg_DeviceCommands.SelectedRecords IsNot Nothing Then
 
+            Dim ErrMsg As String = ""
             For Each objRecords As Hashtable In Dg_DeviceCommands.SelectedRecords
                 Dim DeviceCommandId As Integer = CInt(objRecords("DeviceCommandId"))
                 Dim err As New eTimeTrackLiteLibrary.Data.Common.ErrorObj
                 eTimeTrackLiteLibrary.Manage.DeviceManagement.DeleteDeviceCommandById(DeviceCommandId, err)
+                If err.Message <> "" Then ErrMsg = err.Message
             Next
 
-            ShowMessage("Device Command Deleted Successfully. ")
+            If ErrMsg <> "" Then
+                ShowMessage(ErrMsg)
+            Else
+                ShowMessage("Device Command Deleted Successfully. ")
+            End If
             PopulateDatagrid()
         End If
 
