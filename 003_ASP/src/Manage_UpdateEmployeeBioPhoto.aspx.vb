@@ -46,6 +46,7 @@ Public Partial Class Manage_UpdateEmployeeBioPhoto
 
                 Dim Height As Integer = imgGraphics.Height
                 Dim Width As Integer = imgGraphics.Width
+                imgGraphics.Dispose()
 
                 Dim imgSizeInKb As Decimal = Math.Round((CDec(fileUploadImg.PostedFile.ContentLength) / 1024), 2)
                 If imgSizeInKb >= 1000 Then
@@ -57,9 +58,11 @@ Public Partial Class Manage_UpdateEmployeeBioPhoto
 
                 Dim m As New MemoryStream(pic, 0, pic.Length)
                 m.Write(pic, 0, pic.Length)
+                m.Position = 0
                 Dim image As Drawing.Image = Drawing.Image.FromStream(m)
                 m = New MemoryStream()
                 image.Save(m, Imaging.ImageFormat.Jpeg)
+                image.Dispose()
 
                 ReDim pic(m.Length - 1)
                 m.Position = 0
@@ -115,7 +118,7 @@ Public Partial Class Manage_UpdateEmployeeBioPhoto
         Using inStream As New MemoryStream(data)
             Using outStream As New MemoryStream()
 
-                Dim myImage As Image = Image.FromStream(inStream)
+                Using myImage As Image = Image.FromStream(inStream)
                 If myImageCodecInfo Is Nothing Then
                     myImage.Save(outStream, Imaging.ImageFormat.Jpeg)
                 Else
@@ -128,6 +131,7 @@ Public Partial Class Manage_UpdateEmployeeBioPhoto
                     myImage.Save(outStream, myImageCodecInfo, myEncoderParameters)
 
                 End If
+                End Using
 
                 Return outStream.ToArray()
             End Using
