@@ -259,6 +259,7 @@ Partial Public Class Reports_MonthlyAttendanceReport
                         calculateAttendance(CDate(FromDateStr), CDate(ToDateStr), strExpression)
 
                     Else
+                        DisplayMessageBox(objError.Message)
                         Exit Sub
                     End If
                 Else
