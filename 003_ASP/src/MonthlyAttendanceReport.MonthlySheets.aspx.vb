@@ -324,7 +324,7 @@ Partial Class Reports_MonthlyAttendanceReport
         ' On recalculation, existing logs for the filter and period are deleted before any
         ' employee is recalculated.
         If chk_RecalculateAttendance.Checked = True Then
-            CalculateAttendenceManagement.DeleteAttendanceLogByFilter(CType(Session("LoginUser"), Data.Admin.User).CompanyIdList, FilterExpression, FromDate, Todate, Me.objError)
+            CalculateAttendenceManagement.DeleteAttendanceLogByFilter(CType(Session("LoginUser"), Data.Admin.User).CompanyIdList, FilterExpression, FromDate, Todate, objError)
             If objError.Message <> "" Then
                 DisplayMessageBox(objError.Message)
                 Exit Sub
@@ -365,7 +365,9 @@ Partial Class Reports_MonthlyAttendanceReport
             dt.Columns.Add("UserRole")
             dt.Columns.Add("Month")
             dt.TableName = "AttendanceDetails_ReportDetails"
-            TargetDataset.Tables.Add("ReportDetails")
+            For Each col As DataColumn In dt.Columns
+                TargetDataset.Tables("ReportDetails").Columns.Add(col.ColumnName)
+            Next
         End If
 
         Dim dr As DataRow
