@@ -309,10 +309,10 @@ Partial Public Class Reports_MonthlyAttendanceReport
         Dim AttendanceYearStartDate As String = CType(Session("MasterSettings"), Data.Admin.MasterSettings).AttendanceYearStartDate
         Dim AttendanceMonthStartDate As String = Now.Month
         Dim AttendanceMonthStartyear As String = Now.Year
-        ' The period starts on the AttendanceYearStartDate day of the current month and ends the
-        ' day before that day next month. A start day of 21 in March gives 21 March to 20 April; a
-        ' start day of 1 gives the calendar month.
-        Dim ModifiedAttendanceDate As String = AttendanceMonthStartyear & "-" & AttendanceMonthStartDate & "-" & AttendanceYearStartDate
+        ' The period starts on the AttendanceYearStartDate day of the current month, or on its last
+        ' day if the month is shorter, and ends the day before that day next month. A start day of
+        ' 21 in March gives 21 March to 20 April; a start day of 1 gives the calendar month.
+        Dim ModifiedAttendanceDate As String = AttendanceMonthStartyear & "-" & AttendanceMonthStartDate & "-" & Math.Min(CInt(AttendanceYearStartDate), DateTime.DaysInMonth(CInt(AttendanceMonthStartyear), CInt(AttendanceMonthStartDate)))
         Dim FromDate As Date
         Dim ToDAte As Date
         FromDate = ModifiedAttendanceDate
@@ -549,8 +549,7 @@ Partial Public Class Reports_MonthlyAttendanceReport
         Dim endWeek = endDate
         Dim Weeks As New List(Of WeekRange)()
         Dim weekInfo As New WeekRange
-        While dateProcess.Year <= endDate.Year AndAlso _
-        dateProcess.Month <= endDate.Month AndAlso _
+        While (dateProcess.Year * 12 + dateProcess.Month) <= (endDate.Year * 12 + endDate.Month) AndAlso _
         tempDate <= endDate
             Dim weekNo = 0
             While dateProcess.Month = tempDate.Month AndAlso _
