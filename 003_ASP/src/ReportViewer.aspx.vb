@@ -19,7 +19,9 @@ Partial Public Class Reports_ReportViewer
         If Not IsPostBack Then
             Dim Ds As New DataSet
             ' Another page must have stored the DataSet under "DS"; it is not rebuilt here.
-            Ds = CType(Session("DS"), DataSet)
+            If Session("DS") IsNot Nothing Then
+                Ds = CType(Session("DS"), DataSet)
+            End If
             ' Each name must match a dataset name in MonthlyEmployeeScheduler.rdlc, or the report
             ' cannot bind that data.
             Dim reportDataSource1 As New ReportDataSource("AttendanceDetails_EmployeeAttendance", Ds.Tables("EmployeeAttendance"))
