@@ -645,7 +645,7 @@ Partial Class Reports_SpecialReports
 
 
 
-        ' Any exception ends the loop quietly. Rows already added remain in the report.
+        ' Any exception ends the loop, shows its message and stops the report.
         Try
             For count = 0 To dtDistinctResult.Rows.Count - 1
                 Dim CompanyId As String = dtDistinctResult.Rows(count)("CompanyId").ToString()
@@ -658,7 +658,8 @@ Partial Class Reports_SpecialReports
                 End If
             Next
         Catch ex As Exception
-            'do nothing
+            DisplayMessageBox(ex.Message)
+            Exit Sub
         End Try
 
         GetReportDetails(TargetDataset, FromDate, ToDate, "Daily Sheet Designation")
@@ -750,7 +751,7 @@ Partial Class Reports_SpecialReports
 
         Dim objError As New eTimeTrackLiteLibrary.Data.Common.ErrorObj
 
-        eTimeTrackLiteLibrary.Manage.CalculateAttendenceManagement.DeleteAttendanceLogByFilter(CType(Session("LoginUser"), eTimeTrackLiteLibrary.Data.Admin.User).CompanyIdList, FilterExpression, FromDate, Todate, Me.objError)
+        eTimeTrackLiteLibrary.Manage.CalculateAttendenceManagement.DeleteAttendanceLogByFilter(CType(Session("LoginUser"), eTimeTrackLiteLibrary.Data.Admin.User).CompanyIdList, FilterExpression, FromDate, Todate, objError)
 
         If objError.Message <> "" Then
             DisplayMessageBox(objError.Message)
@@ -886,8 +887,10 @@ Partial Class Reports_SpecialReports
                     ' OutDuration is the in-to-out span minus worked time and overtime; InDuration
                     ' is what remains of the span. For In 09:00, Out 18:00, Duration 480 and
                     ' Overtime 0: span 540, OutDuration 60, InDuration 480.
-                    OutDuration = (Math.Abs(DateDiff(DateInterval.Minute, CDate(dvAttendance(0)("OutTime")), CDate(dvAttendance(0)("InTime"))))) - dvAttendance(0)("Duration") - dvAttendance(0)("Overtime")
-                    InDuration = Math.Abs(DateDiff(DateInterval.Minute, CDate(dvAttendance(0)("OutTime")), CDate(dvAttendance(0)("InTime")))) - OutDuration
+                    If CDate(dvAttendance(0)("InTime")).ToString("yyyy-MM-dd HH:mm") <> "1900-01-01 00:00" AndAlso CDate(dvAttendance(0)("OutTime")).ToString("yyyy-MM-dd HH:mm") <> "1900-01-01 00:00" Then
+                        OutDuration = (Math.Abs(DateDiff(DateInterval.Minute, CDate(dvAttendance(0)("OutTime")), CDate(dvAttendance(0)("InTime"))))) - dvAttendance(0)("Duration") - dvAttendance(0)("Overtime")
+                        InDuration = Math.Abs(DateDiff(DateInterval.Minute, CDate(dvAttendance(0)("OutTime")), CDate(dvAttendance(0)("InTime")))) - OutDuration
+                    End If
                     Row("OutDuration") = objDateFormat.ConvertMinuteToProperFormat(OutDuration)
                     Row("InDuration") = objDateFormat.ConvertMinuteToProperFormat(InDuration)
 
@@ -1116,13 +1119,13 @@ Partial Class Reports_SpecialReports
                     Row("Department") = dv(j)("DepartmentSName")
                     Row("EmployementType") = dv(j)("EmployementType")
                     Row("CompanyLogo") = ""
-                    If Not IsDBNull(dv(0)("Logo")) Then
+                    If Not IsDBNull(dv(j)("Logo")) Then
                         Dim byteC() As Byte = Nothing
-                        byteC = CType(dv(0)("Logo"), Byte())
+                        byteC = CType(dv(j)("Logo"), Byte())
                         If byteC Is Nothing Then
                             Row("CompanyLogo") = ""
                         Else
-                            Row("CompanyLogo") = Convert.ToBase64String(CType(dv(0)("Logo"), Byte()))
+                            Row("CompanyLogo") = Convert.ToBase64String(CType(dv(j)("Logo"), Byte()))
                         End If
                     End If
                     TargetDataset.Tables("AttendanceLog").Rows.Add(Row)
