@@ -1,7 +1,9 @@
 Partial Public Class TESTCloud
     Inherits System.Web.UI.Page
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
-        lbl_Captcha.Text = GenerateRandomCode()
+        If Not IsPostBack Then
+            lbl_Captcha.Text = GenerateRandomCode()
+        End If
     End Sub
     Private Function GenerateRandomCode() As String
         Dim s As String = ""
