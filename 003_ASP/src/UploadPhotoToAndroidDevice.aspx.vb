@@ -23,7 +23,7 @@ Partial Public Class UploadPhotoToAndroidDevice
 
             Dim counter As Integer = 1
             For Each file As String In files
-                If Regex.IsMatch(file, ".jpeg|.jpg|.png|.gif$") Then
+                If Regex.IsMatch(file, "\.(jpeg|jpg|png|gif)$", RegexOptions.IgnoreCase) Then
 
                     Dim photoPath As String = file
                     Dim photoName As String = System.IO.Path.GetFileName(file)
