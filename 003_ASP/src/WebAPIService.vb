@@ -1313,7 +1313,7 @@ Public Class WebAPIService : Inherits System.Web.Services.WebService
                 CommandIds = CommandIds & intCommandId & ","
             End If
             FirstCommandId = intCommandId
-            If objError.Message <> "" Then
+            If objError.Message = "" Then
                 If MasterId = "1" Then
                     Dim dtlist As New DataView
                     objError = New eTimeTrackLiteLibrary.Data.Common.ErrorObj
