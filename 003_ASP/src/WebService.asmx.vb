@@ -214,6 +214,9 @@ Public Class WebService
         Dim lcreatedon As String = ldate.ToString("yyyy-MM-dd HH:mm:ss")
         Dim DeviceId As Integer = 0
         eTimeTrackLiteLibrary.Manage.DeviceManagement.GetDeviceIdByName(DeviceSName, DeviceId, Error1)
+        If Error1.Message <> "" Or DeviceId = 0 Then
+            Exit Sub
+        End If
         Error1 = New ErrorObj
         eTimeTrackLiteLibrary.Manage.DeviceManagement.AddDeviceConnectivityStatus(lcreatedon, CStr(DeviceId), DeviceStatus, "Downloader exe", Error1)
 
