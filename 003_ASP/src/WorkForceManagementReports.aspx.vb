@@ -118,8 +118,9 @@ Partial Public Class Reports_MonthlyAttendanceReport
             tdSelectYear.InnerText = "To Date"
         End If
 
-        ' This handler only hides the logo checkbox. Nothing here makes it visible again for a
-        ' later report type.
+        ' The logo checkbox is shown for every report type except the designation sheet and the
+        ' CSV export.
+        chk_ShowCompanyLogo.Visible = True
         If (drp_ReportType.Text = "Monthly Sheet Designation") Then
             chk_ShowCompanyLogo.Visible = False
         End If
