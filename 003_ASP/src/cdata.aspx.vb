@@ -30,7 +30,7 @@ Partial Public Class cdata
             Working = False
         End If
 
-        oParallelDatabaseDetails = New eTimeTrackLiteLibrary.Data.Master.ParallelDatabaseDetails
+        If oParallelDatabaseDetails Is Nothing Then oParallelDatabaseDetails = New eTimeTrackLiteLibrary.Data.Master.ParallelDatabaseDetails
         DatabaseConnection.CurrentURL = Request.Url.ToString()
         If Not IsPostBack Then
             Dim oMasterSettings As New eTimeTrackLiteLibrary.Data.Admin.MasterSettings
@@ -64,11 +64,18 @@ Partial Public Class cdata
             ElseIf Request.HttpMethod = "POST" Then
                 If IsWebServiceOrApplication = "Web Application" Then
                     'For Web Application
-                    If Working = True Then
+                    Dim alreadyWorking As Boolean
+                    SyncLock Lock
+                        alreadyWorking = Working
+                        If Not alreadyWorking Then
+                            Working = True
+                            WorkingTime = Now
+                        End If
+                    End SyncLock
+                    If alreadyWorking = True Then
                         Response.Redirect("aaaaaaaaaaa.aspx")
                     Else
-                        Working = True
-                        WorkingTime = Now
+                      Try
                         Dim strOperation As String = ""
                         Dim length As Integer = Request.InputStream.Length
                         If Request.InputStream.Length <> Request.ContentLength Then
@@ -89,6 +96,9 @@ Partial Public Class cdata
                         Response.Write("OK" & vbCr)
                         Response.Flush()
                         Response.End()
+                      Finally
+                        Working = False
+                      End Try
                     End If
                 Else
 
@@ -456,7 +466,8 @@ Partial Public Class cdata
             oParallelDatabaseDetails = objParallelDatabaseDetails
             ErrorMessage = objErrorObject.Message
         Catch ex As Exception
-
+            ErrorMessage = ex.Message
+            Throw
         End Try
     End Sub
 
@@ -773,6 +784,9 @@ Partial Public Class cdata
                     If ErrorOccured(objErrorObject, allmsgs(i) & "/" & strData) Then
                         Return False
                     End If
+                    If EmployeeId = 0 Then
+                        Continue For
+                    End If
 
                     objErrorObject = New Data.Common.ErrorObj
 
@@ -783,7 +797,9 @@ Partial Public Class cdata
                         Privilege = intDeviceType
                         eTimeTrackLiteLibrary.Manage.DeviceManagement.SaveEmployeePrivilege(EmployeeId, Privilege, objErrorObject)
                     End If
-                    ErrorOccured(objErrorObject, allmsgs(i) & "/" & strData)
+                    If ErrorOccured(objErrorObject, allmsgs(i) & "/" & strData) Then
+                        Return False
+                    End If
 
                 End If
 
