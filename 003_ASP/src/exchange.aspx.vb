@@ -34,7 +34,7 @@ Public Class exchange
                     End If
 
 
-                    Dim buffer As Byte() = New Byte(nLen) {}
+                    Dim buffer As Byte() = New Byte(nLen - 1) {}
                     Dim rd As Integer = 0
                     Do While rd < nLen
                         rd += Request.InputStream.Read(buffer, rd, Math.Min(2048, nLen - rd))
@@ -45,12 +45,16 @@ Public Class exchange
                     Dim i As String = System.Text.Encoding.ASCII.GetString(buffer)
 
 
+                Catch ex As System.Threading.ThreadAbortException
+                    Throw
                 Catch ex As Exception
 
                     Response.Redirect("aaaaaaaaaaa.aspx")
                 End Try
 
             End If
+        Catch ex As System.Threading.ThreadAbortException
+            Throw
         Catch ex As Exception
             Response.Redirect("aaaaaaaaaaa.aspx")
         End Try
