@@ -53,7 +53,7 @@ Partial Public Class TestUpdatePanel
         If processComplete Then
 
             ' Check if the endMsg string is perfectly matching with the ending string of the content  
-            If lable1.Text.Substring((lable1.Text.Length - processCompleteMsg.Length)) = processCompleteMsg Then
+            If lable1.Text.EndsWith(processCompleteMsg) Then
                 ' Stop the status update  
                 inProcess = False
 
