@@ -519,7 +519,9 @@ Public Class Reports_CustomOTReport
             trReportdetail.Columns.Add("UserRole")
             trReportdetail.Columns.Add("Month")
             trReportdetail.TableName = "AttendanceDetails_ReportDetails"
-            TargetDataset.Tables.Add("ReportDetails")
+            For Each col As DataColumn In trReportdetail.Columns
+                TargetDataset.Tables("ReportDetails").Columns.Add(col.ColumnName)
+            Next
         End If
         Dim trNewRowReportDetail As DataRow = TargetDataset.Tables("ReportDetails").NewRow
         trNewRowReportDetail("FromDate") = CType(FromDate, DateTime).ToString("MMM dd yyyy")

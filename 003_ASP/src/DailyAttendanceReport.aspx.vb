@@ -438,7 +438,9 @@ Partial Public Class Reports_DailyAttendanceReport
             DataTable.Columns.Add("UserName")
             DataTable.Columns.Add("UserRole")
             DataTable.TableName = "AttendanceDetails_ReportDetails"
-            TargetDataset.Tables.Add("ReportDetails")
+            For Each col As DataColumn In DataTable.Columns
+                TargetDataset.Tables("ReportDetails").Columns.Add(col.ColumnName)
+            Next
         End If
         Dim DataRow As DataRow = TargetDataset.Tables("ReportDetails").NewRow
         DataRow("FromDate") = CDate(FromDate).ToString("MMM dd yyyy")

@@ -451,7 +451,9 @@ Public Class Reports_DailySnapshotReport
             ObjDt.Columns.Add("UserName")
             ObjDt.Columns.Add("UserRole")
             ObjDt.TableName = "AttendanceDetails_ReportDetails"
-            TargetDataset.Tables.Add("ReportDetails")
+            For Each col As DataColumn In ObjDt.Columns
+                TargetDataset.Tables("ReportDetails").Columns.Add(col.ColumnName)
+            Next
 
             'Creating Target table(s)
         End If

@@ -689,7 +689,9 @@ Public Class Reports_LogRecords
             dtDaywiseAttCalculation.Columns.Add("UserName")
             dtDaywiseAttCalculation.Columns.Add("UserRole")
             dtDaywiseAttCalculation.TableName = "AttendanceDetails_ReportDetails"
-            TargetDataset.Tables.Add("ReportDetails")
+            For Each col As DataColumn In dtDaywiseAttCalculation.Columns
+                TargetDataset.Tables("ReportDetails").Columns.Add(col.ColumnName)
+            Next
         End If
         Dim objDataRow As DataRow
         objDataRow = TargetDataset.Tables("ReportDetails").NewRow

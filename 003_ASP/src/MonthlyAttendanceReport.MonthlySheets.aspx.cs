@@ -486,7 +486,6 @@ public partial class Reports_MonthlyAttendanceReport : System.Web.UI.Page
         if ((TargetDataset.Tables["ReportDetails"].Columns.Count == 0))
         {
             System.Data.DataTable TargetTable = new System.Data.DataTable();
-            TargetDataset.Tables.Add("ReportDetails");
             TargetTable.Columns.Add("ReportName");
             TargetTable.Columns.Add("FromDate");
             TargetTable.Columns.Add("ToDate");
@@ -495,6 +494,8 @@ public partial class Reports_MonthlyAttendanceReport : System.Web.UI.Page
             TargetTable.Columns.Add("UserRole");
             TargetTable.Columns.Add("Month");
             TargetTable.TableName = "AttendanceDetails_ReportDetails";
+            foreach (System.Data.DataColumn col in TargetTable.Columns)
+                TargetDataset.Tables["ReportDetails"].Columns.Add(col.ColumnName);
         }
 
         System.Data.DataRow NewRow = TargetDataset.Tables["ReportDetails"].NewRow();
