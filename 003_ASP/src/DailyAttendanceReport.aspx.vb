@@ -915,10 +915,12 @@ Partial Public Class Reports_DailyAttendanceReport
                     ' InDuration is the span minus OutDuration, which equals Duration plus
                     ' Overtime. Example: in 09:00 and out 18:00 give a 540 minute span; with
                     ' Duration 480 and Overtime 30, OutDuration is 30 and InDuration is 510.
-                    OutDuration = CInt((Math.Abs(DateDiff(DateInterval.Minute, CDate(AttendanceView(0).Item("OutTime")), CDate(AttendanceView(0).Item("InTime")) _
-                    )) - AttendanceView(0).Item("Duration") - AttendanceView(0).Item("Overtime")))
-                    InDuration = CInt(Math.Abs(DateDiff(DateInterval.Minute, CDate(AttendanceView(0).Item("OutTime")), CDate(AttendanceView(0).Item("InTime")) _
-                    )) - OutDuration)
+                    If CDate(AttendanceView(0).Item("InTime")).ToString("yyyy-MM-dd HH:mm") <> "1900-01-01 00:00" AndAlso CDate(AttendanceView(0).Item("OutTime")).ToString("yyyy-MM-dd HH:mm") <> "1900-01-01 00:00" Then
+                        OutDuration = CInt((Math.Abs(DateDiff(DateInterval.Minute, CDate(AttendanceView(0).Item("OutTime")), CDate(AttendanceView(0).Item("InTime")) _
+                        )) - AttendanceView(0).Item("Duration") - AttendanceView(0).Item("Overtime")))
+                        InDuration = CInt(Math.Abs(DateDiff(DateInterval.Minute, CDate(AttendanceView(0).Item("OutTime")), CDate(AttendanceView(0).Item("InTime")) _
+                        )) - OutDuration)
+                    End If
 
 
                     row.Item("OutDuration") = ObjDateFormat.ConvertMinuteToProperFormat(OutDuration)

@@ -991,8 +991,10 @@ Public Class Reports_DailySnapshotReport
                     'Insert InDuration & OutDuration
                     Dim totalToDuration As Integer = 0
                     Dim OutDuration As Integer = 0
-                    OutDuration = Math.Abs(DateDiff(DateInterval.Minute, ObjDv2.Item(0)("OutTime"), ObjDv2.Item(0)("InTime"))) - ObjDv2.Item(0)("Duration") - ObjDv2.Item(0)("Overtime")
-                    totalToDuration = Math.Abs(DateDiff(DateInterval.Minute, ObjDv2.Item(0)("OutTime"), ObjDv2.Item(0)("InTime"))) - OutDuration
+                    If IntimeNew.ToString("yyyy-MM-dd HH:mm") <> "1900-01-01 00:00" AndAlso OutTimeNew.ToString("yyyy-MM-dd HH:mm") <> "1900-01-01 00:00" Then
+                        OutDuration = Math.Abs(DateDiff(DateInterval.Minute, ObjDv2.Item(0)("OutTime"), ObjDv2.Item(0)("InTime"))) - ObjDv2.Item(0)("Duration") - ObjDv2.Item(0)("Overtime")
+                        totalToDuration = Math.Abs(DateDiff(DateInterval.Minute, ObjDv2.Item(0)("OutTime"), ObjDv2.Item(0)("InTime"))) - OutDuration
+                    End If
                     ObjDr("OutDuration") = objDateFormat.ConvertMinuteToProperFormat(OutDuration)
                     ObjDr("InDuration") = objDateFormat.ConvertMinuteToProperFormat(totalToDuration)
                     'set the partial day shift begin and end time if applicable
