@@ -797,8 +797,8 @@ Public Class Reports_CustomOTReport
         ' AttendanceYearStartDate is used as a day of the month, and the period runs to the day
         ' before that day in the next month. With 21 in March 2024, the range is 21 Mar to 20 Apr
         ' 2024. With 1, it is the whole month. The start is always in the current month, even when
-        ' today falls before that day.
-        Dim PayrollStartDate As String = currentYear & "-" & currentMonth & "-" & PayrollDate
+        ' today falls before that day. A day past the end of the current month becomes its last day.
+        Dim PayrollStartDate As String = currentYear & "-" & currentMonth & "-" & Math.Min(CInt(PayrollDate), DateTime.DaysInMonth(CInt(currentYear), CInt(currentMonth)))
         Dim PayrollEndDate As DateTime
         'add 1 month and set payroll start date
         PayrollEndDate = DateAdd(DateInterval.Month, 1, CType(PayrollStartDate, DateTime))
