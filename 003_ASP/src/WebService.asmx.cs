@@ -229,6 +229,10 @@ public class WebService : System.Web.Services.WebService
         dtServerTime = d.ToString("yyyy-MM-dd HH:mm:ss");
         int intDeviceId = 0;
         eTimeTrackLiteLibrary.Manage.DeviceManagement.GetDeviceIdByName(DeviceSName, ref intDeviceId, ref objErrorObj);
+        if (!string.IsNullOrEmpty(objErrorObj.Message) | intDeviceId == 0)
+        {
+            return;
+        }
         objErrorObj = new eTimeTrackLiteLibrary.Data.Common.ErrorObj();
         eTimeTrackLiteLibrary.Manage.DeviceManagement.AddDeviceConnectivityStatus(dtServerTime, Conversions.ToString(intDeviceId), ref DeviceStatus, "Downloader exe", ref objErrorObj);
     }

@@ -54,6 +54,8 @@ namespace Services.Tests
             Soap.Call(Service, "AddDeviceConnectivityStatus", "DeviceSName", name, "DeviceStatus", "Connected");
             var logs = Soap.Call(Service, "GetDeviceStatusLogs", "FilterExpression", "DeviceSName='" + name + "'").Descendants("DeviceConnectivityLogs").ToList();
             Assert.Equal("Connected|Downloader exe", string.Join("|", logs.Single().Element("Status").Value, logs.Single().Element("Source").Value));
+            Soap.Call(Service, "AddDeviceConnectivityStatus", "DeviceSName", "NoSuch" + name, "DeviceStatus", "Lost" + pin);
+            Assert.Equal(0L, Convert.ToInt64(Site.Sql("SELECT COUNT(*) FROM DeviceConnectivityLogs WHERE Status=@Status", "@Status", "Lost" + pin)));
         }
 
         [Fact]
