@@ -125,8 +125,9 @@ public partial class Reports_MonthlyAttendanceReport : System.Web.UI.Page
             tdSelectMonth.InnerText = "From Date";
             tdSelectYear.InnerText = "To Date";
         }
-        // These checks run after the Form 13 branch, so they only hide the logo option. They never
-        // show it again when the type changes back.
+        // The logo checkbox is shown for every report type except the designation sheet and the
+        // CSV export.
+        chk_ShowCompanyLogo.Visible = true;
         if (Operators.CompareString(drp_ReportType.Text, "Monthly Sheet Designation", false) == 0)
         {
             chk_ShowCompanyLogo.Visible = false;
