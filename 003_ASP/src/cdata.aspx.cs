@@ -62,7 +62,7 @@ public partial class cdata : System.Web.UI.Page
             Response.End();
         }
 
-        byte[] bytes = new byte[total_bytes + 1];
+        byte[] bytes = new byte[total_bytes];
         int total_read = 0;
         for (int i = 1; (total_read < total_bytes) & (!(i == 0)); total_read += i)
         {
@@ -153,7 +153,7 @@ public partial class cdata : System.Web.UI.Page
             Response.End();
         }
 
-        byte[] bytes = new byte[total_bytes + 1];
+        byte[] bytes = new byte[total_bytes];
         int total_read = 0;
         for (int i = 1; (total_read < total_bytes) & (!(i == 0)); total_read += i)
         {
@@ -819,10 +819,15 @@ public partial class cdata : System.Web.UI.Page
                     string DataExist = Convert.ToString(isDataExist);
                     string EmployeeCode = "";
                     int ResultCount = 0;
+                    EmployeeId = 0;
                     DeviceManagement.getEmployeeIdbyDeviceCodeForWeb(empCode,IsMachineCodeOriginal, ref EmployeeId, ref objErrorObj, ref EmployeeNo, DBPri, DataExist, ref EmployeeCode, ref ResultCount);
                     if (ErrorOccured(objErrorObj, datalist[i]+"/"+strData))
                     {
                         return false;
+                    }
+                    if (EmployeeId == 0)
+                    {
+                        continue;
                     }
 
                     privi = Convert.ToString(EmployeeNo);
@@ -834,7 +839,10 @@ public partial class cdata : System.Web.UI.Page
                         privi = Convert.ToString(isPriChanged);
                         DeviceManagement.SaveEmployeePrivilege(EmployeeId, privi, ref objErrorObj);
                     }
-                    ErrorOccured(objErrorObj, datalist[i]+"/"+strData);
+                    if (ErrorOccured(objErrorObj, datalist[i]+"/"+strData))
+                    {
+                        return false;
+                    }
                 }
             }
         }
@@ -1085,7 +1093,7 @@ public partial class cdata : System.Web.UI.Page
                         Response.End();
                     }
 
-                    byte[] bytes = new byte[total_bytes + 1];
+                    byte[] bytes = new byte[total_bytes];
                     int total_read = 0;
                     while (total_read < total_bytes)
                     {
