@@ -495,7 +495,9 @@ public partial class Reports_MonthlyAttendanceReport : System.Web.UI.Page
             TargetTable.Columns.Add("Month");
             TargetTable.TableName = "AttendanceDetails_ReportDetails";
             foreach (System.Data.DataColumn col in TargetTable.Columns)
+            {
                 TargetDataset.Tables["ReportDetails"].Columns.Add(col.ColumnName);
+            }
         }
 
         System.Data.DataRow NewRow = TargetDataset.Tables["ReportDetails"].NewRow();
