@@ -33,8 +33,8 @@ Partial Class Admin_ForgotPassword
                     lblError.Text = "Error:-" + objerror.Message
                     Return
                 End If
-                Dim AdminURL As String = Request.Url.AbsoluteUri.ToString()
-                AdminURL = AdminURL.Substring(0, AdminURL.LastIndexOf("/")).Trim()
+                Dim AdminURL As String = System.Web.Configuration.WebConfigurationManager.AppSettings("SiteURL")
+                AdminURL = AdminURL.TrimEnd("/"c)
                 Dim FromEmailAddress As String = "(eTimeTrackLite) Forgot Password"
                 Dim Body As String = ""
                 Body = "Dear User,<br/>"
