@@ -238,8 +238,12 @@ public class WebService : System.Web.Services.WebService
     }
 
     [WebMethod]
-    public void GetMailDetails(ref string email, ref bool EnableSSL, ref int Port, ref string SMTPHost, ref string SMTPPassword, ref string SMTPUserName)
+    public void GetMailDetails(string UserName, string Password, ref string email, ref bool EnableSSL, ref int Port, ref string SMTPHost, ref string SMTPPassword, ref string SMTPUserName)
     {
+        if (UserLogin(UserName, Password) != 1)
+        {
+            return;
+        }
         eTimeTrackLiteLibrary.Data.Common.ErrorObj objErrorObj = new eTimeTrackLiteLibrary.Data.Common.ErrorObj();
         eTimeTrackLiteLibrary.Data.Master.MailDetails objMailDetails = new eTimeTrackLiteLibrary.Data.Master.MailDetails();
         eTimeTrackLiteLibrary.Manage.MailManagement.GetMailDetails(ref objMailDetails, ref objErrorObj);

@@ -223,7 +223,10 @@ Public Class WebService
     End Sub
 
     <WebMethod()> _
-    Public Sub GetMailDetails(ByRef email As String, ByRef EnableSSL As Boolean, ByRef Port As Integer, ByRef SMTPHost As String, ByRef SMTPPassword As String, ByRef SMTPUserName As String)
+    Public Sub GetMailDetails(ByVal UserName As String, ByVal Password As String, ByRef email As String, ByRef EnableSSL As Boolean, ByRef Port As Integer, ByRef SMTPHost As String, ByRef SMTPPassword As String, ByRef SMTPUserName As String)
+        If UserLogin(UserName, Password) <> 1 Then
+            Exit Sub
+        End If
 
         Dim Error1 As New ErrorObj
         Dim manageMail As New Master.MailDetails

@@ -59,12 +59,14 @@ namespace Services.Tests
         }
 
         [Fact]
-        public void GetMailDetailsAnswersTheMailSettingsWithThePasswordDecrypted()
+        public void GetMailDetailsAnswersTheMailSettingsWithThePasswordDecryptedToADownloaderUserAlone()
         {
             Site.Sql("UPDATE MailDetails SET SMTPUserName='mailer', SMTPPassword=@Password", "@Password",
                 eTimeTrackLiteLibrary.Utilities.Encryption64.Encrypt("s3cret", "MAIL_PASSWORD_KEY_PLACEHOLDER"));
-            var mail = Soap.Call(Service, "GetMailDetails");
+            var mail = Soap.Call(Service, "GetMailDetails", "UserName", "admin", "Password", "admin");
             Assert.Equal("noreply@localhost|mailer|s3cret", string.Join("|", mail.Get("email"), mail.Get("SMTPUserName"), mail.Get("SMTPPassword")));
+            mail = Soap.Call(Service, "GetMailDetails", "UserName", "admin", "Password", "wrong");
+            Assert.Equal("||", string.Join("|", mail.Get("email"), mail.Get("SMTPUserName"), mail.Get("SMTPPassword")));
             Site.Sql("UPDATE MailDetails SET SMTPUserName='', SMTPPassword=''");
         }
     }
