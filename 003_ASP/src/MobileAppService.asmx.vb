@@ -604,7 +604,10 @@ Public Class MobileAppService
 
                 varError = New eTimeTrackLiteLibrary.Data.Common.ErrorObj
                 Dim datasetatt As New DataSet
-                GetLeaveTypeDetails(EmployeeId, LeaveYear, gender, datasetatt, varError)
+                Dim objTarget As New eTimeTrackLiteLibrary.Data.Master.Employee
+                objTarget.EmployeeId = EmployeeId
+                eTimeTrackLiteLibrary.Manage.EmployeeManagement.GetEmployeeDetailsById(objTarget, varError)
+                GetLeaveTypeDetails(EmployeeId, LeaveYear, objTarget.Gender, datasetatt, varError)
                 If datasetatt.Tables(0).Rows.Count > 0 Then
                     For j As Integer = 0 To datasetatt.Tables(0).Rows.Count - 1
                         Dim objEmp As New eTimeTrackLiteLibrary.Manage.EmployeeObj
@@ -903,6 +906,9 @@ Public Class MobileAppService
             Catch ex As Exception
             End Try
             If loginEmployeeId <> "" Then
+                If Not CanModifyEmployeeEntry(LoginName, EmployeeId) Then
+                    Return "Not authorised to apply leave for this employee."
+                End If
                 varError = New eTimeTrackLiteLibrary.Data.Common.ErrorObj
                 Dim objleaveentry As New eTimeTrackLiteLibrary.Data.Master.LeaveEntry
                 Dim arrleaveformap As New ArrayList
@@ -1056,6 +1062,9 @@ Public Class MobileAppService
             Catch ex As Exception
             End Try
             If loginEmployeeId <> "" Then
+                If Not CanModifyEmployeeEntry(LoginName, EmployeeId) Then
+                    Return "Not authorised to update this leave."
+                End If
                 varError = New eTimeTrackLiteLibrary.Data.Common.ErrorObj
                 Dim objleaveentry As New eTimeTrackLiteLibrary.Data.Master.LeaveEntry
 
@@ -1466,6 +1475,9 @@ Public Class MobileAppService
             Catch ex As Exception
             End Try
             If loginEmployeeId <> "" Then
+                If Not CanModifyEmployeeEntry(LoginName, EmployeeId) Then
+                    Return "Not authorised to apply OD for this employee."
+                End If
                 varError = New eTimeTrackLiteLibrary.Data.Common.ErrorObj
                 Dim objSpecialentry As New eTimeTrackLiteLibrary.Data.Master.SpecialEntry
                 Dim arrodformap As New ArrayList
@@ -1574,6 +1586,9 @@ Public Class MobileAppService
             End Try
             Dim strapprovalstatus As String = ""
             If loginEmployeeId <> "" Then
+                If Not CanModifyEmployeeEntry(LoginName, EmployeeId) Then
+                    Return "Not authorised to update this OD entry."
+                End If
                 varError = New eTimeTrackLiteLibrary.Data.Common.ErrorObj
                 Dim objSpecialentry As New eTimeTrackLiteLibrary.Data.Master.SpecialEntry
                 objSpecialentry.SpecialEntryId = 0

@@ -87,6 +87,11 @@ namespace Services.Tests
             Assert.Contains($"{department}|2025|10|2|8", Fields(Call("GetEmployeeLeaveBalance", "LoginName", staff, "EmployeeId", staffId, "LeaveYear", "2025"),
                 "LeaveTypeCode", "LeaveYear", "ActualLeaves", "LeaveTaken", "LeaveBalance"));
             Assert.Contains(department, Fields(Call("GetLeaveTypes", "LoginName", staff), "LeaveTypeCode"));
+            // A head asks for a female employee's balance of a leave type for women alone.
+            Site.Sql("UPDATE Employees SET Gender='Female' WHERE EmployeeId=@Id", "@Id", staffId);
+            Site.Sql("UPDATE LeaveTypes SET Gender='Female' WHERE LeaveTypeSName=@Type", "@Type", department);
+            Assert.Contains($"{department}|2025|10|2|8", Fields(Call("GetEmployeeLeaveBalance", "LoginName", head, "EmployeeId", staffId, "LeaveYear", "2025"),
+                "LeaveTypeCode", "LeaveYear", "ActualLeaves", "LeaveTaken", "LeaveBalance"));
             Assert.Equal($"{staffId}|{staffPin}|Staff {staffPin}", Fields(Call("GetEmployeesDetails", "LoginName", head), "EmployeeId", "EmployeeCode", "EmployeeName"));
             Assert.Equal($"{headId}|Head {staffPin}", Fields(Call("GetDepartmentHeads", "LoginName", staff), "EmployeeId", "EmployeeName"));
         }
@@ -98,6 +103,9 @@ namespace Services.Tests
             string type = Site.Sql("SELECT MAX(LeaveTypeId) FROM LeaveTypes WHERE LeaveTypeSName=@Type", "@Type", department).ToString();
             object[] Leave(string to) => new object[] { "LoginName", staff, "EmployeeId", staffId, "FromDate", "2025-07-07", "ToDate", to, "LeaveTypeId", type,
                 "LeaveDurationStatus", "FullDay", "Remarks", "flu", "LeaveTypeName", "Sick", "DepartmentHeads", $"9{staffPin}:Head {staffPin}" };
+            object[] forHead = Leave("2025-07-08");
+            forHead[3] = headId;
+            Assert.Equal("Not authorised to apply leave for this employee.", Call("ApplyEmployeeLeave", forHead));
             Assert.Equal("No sufficient balance to apply leave.", Call("ApplyEmployeeLeave", Leave("2025-07-10")));
 
             var toHead = Soap.ReceiveOneMail();

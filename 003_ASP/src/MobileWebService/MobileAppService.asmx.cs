@@ -943,7 +943,10 @@ namespace MobileWebService
 
 					DataSet varDatasetatt = new DataSet();
 
-					GetLeaveTypeDetails(EmployeeId, LeaveYear, Gender, ref varDatasetatt, ref objError);
+					Employee objTarget = new Employee();
+					objTarget.EmployeeId = Convert.ToInt32(EmployeeId);
+					EmployeeManagement.GetEmployeeDetailsById(ref objTarget, ref objError);
+					GetLeaveTypeDetails(EmployeeId, LeaveYear, objTarget.Gender, ref varDatasetatt, ref objError);
 
 					if (varDatasetatt.Tables[0].Rows.Count > 0)
 					{
@@ -1422,6 +1425,10 @@ namespace MobileWebService
 
 				if (sempid != "")
 				{
+					if (!CanModifyEmployeeEntry(LoginName, EmployeeId))
+					{
+						return "Not authorised to apply leave for this employee.";
+					}
 
 
 					objError = new eTimeTrackLiteLibrary.Data.Common.ErrorObj();
@@ -1643,6 +1650,10 @@ namespace MobileWebService
 
 				if (sempid != "")
 				{
+					if (!CanModifyEmployeeEntry(LoginName, EmployeeId))
+					{
+						return "Not authorised to update this leave.";
+					}
 
 
 					objError = new eTimeTrackLiteLibrary.Data.Common.ErrorObj();
@@ -2183,6 +2194,10 @@ namespace MobileWebService
 
 				if (sempid != "")
 				{
+					if (!CanModifyEmployeeEntry(LoginName, EmployeeId))
+					{
+						return "Not authorised to apply OD for this employee.";
+					}
 
 
 					objError = new eTimeTrackLiteLibrary.Data.Common.ErrorObj();
@@ -2341,6 +2356,10 @@ namespace MobileWebService
 
 				if (sempid != "")
 				{
+					if (!CanModifyEmployeeEntry(LoginName, EmployeeId))
+					{
+						return "Not authorised to update this OD entry.";
+					}
 
 
 					objError = new eTimeTrackLiteLibrary.Data.Common.ErrorObj();
