@@ -555,10 +555,10 @@ Partial Public Class Manage_FTPCustomFormat
         Dim pass As String = txt_Password.Text
         client.BaseAddress = "ftp://" & host
         client.Credentials = New System.Net.NetworkCredential(user, pass)
-        ' Unlike the upload routine, no scheme is added here, so the proxy address must be typed
-        ' as an absolute URI.
+        ' As in the upload routine, the proxy address is typed without a scheme and "http://" is
+        ' added here.
         If chk_Proxy.Checked Then
-            Dim ProxyAddress = txt_Proxyaddress.Text
+            Dim ProxyAddress = "http://" & txt_Proxyaddress.Text
             Dim ProxyUserName = txt_ProxyUserName.Text
             Dim ProxyPassword = txt_ProxyPassword.Text
             Dim webProxy = New System.Net.WebProxy()
@@ -759,8 +759,8 @@ Partial Public Class Manage_FTPCustomFormat
     End Sub
     ''' <summary>
     ''' The file is written and uploaded only when rdoFTP is checked. Any earlier local copy is
-    ''' deleted first and the new one is removed after upload. Exceptions are caught and dropped
-    ''' here, so the caller receives no failure signal.
+    ''' deleted first and the new one is removed after upload. A failure, or SFTP, which has no
+    ''' upload here, is shown first, so the caller's later "File exported." is not.
     ''' </summary>
     Public Sub UploadAttLogsFileOnFTPServer(ByVal SourceFileName As String, sb As String)
         Try
@@ -808,9 +808,11 @@ Partial Public Class Manage_FTPCustomFormat
                 End If
 
 
+            Else
+                ShowMessage("File not exported: SFTP upload is not supported.")
             End If
         Catch ex As Exception
-
+            ShowMessage(ex.Message)
         End Try
     End Sub
     Public Sub LoadLogRecords()

@@ -77,6 +77,8 @@ Public Class FTPCustomFormatTests
     Public Sub TestConnectionReachesTheFtpServerAndNotAClosedPort()
         Assert.Equal("FTP connection success.", Post("btn_TestConnection", "Test Connection"))
         Assert.Contains("Unable to connect", Post("txt_HostName", "127.0.0.1:1", "btn_TestConnection", "Test Connection"))
+        ' A proxy address typed without a scheme, as the export takes it (Mono's FTP client goes direct).
+        Assert.Equal("FTP connection success.", Post("chk_Proxy", "on", "txt_Proxyaddress", "127.0.0.1:3128", "btn_TestConnection", "Test Connection"))
     End Sub
 
     <Fact>
@@ -96,7 +98,10 @@ Public Class FTPCustomFormatTests
                 Ftp("exports", WebRequestMethods.Ftp.MakeDirectory)
             Catch ex As WebException
             End Try
-            Assert.Equal("File exported.", Post("Drp_FromDateDD", CStr(day.Day), "Drp_FromDateMM", CStr(day.Month), "Drp_FromDateYYYY", CStr(day.Year), "btn_Export", "Export"))
+            Dim export = {"Drp_FromDateDD", CStr(day.Day), "Drp_FromDateMM", CStr(day.Month), "Drp_FromDateYYYY", CStr(day.Year), "btn_Export", "Export"}
+            Assert.Contains("Unable to connect", Post(export.Concat({"txt_HostName", "127.0.0.1:1"}).ToArray()))
+            Assert.Equal("File not exported: SFTP upload is not supported.", Post(export.Concat({"SettingsType", "rdoSFTP"}).ToArray()))
+            Assert.Equal("File exported.", Post(export))
             Assert.Matches($"(?m)^P100042{day:yyyyMMdd}081500\d{{14}}0000{pin}0000{pin}\r?$", Ftp($"exports/MUMBAI_{day:ddMMyyyy}.csv", WebRequestMethods.Ftp.DownloadFile))
         Finally
             WebSession.Sql("DELETE FROM Devices WHERE DeviceSName='42' AND SerialNumber LIKE 'F%'")
