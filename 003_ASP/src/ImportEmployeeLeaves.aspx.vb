@@ -192,7 +192,7 @@ Partial Class Utilities_ImportEmployeeLeaves
 
                     For Each row As IXLRow In workSheet.Rows()
                         ' The first row supplies the column names that CheckHeader compares, and
-                        ' each later row fills cells from its first to its last used cell.
+                        ' each later row fills one cell for each of those columns, blank or not.
                         If FirstRow Then
                             For Each cell As IXLCell In row.Cells(row.FirstCellUsed().Address.ColumnNumber, row.LastCellUsed().Address.ColumnNumber)
                                 MyData2.Columns.Add(cell.Value.ToString())
@@ -201,7 +201,7 @@ Partial Class Utilities_ImportEmployeeLeaves
                         Else
                             MyData2.Rows.Add()
                             Dim j As Integer = 0
-                            For Each cell As IXLCell In row.Cells(row.FirstCellUsed().Address.ColumnNumber, row.LastCellUsed().Address.ColumnNumber)
+                            For Each cell As IXLCell In row.Cells(1, MyData2.Columns.Count)
                                 MyData2.Rows(MyData2.Rows.Count - 1)(j) = cell.Value.ToString()
                                 j = j + 1
                             Next

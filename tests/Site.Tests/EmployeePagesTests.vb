@@ -147,11 +147,13 @@ Public Class EmployeePagesTests
         Dim leaves = Workbook(Header, {"JLV1", "JCL", "Full Day", New Date(2026, 1, 5), New Date(2026, 1, 6), "true", "Boss", "trip"},
                               {"JLV1", "JCL", "Half Day", New Date(2026, 1, 20), New Date(2026, 1, 21), "false", "", ""},
                               {"JNOPE", "JCL", "Full Day", New Date(2026, 2, 2), New Date(2026, 2, 2), "true", "", ""},
-                              {"JLV1", "JXX", "Full Day", New Date(2026, 2, 3), New Date(2026, 2, 3), "true", "", ""})
+                              {"JLV1", "JXX", "Full Day", New Date(2026, 2, 3), New Date(2026, 2, 3), "true", "", ""},
+                              {"", "JCL", "Full Day", New Date(2026, 2, 4), New Date(2026, 2, 4), "true", "", ""})
         browser.PostFiles(Fields("btn_OK", "Import"), Tuple.Create("fleup_Employee", "leaves.xlsx", leaves))
         Assert.StartsWith("Total 2 Employee Leaves Imported Successfully.Some error occured", browser.Text("lbl_Error"))
         Assert.Contains("Error occured at Rownumber:3( JNOPE)  Employee code not exists", browser.Html)
         Assert.Contains("Error occured at Rownumber:4( JLV1)  Leave type code not exists", browser.Html)
+        Assert.DoesNotContain("Rownumber:5", browser.Html)
         Assert.Equal("2026-01-05|2026-01-06|FullDay|-1|Boss|trip,2026-01-20|2026-01-20|HalfDay|0||",
                      WebSession.Sql("SELECT GROUP_CONCAT(CONCAT_WS('|', FromDate, ToDate, LeaveStatus, IsApproved, ApprovedBy, Remarks) ORDER BY FromDate) FROM LeaveEntries WHERE EmployeeId=@Id", "@Id", id))
 
