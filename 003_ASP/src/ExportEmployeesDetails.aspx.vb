@@ -98,6 +98,10 @@ Partial Class Utilities_ExportEmployeesDetails
             Manage.EmployeeManagement.GetEmployeeDetailsForExport(ds, CType(Session("LoginUser"), Admin.User).CompanyIdList, CType(Session("LoginUser"), Admin.User).AccessInvisible, errorObj)
             strHeader = "EmployeeCode,EmployeeName,DeviceCode,Company,Department,Location,Designation,Grade,Team,Category,EmploymentType,Gender,DOJ,DOC,CardNumber,ShiftRoaster,Status,DOR,ApplyDeviceExpiryRule,ExpiryStartDate,ExpiryEndDate" & vbNewLine
         End If
+        If errorObj.Message <> "" Then
+            lbl_Error.Text = errorObj.Message
+            Exit Sub
+        End If
         Try
             If rdo_Csv.Checked = True Then
                 If ds.Tables.Count > 0 Then
