@@ -68,9 +68,17 @@ Partial Public Class UploadPhotoToAndroidDevice
                     Dim deviceId = txt_DeviceId.Text
                     ServiceManagement.getEmployeeIdbyDeviceCodeForWeb("", deviceCode, deviceType, _Employee, objError, retValue, globalPageRequestURL, deviceId,
                                                         0, sectorName, _DeviceExpiryRule)
+                    If objError.Message <> "" Then
+                        lbl_Error.Text = objError.Message
+                        Exit Sub
+                    End If
 
                     objError = New ErrorObj
                     ServiceManagement.InsertToDeviceUsers("", txt_DeviceId.Text, _Employee, sectorcode, objError, System.Web.HttpContext.Current.Request.Url.ToString)
+                    If objError.Message <> "" Then
+                        lbl_Error.Text = objError.Message
+                        Exit Sub
+                    End If
 
 
                     '***** This all is for Bio T1 or FFT*****
@@ -83,6 +91,10 @@ Partial Public Class UploadPhotoToAndroidDevice
                                                 Application("GlobalPageRequestURL").ToString, dv, obj_employee.DeviceCode, obj_employee.DeviceExpiryRule.ToString,
                                               obj_employee.DeviceExpirySartDate,
                                               obj_employee.DeviceExpiryEndDate, -1)
+                    If objError.Message <> "" Then
+                        lbl_Error.Text = objError.Message
+                        Exit Sub
+                    End If
 
                     '*****End of T1/FFT*****
                     '*****Also Save the Images in T1 using db call through vb which is function call in sqlAcess *********
@@ -116,6 +128,10 @@ Partial Public Class UploadPhotoToAndroidDevice
 
                     Dim fileName As String = ""
                     ServiceManagement.SaveEmployeeAndroidFace("", _Employee, modelAttendanceObject_UserPhoto, objError, System.Web.HttpContext.Current.Request.Url.ToString, dv, obj_employee.DeviceCode)
+                    If objError.Message <> "" Then
+                        lbl_Error.Text = objError.Message
+                        Exit Sub
+                    End If
                     ''end 
                     '****end add *****
 
