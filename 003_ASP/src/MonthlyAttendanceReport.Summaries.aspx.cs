@@ -183,7 +183,10 @@ public partial class Reports_MonthlyAttendanceReport : System.Web.UI.Page
                     WeeklyOff += Conversions.ToInteger(dvAttendanceDate[0]["WeeklyOff"]);
                     TotalWorkDays += Conversions.ToDouble(dvAttendanceDate[0]["LeaveDuration"]);
                     Holidays += Conversions.ToInteger(dvAttendanceDate[0]["Holiday"]);
-                    TotalOverTime += Conversions.ToDouble(dvAttendanceDate[0]["OverTime"]);
+                    if (Conversions.ToInteger(dvAttendanceDate[0]["WeeklyOff"]) > 0)
+                    {
+                        TotalOverTime += Conversions.ToDouble(dvAttendanceDate[0]["OverTime"]);
+                    }
                     // The non-short-circuit & evaluates both conversions, so a non-numeric value
                     // in either column throws even when Present is zero.
                     if (Conversions.ToDouble(dvAttendanceDate[0]["Present"]) > 0 & Conversions.ToInteger(dvAttendanceDate[0]["WeeklyOff"]) > 0)

@@ -151,8 +151,10 @@ Partial Class Reports_MonthlyAttendanceReport
                     WeeklyOffCount = WeeklyOffCount + CInt(dv.Item(0).Item("WeeklyOff"))
                     LeaveDays = LeaveDays + CDbl(dv.Item(0).Item("LeaveDuration"))
                     HolidayCount = HolidayCount + CInt(dv.Item(0).Item("Holiday"))
-                    ' Adds the OverTime of every counted day, weekday or not.
-                    TotalWeekendHours = TotalWeekendHours + CDbl(dv.Item(0).Item("OverTime"))
+                    ' Adds the OverTime of the counted weekly-off days.
+                    If CInt(dv.Item(0).Item("WeeklyOff")) > 0 Then
+                        TotalWeekendHours = TotalWeekendHours + CDbl(dv.Item(0).Item("OverTime"))
+                    End If
                     'To Calculate the no of days Present on Weekoff
                     If CDbl(dv.Item(0).Item("Present")) > 0.0 And CInt(dv.Item(0).Item("WeeklyOff")) > 0 Then
                         WeeklyOffPresent = WeeklyOffPresent + CDbl(dv.Item(0).Item("Present"))

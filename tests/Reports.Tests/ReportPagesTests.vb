@@ -107,14 +107,16 @@ Public Class ReportPagesTests
         Dim lines = System.Text.Encoding.UTF8.GetString(Generate(browser, Monthly & "?ReportName=Monthly CSV Export", "Custom CSV Export", "Excel", "1-4-2024", "30-4-2024")).Split({vbCrLf}, StringSplitOptions.None)
         Assert.Equal("1", lines.First(Function(l) l.StartsWith("RP05,0,")).Split(","c)(Array.IndexOf(lines(0).Split(","c), "CL")))
 
-        ' Each employee's total line: the Summary type's days and overtime, the Detailed type's worked and late time.
+        ' Each employee's total line: the Summary type's days, the Detailed type's worked, overtime and late time.
+        ' RP08's overtime is on a Monday, so none of it is weekend hours.
         Dim summary = Sheet(Generate(browser, Monthly, "Summary Report", "Excel", "1-4-2024", "30-4-2024"), "EmployeeAttendance")
+        Assert.Equal("0", summary.First(Function(r) r("EmployeeCode") = "RP08")("TotalWeekendHours"))
         For Each type In {"Basic Work Duration", "Periodwise Report"}
             Dim totals = Sheet(Generate(browser, Monthly, type, "Excel", "1-4-2024", "30-4-2024"), "EmployeeAttendance")
             For Each s In summary
-                Dim times = System.Text.RegularExpressions.Regex.Match(detailed.First(Function(r) r("EmployeeCode") = s("EmployeeCode"))("LogRecords"), "Work Duration: (\S+) .* Late By Hrs: (\S+)").Groups
-                Assert.Matches($"^ Total Duration: {times(1)} Hrs\. Total OT: {TimeSpan.FromMinutes(CDbl(s("TotalWeekendHours"))):hh\:mm} Hrs\. Present: {s("PresentDays")} Absent: {s("AbsentDays")} WeeklyOff: {s("WeeklyOff")} Holidays: {s("Holidays")} " &
-                    $"Leaves Taken: {s("LeaveDays")} Late By Hrs: {times(2)} Late By Days: {s("LateBy")} Early going By Days: {s("EarlyBy")}$", totals.First(Function(r) r("EmployeeCode") = s("EmployeeCode"))("LogRecords"))
+                Dim times = System.Text.RegularExpressions.Regex.Match(detailed.First(Function(r) r("EmployeeCode") = s("EmployeeCode"))("LogRecords"), "Work Duration: (\S+) Hrs\. Total OT: (\S+) .* Late By Hrs: (\S+)").Groups
+                Assert.Matches($"^ Total Duration: {times(1)} Hrs\. Total OT: {times(2)} Hrs\. Present: {s("PresentDays")} Absent: {s("AbsentDays")} WeeklyOff: {s("WeeklyOff")} Holidays: {s("Holidays")} " &
+                    $"Leaves Taken: {s("LeaveDays")} Late By Hrs: {times(3)} Late By Days: {s("LateBy")} Early going By Days: {s("EarlyBy")}$", totals.First(Function(r) r("EmployeeCode") = s("EmployeeCode"))("LogRecords"))
             Next
         Next
     End Sub
