@@ -175,6 +175,12 @@ Public Class frmMain
 
     Private Sub btn_Start_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btn_Start.Click
 
+        ' The interval, in minutes, sets the timer's period on the first tick, so it must be a
+        ' positive number.
+        If Not IsNumeric(cmb_Interval.Text) OrElse CInt(cmb_Interval.Text) <= 0 Then
+            MessageBox.Show("Please select the interval.")
+            Exit Sub
+        End If
         ' The details are reloaded on each Start so that changes to the parallel database are
         ' picked up.
         GetParallelDatabaseExportDetails()
@@ -260,8 +266,8 @@ Public Class frmMain
 #Region "Sync Logs to parallel DB"
     'Sync Log to Parallel DB
     Public Sub SyncLogsToParallelDB()
-        ' If one month's table fails, the remaining months are skipped for this pass, and the next
-        ' tick starts again from the oldest month.
+        ' If one month's table fails, the error is shown and the remaining months are skipped for
+        ' this pass; the next tick starts again from the oldest month.
         Try
 
 
@@ -291,7 +297,7 @@ Public Class frmMain
 
 
         Catch ex As Exception
-
+            MessageBox.Show(ex.Message, "Sync failed", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
 
     End Sub

@@ -127,12 +127,7 @@ Public Class ParallelSyncTests
             Part(Of ComboBox)(form, "cmb_Months").Text = "1"
             Dim timer = Part(Of Timer)(form, "tmrMain")
             For run As Integer = 1 To 2
-                Part(Of Button)(form, "btn_Start").PerformClick()
-                Dim deadline As Date = Now.AddSeconds(30)
-                Do While timer.Interval = 1 AndAlso Now < deadline
-                    Application.DoEvents()
-                    Threading.Thread.Sleep(10)
-                Loop
+                ClickStartAndAwaitTheFirstTick(form)
                 Assert.True(timer.Enabled)
                 Assert.Equal(2, CInt(WebSession.Sql("SELECT COUNT(*) FROM " & Parallel & ".ParallelLogs WHERE EmpCode = @p0", "@p0", pin)))
                 If run = 1 Then total = copied() Else Assert.Equal(total, copied())
@@ -145,6 +140,37 @@ Public Class ParallelSyncTests
         End Try
         Assert.Equal(firsts(0).ToString("dd/MM/yyyy") & " I -61", WebSession.Sql("SELECT CONCAT(PunchDate, ' ', Dir, ' ', Terminal) FROM " & Parallel & ".ParallelLogs WHERE EmpCode = @p0 AND PunchTime = @p1", "@p0", pin, "@p1", firsts(0)))
         Assert.Equal("O", WebSession.Sql("SELECT Dir FROM " & Parallel & ".ParallelLogs WHERE EmpCode = @p0 AND PunchTime = @p1", "@p0", pin, "@p1", firsts(1)))
+    End Sub
+
+    <Fact>
+    Public Sub StartRefusesAnIntervalThatIsNoNumberAndAFailedSyncIsShown()
+        Dim form As frmMain = NewForm()
+        MessageOf(AddressOf form.Show)
+        Dim timer = Part(Of Timer)(form, "tmrMain")
+        Part(Of ComboBox)(form, "cmb_Interval").Text = ""
+        Assert.Equal("Please select the interval.", MessageOf(AddressOf Part(Of Button)(form, "btn_Start").PerformClick))
+        Assert.False(timer.Enabled)
+
+        WebSession.Sql("DELETE FROM ParallelDatabaseDetails; INSERT INTO ParallelDatabaseDetails (ParallelDatabaseDetailsId, DatabaseName, TableName) VALUES (1, @p0, 'ParallelLogs')", "@p0", Parallel)
+        Try
+            Part(Of ComboBox)(form, "cmb_Interval").Text = "5"
+            Part(Of ComboBox)(form, "cmb_Months").Text = "x"
+            Assert.Contains("""x""", MessageOf(Sub() ClickStartAndAwaitTheFirstTick(form)))
+            Part(Of Button)(form, "btn_Stop").PerformClick()
+        Finally
+            WebSession.Sql("DELETE FROM ParallelDatabaseDetails; INSERT INTO ParallelDatabaseDetails (ParallelDatabaseDetailsId) VALUES (1)")
+        End Try
+    End Sub
+
+    ''' <summary>Clicks Start and pumps messages until the first tick has set the timer's period.</summary>
+    Private Shared Sub ClickStartAndAwaitTheFirstTick(form As frmMain)
+        Dim timer = Part(Of Timer)(form, "tmrMain")
+        Part(Of Button)(form, "btn_Start").PerformClick()
+        Dim deadline As Date = Now.AddSeconds(30)
+        Do While timer.Interval = 1 AndAlso Now < deadline
+            Application.DoEvents()
+            Threading.Thread.Sleep(10)
+        Loop
     End Sub
 
     Private Shared Sub Pump()
