@@ -61,10 +61,11 @@ namespace DrameTec.EasyMenu_Pro
             XmlElement elem;
             XmlAttribute attrib;
             // Each item becomes one element named after its ID, carrying its full type name in
-            // "class". The ID must therefore be a valid XML name.
+            // "class". The ID must therefore be a valid XML name; an item without one, as a
+            // separator may be, is named after its type.
             foreach(ItemBase item in Components)
             {
-                elem = doc.CreateElement(item.ID,"");
+                elem = doc.CreateElement(string.IsNullOrEmpty(item.ID) ? item.GetType().Name : item.ID,"");
                 attrib = doc.CreateAttribute("class","");
                 //set the canonical type name
                 attrib.Value = item.GetType().FullName;

@@ -1,8 +1,8 @@
 <%@ Page Language="C#" %>
 <%@ Register Assembly="DrameTec.EasyMenu_Pro" Namespace="DrameTec.EasyMenu_Pro" TagPrefix="em" %>
-<%-- 007 EasyMenu Pro: a menu bar drawn in place with a submenu on its "File" item, and a context
-     menu that opens on a right click in the box. "Add item" adds an item on the server; the menu
-     keeps it across later postbacks through its ViewState. --%>
+<%-- 007 EasyMenu Pro: a menu bar drawn in place with a submenu on its "File" item (whose
+     separator has no ID), and a context menu that opens on a right click in the box. "Add item"
+     adds an item on the server; the menu keeps it across later postbacks through its ViewState. --%>
 <script runat="server">
     protected void AddItem_Click(object sender, EventArgs e)
     {
@@ -30,7 +30,7 @@
 <em:EasyMenu ID="FileMenu" runat="server" AttachTo="fileItem" Align="Under" Width="120">
     <Components>
         <em:MenuItem ID="newItem" InnerHtml="New" OnClientClick="document.getElementById('Clicked').innerHTML='New';" />
-        <em:MenuSeparator ID="fileSeparator" />
+        <em:MenuSeparator />
         <em:MenuItem ID="closeItem" InnerHtml="Close" OnClientClick="document.getElementById('Clicked').innerHTML='Close';" />
     </Components>
 </em:EasyMenu>
