@@ -594,10 +594,8 @@ Public Class MobileAppService
             Dim datasetTemp As New DataSet
             eTimeTrackLiteLibrary.Manage.MobileServiceManagement.GetEmployeesDetailsByLoginName(LoginName, datasetTemp, varError)
             Dim loginEmployeeId As String = ""
-            Dim gender As String = ""
             Try
                 loginEmployeeId = datasetTemp.Tables(0).Rows(0).Item("EmployeeId").ToString
-                gender = datasetTemp.Tables(0).Rows(0).Item("Gender").ToString
             Catch ex As Exception
             End Try
             If loginEmployeeId <> "" Then

@@ -925,12 +925,10 @@ namespace MobileWebService
 				eTimeTrackLiteLibrary.Manage.MobileServiceManagement.GetEmployeesDetailsByLoginName(LoginName, ref varDataset, ref objError);
 
 				string sempid = "";
-				string Gender = "";
 
 				try
 				{
 					sempid = varDataset.Tables[0].Rows[0]["EmployeeId"].ToString();
-					Gender = varDataset.Tables[0].Rows[0]["Gender"].ToString();
 				}
 				catch (Exception exp)
 				{
